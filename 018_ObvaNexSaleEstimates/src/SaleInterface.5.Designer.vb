@@ -1,0 +1,53 @@
+Partial Public Class SaleInterface
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents mnuLocationsRemove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuLocationsSep3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuLocationsSelectAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuLocationsSelectByParameters As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuLocationsUnselectAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuLocationsUnselectByParameters As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuQuantitativeCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuQuantitativeSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuLocationsCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuLocationsSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuEstimatedSpecsCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuArticleCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuArticleSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuDimensionCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDimensionSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuContractCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuContractSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuTechnicalSpecificationCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTechnicalSpecificationSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBuildingContractCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBuildingContractSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuVATSCloseMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuVATSSepView0 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuVATSSepView1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuArticleAddBottomNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuArticleAddBottomArticle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuArticleAddUnderNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuArticleAddUnderArticle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddBottomNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddBottomWork As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddBottomArticle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddUnderNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddUnderWork As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsAddUnderArticle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsGenerate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsSep4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuEstimatedSpecsGenerateODS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEstimatedSpecsGenerateDEV As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBuildingContractAddBottomNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBuildingContractAddBottomLibrary As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBuildingContractAddUnderNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBuildingContractAddUnderLibrary As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTechnicalSpecificationAddBottomNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTechnicalSpecificationAddBottomLibrary As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTechnicalSpecificationAddUnderNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTechnicalSpecificationAddUnderLibrary As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuContractAddBottomNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuContractAddBottomLibrary As System.Windows.Forms.ToolStripMenuItem
+End Class
