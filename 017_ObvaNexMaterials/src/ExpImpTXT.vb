@@ -2,7 +2,7 @@ Imports System.IO
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Generals
 Imports ObvaNex.Library.Translation
-Imports GeneralsMat = ObvaNex.Materials.Translation.Generals
+Imports GeneralsMat = ObvaNex.Materials.GeneralsMat
 
 ''' <summary>
 ''' Manage Saving and Loading Files TXT

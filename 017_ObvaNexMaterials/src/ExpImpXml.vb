@@ -956,7 +956,7 @@ Friend Class ExpImpXML
         If Materials.Works IsNot Nothing AndAlso Materials.TechnicalSpecifications IsNot Nothing Then
             For Each ThisElement As XmlElement In ThisDocument.FirstChild.ChildNodes
                 If ThisElement.Name = "Works_TechnicalSpecifications" Then
-                    FromXMLLink(GeneralsMat.Translator.Translate(Library.Translation.Message.LinksBetweenWorksAndTechnicalSpecifications), "CodeTechnicalSpecifications", Materials.Works.sDataTechnicalSpecificationsLink, ThisElement, ImpWorkerWork_TechnicalSpecification, e)
+                    FromXMLLink(GeneralsMat.Translator.Translate(Library.Translation.Message.LinksBetweenWorksAndTechnicalSpecifications), "CodeTechnicalSpecification", Materials.Works.sDataTechnicalSpecificationsLink, ThisElement, ImpWorkerWork_TechnicalSpecification, e)
                     Exit For
                 End If
             Next

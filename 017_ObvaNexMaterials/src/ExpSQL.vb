@@ -1181,7 +1181,7 @@ Try
     End If
     sw.WriteLine(" INSERT INTO [Parameters] ([Id], [Value]) VALUES (" & ObvaNex.Library.SQL.GetStringForDB(Id) & ", " & ObvaNex.Library.SQL.GetStringForDB(Value) & ");")
 
-    Id = "DelimititationCodeTechnicalSpecification" : Value = Materials.TechnicalSpecifications.CodeDelimitation
+    Id = "DelimitationCodeTechnicalSpecification" : Value = Materials.TechnicalSpecifications.CodeDelimitation
     If Not CreateDatabase AndAlso Not ErazeTableBefore Then
       sw.WriteLine("IF EXISTS(SELECT 1 FROM Parameters WHERE [Id]=" & ObvaNex.Library.SQL.GetStringForDB(Id) & ";)")
       sw.WriteLine(" UPDATE [Parameters] SET [Value]=" & ObvaNex.Library.SQL.GetStringForDB(Value) & " WHERE [Id]=" & ObvaNex.Library.SQL.GetStringForDB(Id) & ";")

@@ -477,7 +477,7 @@ Partial Friend Class frmInterface
 
 
 #Region "MENU"
-    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
         Try
             Cursor = Cursors.WaitCursor
             Using AboutBox As New frmAboutBox
@@ -495,7 +495,7 @@ Partial Friend Class frmInterface
         End Try
     End Sub
 
-    Private Sub mnuManual_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuManual_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuManual.Click
         Try
             win32Hlp.WinHelp(Handle, win32Hlp.HLPFILE, 3, 0)
         Catch Ex As Exception
@@ -509,7 +509,7 @@ Partial Friend Class frmInterface
             GeneralsMat.SendMessageBox(Parent, MsgBoxStyle.Exclamation, Ex)
         End Try
     End Sub
-    Private Sub mnuOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptions.Click
         Try
             mMaterials.ShowOptions()
         Catch Ex As Exception
@@ -576,31 +576,31 @@ Partial Friend Class frmInterface
 #End Region
 
 #Region "TOOLS"
-    Private Sub btWorks_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btWorks_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btWorks.Click
         ToolChecked = TableOfMaterial.Name.Works
     End Sub
 
-    Private Sub btArticles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btArticles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btArticles.Click
         ToolChecked = TableOfMaterial.Name.Articles
     End Sub
 
-    Private Sub btBuildingContract_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btBuildingContract_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btBuildingContract.Click
         ToolChecked = TableOfMaterial.Name.BuildingContract
     End Sub
 
-    Private Sub btTechnicalSpecification_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btTechnicalSpecification_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btTechnicalSpecification.Click
         ToolChecked = TableOfMaterial.Name.TechnicalSpecifications
     End Sub
 
-    Private Sub btContractors_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btContractors_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btContractors.Click
         ToolChecked = TableOfMaterial.Name.Contractors
     End Sub
 
-    Private Sub btDimensions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btDimensions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btDimensions.Click
         ToolChecked = TableOfMaterial.Name.Dimensions
     End Sub
 
-    Private Sub btVATs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btVATs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btVATs.Click
         ToolChecked = TableOfMaterial.Name.VAT
     End Sub
 #End Region

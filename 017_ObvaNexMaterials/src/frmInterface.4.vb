@@ -85,7 +85,7 @@ Partial Friend Class frmInterface
 #End Region
 
 #Region "-----GESTION DES MENUS ET BOUTONS-----"
-    Private Sub btModify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btModify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btModify.Click
         ' ToolChecked decides which list's handler runs. Each toolbar button works on the list
         ' that is currently shown.
         Select Case ToolChecked
@@ -99,7 +99,7 @@ Partial Friend Class frmInterface
         End Select
     End Sub
 
-    Private Sub btAddSameLevel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btAddSameLevel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btAddSameLevel.Click
         Select Case ToolChecked
             Case TableOfMaterial.Name.Works : mnuWorkAddBottom_Click(sender, e)
             Case TableOfMaterial.Name.Articles : mnuArticleAddBottom_Click(sender, e)
@@ -113,7 +113,7 @@ Partial Friend Class frmInterface
         End Select
     End Sub
 
-    Private Sub btAddUnder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btAddUnder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btAddUnder.Click
         Select Case ToolChecked
             Case TableOfMaterial.Name.Works : mnuWorkAddUnder_Click(sender, e)
             Case TableOfMaterial.Name.Articles : mnuArticleAddUnder_Click(sender, e)
@@ -127,7 +127,7 @@ Partial Friend Class frmInterface
         End Select
     End Sub
 
-    Private Sub btDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btDuplicate.Click
         Select Case ToolChecked
             Case TableOfMaterial.Name.Works : mnuWorkDuplicate_Click(sender, e)
             Case TableOfMaterial.Name.Articles : mnuArticleDuplicate_Click(sender, e)
@@ -141,7 +141,7 @@ Partial Friend Class frmInterface
         End Select
     End Sub
 
-    Private Sub btShift_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btShift_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btShift.Click
         Select Case ToolChecked
             Case TableOfMaterial.Name.Works : mnuWorkShift_Click(sender, e)
             Case TableOfMaterial.Name.Articles : mnuArticleShift_Click(sender, e)
@@ -155,7 +155,7 @@ Partial Friend Class frmInterface
         End Select
     End Sub
 
-    Private Sub btRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btRemove.Click
         Select Case ToolChecked
             Case TableOfMaterial.Name.Works : mnuWorkDelete_Click(sender, e)
             Case TableOfMaterial.Name.Articles : mnuArticleRemove_Click(sender, e)
@@ -171,26 +171,26 @@ Partial Friend Class frmInterface
     ''' The toolbar selection buttons and each list's selection menu items go through the same
     ''' shared handlers.
     ''' </summary>
-    Private Sub btSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSelectAll.Click
         Call mnuSelectAll_Click(sender, e)
     End Sub
 
-    Private Sub btSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSelectByParameters.Click
         Call mnuSelectByParameters_Click(sender, e)
     End Sub
 
-    Private Sub btUnselectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btUnselectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btUnselectAll.Click
         Call mnuUnSelectAll_Click(sender, e)
     End Sub
 
-    Private Sub btUnselectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btUnselectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btUnselectByParameters.Click
         Call mnuUnSelectByParameters_Click(sender, e)
     End Sub
 #End Region
 
 #Region "-----MATERIAL-----"
 #Region "-----WORKS-----"
-    Private Sub mnuWorkModify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkModify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkModify.Click
         ' ShowWork catches its own exceptions, so the cursor is always restored afterwards.
         Me.Cursor = Cursors.WaitCursor
         ShowWork(cvWorks.SelectedNode, True)
@@ -205,13 +205,13 @@ Partial Friend Class frmInterface
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuWorkAddBottom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkAddBottom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkAddBottom.Click
         Me.Cursor = Cursors.WaitCursor
         WorkAdd(False)
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuWorkAddUnder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkAddUnder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkAddUnder.Click
         Me.Cursor = Cursors.WaitCursor
         WorkAdd(True)
         Me.Cursor = Cursors.Default
@@ -245,7 +245,7 @@ Partial Friend Class frmInterface
         End Try
     End Sub
 
-    Private Sub mnuWorkDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkDuplicate.Click
         Me.Cursor = Cursors.WaitCursor
         Try
             ' The dialog receives the existing keys and the list's code rules along with the
@@ -263,7 +263,7 @@ Partial Friend Class frmInterface
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuWorkShift_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkShift_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkShift.Click
         Me.Cursor = Cursors.WaitCursor
         Try
             mMaterials.Works.ShiftCode(cvWorks.SelectedNode)
@@ -274,7 +274,7 @@ Partial Friend Class frmInterface
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuWorkDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkRemove.Click
         Me.Cursor = Cursors.WaitCursor
         Try
             If MsgBox(GeneralsMat.Translator.Translate(Library.Translation.Message.ConfirmDelete), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
@@ -313,19 +313,19 @@ Partial Friend Class frmInterface
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuWorkSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkSelectAll.Click
         Call mnuSelectAll_Click(sender, e)
     End Sub
 
-    Private Sub mnuWorkSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkSelectByParameters.Click
         Call mnuSelectByParameters_Click(sender, e)
     End Sub
 
-    Private Sub mnuWorkUnselectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkUnselectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkUnselectAll.Click
         Call mnuUnSelectAll_Click(sender, e)
     End Sub
 
-    Private Sub mnuWorkUnselectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuWorkUnselectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWorkUnselectByParameters.Click
         Call mnuUnSelectByParameters_Click(sender, e)
     End Sub
 

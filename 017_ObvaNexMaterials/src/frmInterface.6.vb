@@ -171,7 +171,7 @@ Partial Friend Class frmInterface
         Try
             Using fDuplicate As New ObvaNex.Library.frmDuplicate(Parent.BuildingContract.Keys, cvBuildingContract.SelectedNode, Parent.BuildingContract.CodeDelimitation, Parent.BuildingContract.CodeFormat, Parent.BuildingContract.AutoResizeCodeFormat)
                 If fDuplicate.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                    mMaterials.Works.DuplicateCode(cvBuildingContract.SelectedNode, fDuplicate.NewCode, True, True, True, True)
+                    mMaterials.BuildingContract.DuplicateCode(cvBuildingContract.SelectedNode, fDuplicate.NewCode)
                     cvBuildingContract.Refresh()
                 End If
                 fDuplicate.Close()
@@ -384,7 +384,7 @@ Partial Friend Class frmInterface
     ''' Asks the update server whether a newer version of this program range exists, and offers to
     ''' download it.
     ''' </summary>
-    Private Sub mnuUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuUpdate.Click
         Try
             Using AU As New ObvaNex.Library.AskUpgrade
                 AU.Initialisation(Parent.Version.Major, Parent.Version.Minor, Parent.Version.Revision, ObvaNex.Library.GammeOfProgram.Materials)
@@ -415,12 +415,12 @@ Partial Friend Class frmInterface
             End Try
         End Try
     End Sub
-    Private Sub mnuClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClose.Click
         ' Hides instead of closing, so the form keeps its state, including fFind and WordFind, for
         ' the next time it is shown.
         Hide()
     End Sub
-    Private Sub mnuFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFind.Click
         ' Only one search form is kept. If showing it throws, the reference is dropped and the
         ' loop builds a new one and tries once more.
         Do
@@ -447,7 +447,7 @@ Partial Friend Class frmInterface
     ''' <summary>
     ''' Switches the current table's view to the complete code with the title.
     ''' </summary>
-    Private Sub mnuLongCodeAndTitle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuLongCodeAndTitle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLongCodeAndTitle.Click
         Cursor = Cursors.WaitCursor
         Dim cvToChange As ObvaNex.Library.CollectorView = Nothing
         ' ToolChecked chooses which table's view is switched.

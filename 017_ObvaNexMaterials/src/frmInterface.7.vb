@@ -11,7 +11,7 @@ Partial Friend Class frmInterface
 #End Region
 
 #Region " mnuTools code "
-    Private Sub mnuLongCodeOnly_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuLongCodeOnly_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLongCodeOnly.Click
         Me.Cursor = Cursors.WaitCursor
         Dim CV As CollectorView = Nothing
 
@@ -78,7 +78,7 @@ Fin:
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuTitleOnly_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuTitleOnly_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTitleOnly.Click
         Me.Cursor = Cursors.WaitCursor
         Dim CV As CollectorView = Nothing
 
@@ -115,7 +115,7 @@ Fin:
 
 #Region " mnuEdit code "
 
-    Private Sub mnuCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCut.Click
         Dim CV As CollectorView = Nothing
 
         Select Case ToolChecked
@@ -150,7 +150,7 @@ Fin:
         End Try
     End Sub
 
-    Private Sub mnuCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCopy.Click
         Dim CV As CollectorView = Nothing
 
         Select Case ToolChecked
@@ -179,7 +179,7 @@ Fin:
         End Try
     End Sub
 
-    Private Sub mnuPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPaste.Click
         Me.Cursor = Cursors.WaitCursor
         Dim CV As CollectorView = Nothing
 
@@ -416,7 +416,7 @@ Fin:
 #End Region
 
 #Region " mnuAction code "
-    Private Sub mnuSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSelectAll.Click
         Me.Cursor = Cursors.WaitCursor
         Dim CV As CollectorView = Nothing
 
@@ -448,7 +448,7 @@ Fin:
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuUnSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuUnSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuUnSelectAll.Click
         Me.Cursor = Cursors.WaitCursor
         Dim CV As CollectorView = Nothing
 
@@ -478,13 +478,13 @@ Fin:
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSelectByParameters.Click
         Me.Cursor = Cursors.WaitCursor
         Selection(True)
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub mnuUnSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuUnSelectByParameters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuUnSelectByParameters.Click
         Me.Cursor = Cursors.WaitCursor
         Selection(False)
         Me.Cursor = Cursors.Default

@@ -508,7 +508,7 @@ Partial Friend Class frmInterface
     ''' Exports the whole library in the format picked in the save dialog. Errors and cancels are
     ''' handled in the Catch below, so the user never gets an unhandled exception.
     ''' </summary>
-    Private Sub mnuExportLibrary_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuExportLibrary_Click(sender As System.Object, e As System.EventArgs) Handles mnuExportLibrary.Click
         Try
             Using rkApp As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegKey, True)
                 Using saveFile As New System.Windows.Forms.SaveFileDialog

@@ -10,7 +10,7 @@ Partial Friend Class frmInterface
 
 	#Region "Gestion du Fichier"
 
-		Private Sub mnuExportSelection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+		Private Sub mnuExportSelection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExportSelection.Click
 			Try
 				' The key is opened writable because the chosen format and path are stored back
 				' into it. Value names are prefixed with the form name so each form keeps its own
@@ -42,7 +42,7 @@ Partial Friend Class frmInterface
 										Lis.Export(True)
 									End Using
 								Case 4
-									Using Txt As New ExpImpLIS(mMaterials, SFD.FileName)
+									Using Txt As New ExpImpTXT(mMaterials, SFD.FileName)
 										Txt.Export(True)
 									End Using
 								Case Else
@@ -67,7 +67,7 @@ Partial Friend Class frmInterface
 
 		End Sub
 
-		Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As EventArgs)
+		Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuImport.Click
 			Try
 				Using rk As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegKey, True)
 					Using OFD As New OpenFileDialog
@@ -178,6 +178,18 @@ Partial Friend Class frmInterface
 		Catch ex As Exception
 			SetMenu(cvDimensions)
 		End Try
+	End Sub
+
+	Private Sub cvVATS_ControlGotFocus(ByVal sender As Object) Handles cvVATS.ControlGotFocus
+		Try
+			SetMenu(cvVATS, sender)
+		Catch ex As Exception
+			SetMenu(cvVATS)
+		End Try
+	End Sub
+
+	Private Sub mnuCloseMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuWorkClose.Click, mnuArticleClose.Click, mnuBuildingContractClose.Click, mnuTechnicalSpecificationClose.Click, mnuContractorClose.Click, mnuDimensionClose.Click, mnuVATSClose.Click
+		'Nothing to do: the click closes the right-click menu
 	End Sub
 
 	''' <summary>
