@@ -5,6 +5,7 @@ Partial Public Class ArticleDefinition
   Private mParent As ArticlesDefinition
   Private mMaterials As Materials_Class
   Private mContractorsLink As Article_Contractors_Links
+  Private Row As Library.Row
   Private default_Unit As String = GeneralsMat.Translator.GetDefaultUnit
 #End Region
 #Region "Constructor"

@@ -9,8 +9,8 @@ Imports ObvaNex.Library
 ''' </summary>
 <ComClass()> _
 Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition)
-    Private sData As ITable1
-    Private sDataContractorsLink As ITable2
+    Friend sData As ITable1
+    Friend sDataContractorsLink As ITable2
     Private mSelections As SelectionsDefinition
     Private mParent As Materials_Class
     Dim mIncludeContractor As Boolean

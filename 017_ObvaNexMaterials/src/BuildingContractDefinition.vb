@@ -8,12 +8,13 @@ Imports ObvaNex.Library
 <Microsoft.VisualBasic.ComClass()> Public Class BuildingContractDefinition
         Implements _BuildingContractDefinition
         Implements ObvaNex.Library.IElements(Of BuildingContract_Line)
+        Implements System.IDisposable
 
 #Region " Variables "
 
     Private mParent As Materials_Class
     Private tResfreshAsynch As Thread
-    Private sData As ITable1
+    Friend sData As ITable1
 
     Private mUpdateControlView As List(Of ControlToView)
 

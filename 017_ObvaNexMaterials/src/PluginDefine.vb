@@ -18,6 +18,9 @@ Partial Public Class PluginDefine
   ''' </summary>
   Private WithEvents mPlugin As IDefinePluginLibrary
   Private mGenerates As List(Of IGenerate) = New List(Of IGenerate)
+  Private mArroundRate As ArroundDefinition
+  Private mArroundPrice As ArroundDefinition
+  Private mArroundQuantity As ArroundQuantityDefinition
 
 #End Region
 

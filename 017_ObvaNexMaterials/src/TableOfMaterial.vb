@@ -1,6 +1,7 @@
 Public Class TableOfMaterial
 
     Public Enum Name
+        All = -1
         Works = 0
         Articles = 1
         BuildingContract = 2

@@ -7,7 +7,6 @@ Imports ObvaNex.Library.Translation
 ''' to the store through Parent.Parent.Parent and then to the local row. Without a parent, setters
 ''' change only the local row.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass()>
 Public Class UnitDefinition
     Implements IDisposable

@@ -6,7 +6,6 @@ Imports ObvaNex.Library.Translation
 ''' View of the units of one dimension. Unit codes are the dimension code, the delimiter and the
 ''' unit's own segment.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass()>
 Public Class UnitsDefinition
     Implements IDisposable

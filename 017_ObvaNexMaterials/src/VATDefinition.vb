@@ -2,8 +2,7 @@ Option Explicit On
 Option Infer Off
 
 'Definizione dei codici di aliquote IVA
-<ComClass(), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<ComClass()> _
 Public Class VATDefinition
     Implements Library.IElementCode
 

@@ -2,7 +2,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Exposes a Version as major.minor.revision for COM callers.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass()>
 Public Class VersionDefinition
     Implements IDisposable

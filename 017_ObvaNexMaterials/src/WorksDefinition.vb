@@ -18,11 +18,11 @@ Public Class WorksDefinition
     ''' The constructor requires this table. The four link tables may be Nothing, and every use of
     ''' them in this class checks for that first, except the GetColumns*Link functions.
     ''' </summary>
-    Dim sData As ObvaNex.Library.ITable1
-    Dim sDataContractorsLink As ObvaNex.Library.ITable2
-    Dim sDataWorksLink As ObvaNex.Library.ITable2
-    Dim sDataArticlesLink As ObvaNex.Library.ITable2
-    Dim sDataTechnicalSpecificationsLink As ObvaNex.Library.ITable2
+    Friend sData As ObvaNex.Library.ITable1
+    Friend sDataContractorsLink As ObvaNex.Library.ITable2
+    Friend sDataWorksLink As ObvaNex.Library.ITable2
+    Friend sDataArticlesLink As ObvaNex.Library.ITable2
+    Friend sDataTechnicalSpecificationsLink As ObvaNex.Library.ITable2
     Dim mParent As Materials_Class
 
     ''' <summary>
