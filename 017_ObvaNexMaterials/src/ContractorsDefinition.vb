@@ -581,7 +581,7 @@ Public Class ContractorsDefinition
         Try
             Using Item As ContractorDefinition = Me(Code)
                 If Not Item Is Nothing Then
-                    Using frm As New frmContractor(mParent, 2, Item.IsFolder)
+                    Using frm As New frmContractor(mParent, frmIProperty.enMode.Modify, Item.IsFolder)
                         frm.SetValues(Item, False)
                         If frm.ShowDialog() = DialogResult.OK Then
                             Code = frm.txtCode.Text
@@ -625,7 +625,7 @@ Public Class ContractorsDefinition
                 '---> Vérification si Contractoração Ok ---------------------------------------------
                 If newContractor Is Nothing Then Throw New ExceptionTranslated(Message.eKey_CallAssistance)
                 '---> Création de la fenêtre de propriété -------------------------------------------
-                Using frm As New frmContractor(mParent, 3, False)
+                Using frm As New frmContractor(mParent, frmIProperty.enMode.Create, False)
                     frm.SetValues(newContractor, False)
                     If frm.ShowDialog = DialogResult.OK Then
                         mCodeNew = newContractor.Code

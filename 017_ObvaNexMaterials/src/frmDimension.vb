@@ -1,0 +1,28 @@
+''' <summary>
+''' Properties of a dimension of the catalogue (Parent.Dimensions); see frmPropertyMaterials for what
+''' each mode does on OK.
+''' </summary>
+<System.Runtime.InteropServices.ComVisible(False)> _
+Friend Class frmDimension
+    Inherits frmPropertyMaterials
+
+    Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, Optional ByVal IsFolder As Boolean = False)
+        MyBase.New(Parent, Mode, IsFolder)
+        InitializeComponent()
+        Table = Parent.Dimensions
+        txtCodeField = txtCode
+        CodeEditable = False
+        Bind(txtTitle, ckTitle, "Title")
+        Bind(numArround, ckArround, "Arround")
+        Bind(chkHidden, ckHidden, "Hidden")
+    End Sub
+
+    ''' <summary>
+    ''' A new dimension keeps the code and the placeholder unit it was made with.
+    ''' </summary>
+    Protected Overrides Sub AddElement()
+        Table.sData.Add(mElement.Code, mElement.GetRow)
+        Table.Refresh()
+    End Sub
+
+End Class
