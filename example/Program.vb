@@ -1,0 +1,40 @@
+Imports ObvaNex.Materials
+
+''' <summary>
+''' Does the part of the CAD program that drives the catalogue, and no more: it creates the class,
+''' passes the licence given on the command line to HardDongle, initializes the catalogue on a
+''' database plug-in (by name, with its file) or on the one chosen last, opens it and shows its
+''' window.
+'''   ObvaNex.Example materials KeyCode ProductKey [PluginName [File]]
+''' </summary>
+Module Program
+
+    <STAThread()> _
+    Function Main(ByVal Args As String()) As Integer
+        If Args.Length < 3 OrElse Args(0) <> "materials" Then
+            Console.Error.WriteLine("ObvaNex.Example materials KeyCode ProductKey [PluginName [File]]")
+            Return 2
+        End If
+        Application.EnableVisualStyles()
+        Using Materials As New Materials_Class
+            Try
+                ' The host passes the version of the catalogue it was built against.
+                Dim Version As Version = GetType(Materials_Class).Assembly.GetName.Version
+                Materials.HardDongle(Args(1), Args(2), Version.Major, Version.Minor, Version.Revision)
+                If Args.Length > 3 Then
+                    Materials.Initialize(Args(3), If(Args.Length > 4, Args(4), ""))
+                Else
+                    Materials.Initialize()
+                End If
+                Materials.Open()
+                Materials.ShowDialog()
+            Catch ex As Exception
+                Console.Error.WriteLine(ex.Message)
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
+                Return 1
+            End Try
+        End Using
+        Return 0
+    End Function
+
+End Module
