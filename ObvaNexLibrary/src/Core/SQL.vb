@@ -1,0 +1,93 @@
+Imports System.Globalization
+
+''' <summary>
+''' The kind of database a query is written for, or the way a table plug-in reads its table.
+''' Names that say the same thing share one value.
+''' </summary>
+Public Enum TypeQuerySQL As Integer
+    ''' <summary>Access (Jet) through OLE DB: dates as #MM/dd/yyyy HH:mm:ss#.</summary>
+    OLEDB = 0
+    Access = 0
+    AccessOleDb = 0
+    MSAccess = 0
+    InAccess = 0
+    None = 0
+    Generic = 0
+    SELECTquery = 0
+    Insert = 0
+    ''' <summary>SQL Server: dates as 'yyyy-MM-ddTHH:mm:ss'.</summary>
+    SQL = 1
+    SQLServer = 1
+    SqlServerOleDb = 1
+    ''' <summary>ODBC: dates in the {ts '…'} escape.</summary>
+    ODBC = 2
+    ''' <summary>The table is read row by row through a data reader.</summary>
+    Reader = 3
+    Read = 3
+    ''' <summary>The query limits its rows with TOP.</summary>
+    TOP = 4
+    ''' <summary>The query joins its tables instead of using sub-queries.</summary>
+    joinNoSubQuery = 5
+    ''' <summary>The query reads one table, without joins.</summary>
+    SimpleTable = 6
+End Enum
+
+''' <summary>
+''' Writes values as SQL literals. Nothing and DBNull are NULL; with NullIfEmpty, an empty text is
+''' NULL too.
+''' </summary>
+Public NotInheritable Class SQL
+
+    Private Sub New()
+    End Sub
+
+    Private Shared Function IsNull(ByVal Value As Object) As Boolean
+        Return Value Is Nothing OrElse IsDBNull(Value)
+    End Function
+
+    ''' <summary>
+    ''' The text between single quotes, its quotes doubled ("l'eau" gives 'l''eau').
+    ''' </summary>
+    Public Shared Function GetStringForDB(ByVal Value As Object) As String
+        If IsNull(Value) Then Return "NULL"
+        Return "'" & CStr(Value).Replace("'", "''") & "'"
+    End Function
+
+    Public Shared Function GetIntegerForDB(ByVal Value As Object, Optional ByVal NullIfEmpty As Boolean = False) As String
+        If IsNull(Value) OrElse (NullIfEmpty AndAlso Len(CStr(Value).Trim) = 0) Then Return "NULL"
+        Return CLng(System.Math.Round(Generals.GetDouble(Value))).ToString(CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The number with a point as decimal separator, whatever the user's culture.
+    ''' </summary>
+    Public Shared Function GetDoubleForDB(ByVal Value As Object, Optional ByVal NullIfEmpty As Boolean = False) As String
+        If IsNull(Value) OrElse (NullIfEmpty AndAlso Len(CStr(Value).Trim) = 0) Then Return "NULL"
+        Return Generals.GetDouble(Value).ToString("R", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' 1 for True, 0 for False (a bit in SQL Server, a Yes/No in Access).
+    ''' </summary>
+    Public Shared Function GetBooleanForDB(ByVal Value As Object, Optional ByVal NullIfEmpty As Boolean = False) As String
+        If IsNull(Value) OrElse (NullIfEmpty AndAlso Len(CStr(Value).Trim) = 0) Then Return "NULL"
+        Return If(Generals.GetBoolean(Value), "1", "0")
+    End Function
+
+    ''' <summary>
+    ''' The date in the form the kind of database reads.
+    ''' </summary>
+    Public Shared Function GetDateForDB(ByVal Value As Object, Optional ByVal Type As TypeQuerySQL = TypeQuerySQL.Access, Optional ByVal NullIfEmpty As Boolean = False) As String
+        If IsNull(Value) OrElse (NullIfEmpty AndAlso Len(CStr(Value).Trim) = 0) Then Return "NULL"
+        Dim Value1 As Date = CDate(Value)
+        Select Case Type
+            Case TypeQuerySQL.SQL
+                Return "'" & Value1.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture) & "'"
+            Case TypeQuerySQL.ODBC
+                Return "{ts '" & Value1.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'}"
+            Case Else
+                Return "#" & Value1.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"
+        End Select
+    End Function
+
+End Class
