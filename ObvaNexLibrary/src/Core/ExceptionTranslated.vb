@@ -5,7 +5,6 @@ Public Class ExceptionTranslated
     Inherits Exception
 
     Private ReadOnly mIDMessage As Translation.Message
-    Private ReadOnly mValues() As Object
 
     Public Sub New(ByVal IDMessage As Translation.Message)
         Me.New(IDMessage, CType(Nothing, Exception))
@@ -16,7 +15,8 @@ Public Class ExceptionTranslated
     Public Sub New(ByVal IDMessage As Translation.Message, ByVal InnerException As Exception, ByVal ParamArray Values() As Object)
         MyBase.New(Generals.Translator.Translate(IDMessage, Values), InnerException)
         mIDMessage = IDMessage
-        mValues = Values
+        ' Callers recognise a message (e.g. a cancel by the user) by this entry.
+        Data("IDTranslation") = IDMessage
     End Sub
 
     ''' <summary>

@@ -64,21 +64,23 @@ Partial Public Class Translation
     ''' Text of the message; a message without text gives its name (or its number).
     ''' </summary>
     Public Function Translate(ByVal Key As Message) As String
-        Dim Text As String = Nothing
-        If mTexts.TryGetValue(CInt(Key), Text) Then Return Text
-        Return Key.ToString
+        Return Translate(Key, New Object() {})
     End Function
 
     ''' <summary>
     ''' Text of the message with the values in place of {0}, {1}…; a value Nothing is written empty.
     ''' </summary>
     Public Function Translate(ByVal Key As Message, ByVal ParamArray Values() As Object) As String
-        Dim Text As String = Translate(Key)
-        If Values Is Nothing OrElse Values.Length = 0 Then Return Text
+        Dim Text As String = Nothing
+        If Not mTexts.TryGetValue(CInt(Key), Text) Then Return Key.ToString
+        If Not Text.Contains("{") Then Return Text
+        ' A placeholder without a value is left empty.
+        If Values Is Nothing Then Values = New Object() {}
+        Dim Filled(System.Math.Max(Values.Length, 10) - 1) As Object
+        Values.CopyTo(Filled, 0)
         Try
-            Return String.Format(Text, Values)
+            Return String.Format(Text, Filled)
         Catch ex As FormatException
-            ' More placeholders in the text than values given: the text is kept as it is.
             Return Text
         End Try
     End Function
