@@ -62,3 +62,10 @@ Public Class AskUpgrade
         GC.SuppressFinalize(Me)
     End Sub
 End Class
+
+''' <summary>
+''' How the factor of a unit converts it to the base unit of its dimension.
+''' </summary>
+Public Enum ModeConversion As Integer
+    Multiply = 0
+End Enum
