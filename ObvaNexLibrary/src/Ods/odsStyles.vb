@@ -1,0 +1,40 @@
+Imports System.Xml
+
+''' <summary>
+''' The named styles of a spreadsheet document (office:styles of styles.xml).
+''' </summary>
+Public Class odsStyles
+
+    Private mDocument As odsDocument
+
+    Friend Sub New(ByVal Document As odsDocument)
+        mDocument = Document
+    End Sub
+
+    Friend Function CellStyles() As List(Of XmlElement)
+        Dim Result As New List(Of XmlElement)
+        For Each Node As XmlNode In mDocument.StylesXml.SelectNodes("/*/*[local-name()='styles']/*[local-name()='style']")
+            If CType(Node, XmlElement).GetAttribute("family", NsStyle) = "table-cell" Then Result.Add(CType(Node, XmlElement))
+        Next
+        Return Result
+    End Function
+
+    ''' <summary> The named cell style whose internal name (style:name) is Name, or Nothing. </summary>
+    Friend Function Find(ByVal Name As String) As XmlElement
+        Return CellStyles.Find(Function(S) S.GetAttribute("name", NsStyle) = Name)
+    End Function
+
+    ''' <summary>
+    ''' The named cell style called Name as the user sees it (its display name), or Nothing.
+    ''' </summary>
+    Public ReadOnly Property CelluleStyles(ByVal Name As String) As odsStyle
+        Get
+            SyncLock mDocument.Lock
+                Dim Style As XmlElement = CellStyles.Find(Function(S) odsStyle.ShownName(S) = Name)
+                If Style Is Nothing Then Return Nothing
+                Return New odsStyle(mDocument, Style)
+            End SyncLock
+        End Get
+    End Property
+
+End Class
