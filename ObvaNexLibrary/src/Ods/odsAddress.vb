@@ -1,13 +1,11 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The place a named cell points to: its sheet and its first cell, row and column counted from 1.
 ''' </summary>
 Public Class odsAddress
 
-    Private mRange As XmlElement
+    Private mRange As System.Xml.XmlElement
 
-    Friend Sub New(ByVal Range As XmlElement)
+    Friend Sub New(ByVal Range As System.Xml.XmlElement)
         mRange = Range
         ' "$Sheet.$B$5:.$D$7" or "$'My sheet'.$B$5": the sheet, then the column letters and the row.
         Dim Address As String = Range.GetAttribute("cell-range-address", NsTable)

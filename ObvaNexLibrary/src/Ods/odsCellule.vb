@@ -1,6 +1,3 @@
-Imports System.Xml
-Imports System.Globalization
-
 ''' <summary>
 ''' One cell (table:table-cell) of a sheet: its typed value, its text and its style.
 ''' </summary>
@@ -8,11 +5,11 @@ Public Class odsCellule
     Implements IDisposable
 
     Private mDocument As odsDocument
-    Friend Element As XmlElement
+    Friend Element As System.Xml.XmlElement
 
     Private Shared ReadOnly TypeNames As String() = {"", "float", "percentage", "currency", "date", "time", "boolean", "string"}
 
-    Friend Sub New(ByVal Document As odsDocument, ByVal Element As XmlElement)
+    Friend Sub New(ByVal Document As odsDocument, ByVal Element As System.Xml.XmlElement)
         mDocument = Document
         Me.Element = Element
     End Sub
@@ -52,7 +49,7 @@ Public Class odsCellule
                 If Attribute.Length = 0 Then
                     SetValue(odsValueType.odsString, "", value, value)
                 Else
-                    If ValueType = odsValueType.odsTime AndAlso IsDate(value) Then value = XmlConvert.ToString(CDate(value).TimeOfDay)
+                    If ValueType = odsValueType.odsTime AndAlso IsDate(value) Then value = System.Xml.XmlConvert.ToString(CDate(value).TimeOfDay)
                     SetValue(ValueType, Attribute, value, value)
                 End If
             End SyncLock
@@ -80,15 +77,15 @@ Public Class odsCellule
     End Sub
 
     Public Sub SetValueFloat(ByVal Value As Double)
-        SetValue(odsValueType.odsFloat, "value", XmlConvert.ToString(Value), Value.ToString(CultureInfo.CurrentCulture))
+        SetValue(odsValueType.odsFloat, "value", System.Xml.XmlConvert.ToString(Value), Value.ToString(System.Globalization.CultureInfo.CurrentCulture))
     End Sub
 
     Public Sub SetValueCurrency(ByVal Value As Double)
-        SetValue(odsValueType.odsCurrency, "value", XmlConvert.ToString(Value), Value.ToString("N2", CultureInfo.CurrentCulture))
+        SetValue(odsValueType.odsCurrency, "value", System.Xml.XmlConvert.ToString(Value), Value.ToString("N2", System.Globalization.CultureInfo.CurrentCulture))
     End Sub
 
     Public Sub SetValueDate(ByVal Value As Date)
-        SetValue(odsValueType.odsDate, "date-value", Value.ToString(If(Value.TimeOfDay.Ticks = 0, "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss"), CultureInfo.InvariantCulture), Value.ToString(CultureInfo.CurrentCulture))
+        SetValue(odsValueType.odsDate, "date-value", Value.ToString(If(Value.TimeOfDay.Ticks = 0, "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss"), System.Globalization.CultureInfo.InvariantCulture), Value.ToString(System.Globalization.CultureInfo.CurrentCulture))
     End Sub
 
     ''' <summary>
@@ -99,7 +96,7 @@ Public Class odsCellule
         Get
             SyncLock mDocument.Lock
                 Dim Name As String = Element.GetAttribute("style-name", NsTable)
-                Dim Style As XmlElement = FindStyle(AutomaticStyles(mDocument.Content), "table-cell", Name)
+                Dim Style As System.Xml.XmlElement = FindStyle(AutomaticStyles(mDocument.Content), "table-cell", Name)
                 If Style Is Nothing Then Style = mDocument.Styles.Find(Name)
                 Return GetStyleProperty(Style, "text-properties", NsFo, "font-weight") = "bold"
             End SyncLock
@@ -107,7 +104,7 @@ Public Class odsCellule
         Set(ByVal value As Boolean)
             SyncLock mDocument.Lock
                 If UseCached("bold=" & value) Then Exit Property
-                Dim Properties As XmlElement = StyleProperties(OwnStyle("bold=" & value), "text-properties")
+                Dim Properties As System.Xml.XmlElement = StyleProperties(OwnStyle("bold=" & value), "text-properties")
                 Properties.SetAttribute("font-weight", NsFo, If(value, "bold", "normal"))
                 Properties.SetAttribute("font-weight-asian", NsStyle, If(value, "bold", "normal"))
                 Properties.SetAttribute("font-weight-complex", NsStyle, If(value, "bold", "normal"))
@@ -119,9 +116,9 @@ Public Class odsCellule
     ''' A new automatic style for this cell: a copy of its automatic style, or a child of the named
     ''' style it used. Cells of the same style changed the same way (Change) then share it.
     ''' </summary>
-    Private Function OwnStyle(ByVal Change As String) As XmlElement
+    Private Function OwnStyle(ByVal Change As String) As System.Xml.XmlElement
         Dim Name As String = Element.GetAttribute("style-name", NsTable)
-        Dim Style As XmlElement = NewAutomaticStyle(mDocument.Content, "table-cell", "ce", Name)
+        Dim Style As System.Xml.XmlElement = NewAutomaticStyle(mDocument.Content, "table-cell", "ce", Name)
         If Not Style.HasAttribute("parent-style-name", NsStyle) Then Style.SetAttribute("parent-style-name", NsStyle, If(Name.Length = 0, "Default", Name))
         Element.SetAttribute("style-name", NsTable, Style.GetAttribute("name", NsStyle))
         mDocument.StyleCache(Name & vbTab & Change) = Style.GetAttribute("name", NsStyle)

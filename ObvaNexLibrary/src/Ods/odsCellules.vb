@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The cells of a row. Indexes count from 0, positions from 1; a repeated cell counts once per
 ''' repeat.
@@ -24,13 +22,13 @@ Public Class odsCellules
     Public Function Cellule(ByVal Index As Integer) As odsCellule
         If Index < 0 Then Throw New ArgumentOutOfRangeException("Index")
         SyncLock mRow.Sheet.Document.Lock
-            Dim Elements As List(Of XmlElement) = CellElements(mRow.Element)
-            Dim Element As XmlElement = ElementAt(Elements, ColumnsRepeated, Index)
+            Dim Elements As List(Of System.Xml.XmlElement) = CellElements(mRow.Element)
+            Dim Element As System.Xml.XmlElement = ElementAt(Elements, ColumnsRepeated, Index)
             If Element Is Nothing Then
-                Dim Doc As XmlDocument = mRow.Element.OwnerDocument
+                Dim Doc As System.Xml.XmlDocument = mRow.Element.OwnerDocument
                 Dim Missing As Integer = Index - CountOf(Elements, ColumnsRepeated)
                 If Missing > 0 Then
-                    Dim Gap As XmlElement = Doc.CreateElement("table", "table-cell", NsTable)
+                    Dim Gap As System.Xml.XmlElement = Doc.CreateElement("table", "table-cell", NsTable)
                     SetRepeat(Gap, ColumnsRepeated, Missing)
                     InsertAfterLast(Gap, Elements)
                     Elements.Add(Gap)
@@ -42,7 +40,7 @@ Public Class odsCellules
         End SyncLock
     End Function
 
-    Private Sub InsertAfterLast(ByVal Element As XmlElement, ByVal Elements As List(Of XmlElement))
+    Private Sub InsertAfterLast(ByVal Element As System.Xml.XmlElement, ByVal Elements As List(Of System.Xml.XmlElement))
         If Elements.Count > 0 Then
             mRow.Element.InsertAfter(Element, Elements(Elements.Count - 1))
         Else

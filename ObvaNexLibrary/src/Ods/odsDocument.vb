@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' An OpenDocument spreadsheet (.ods) held in memory: a zip whose content.xml holds the sheets and
 ''' named cells and whose styles.xml holds the named styles. The other entries are kept as read.
@@ -9,8 +7,8 @@ Public Class odsDocument
 
     Private Const MimeType As String = "application/vnd.oasis.opendocument.spreadsheet"
 
-    Friend Content As XmlDocument
-    Friend StylesXml As XmlDocument
+    Friend Content As System.Xml.XmlDocument
+    Friend StylesXml As System.Xml.XmlDocument
     ''' <summary> Every sheet, row and cell change of this document is made under this lock, so
     ''' generators may fill different sheets from several threads. </summary>
     Friend ReadOnly Lock As New Object
@@ -71,10 +69,10 @@ Public Class odsDocument
         Reset()
         ' Trailing empty rows repeated up to the sheet's end only carry formatting; they would make
         ' every row count reach the last row of the sheet.
-        For Each Table As XmlElement In mWorkSheets.Tables
-            Dim Rows As List(Of XmlElement) = RowElements(Table)
+        For Each Table As System.Xml.XmlElement In mWorkSheets.Tables
+            Dim Rows As List(Of System.Xml.XmlElement) = RowElements(Table)
             If Rows.Count > 1 AndAlso GetRepeat(Rows(Rows.Count - 1), RowsRepeated) > 1 AndAlso Rows(Rows.Count - 1).InnerText.Length = 0 Then
-                Dim Last As XmlElement = Rows(Rows.Count - 1)
+                Dim Last As System.Xml.XmlElement = Rows(Rows.Count - 1)
                 If Last.SelectNodes(".//@*[local-name()='value-type' or local-name()='formula']").Count = 0 Then Last.ParentNode.RemoveChild(Last)
             End If
         Next
@@ -86,8 +84,8 @@ Public Class odsDocument
         mStyles = New odsStyles(Me)
     End Sub
 
-    Private Shared Function LoadXml(ByVal Data As Byte()) As XmlDocument
-        Dim Doc As New XmlDocument
+    Private Shared Function LoadXml(ByVal Data As Byte()) As System.Xml.XmlDocument
+        Dim Doc As New System.Xml.XmlDocument
         Doc.PreserveWhitespace = True
         Using Stream As New System.IO.MemoryStream(Data)
             Doc.Load(Stream)
@@ -95,9 +93,9 @@ Public Class odsDocument
         Return Doc
     End Function
 
-    Private Shared Function SaveXml(ByVal Doc As XmlDocument) As Byte()
+    Private Shared Function SaveXml(ByVal Doc As System.Xml.XmlDocument) As Byte()
         Using Stream As New System.IO.MemoryStream
-            Using Writer As XmlWriter = XmlWriter.Create(Stream, New XmlWriterSettings With {.Encoding = New System.Text.UTF8Encoding(False)})
+            Using Writer As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(Stream, New System.Xml.XmlWriterSettings With {.Encoding = New System.Text.UTF8Encoding(False)})
                 Doc.Save(Writer)
             End Using
             Return Stream.ToArray
@@ -123,7 +121,7 @@ Public Class odsDocument
     ''' </summary>
     Public Sub SaveAs(ByVal FileName As String)
         SyncLock Lock
-            For Each Table As XmlElement In mWorkSheets.Tables
+            For Each Table As System.Xml.XmlElement In mWorkSheets.Tables
                 DeclareColumns(Table)
             Next
             Using Zip As New Ionic.Zip.ZipFile
@@ -143,21 +141,21 @@ Public Class odsDocument
     ''' <summary>
     ''' A sheet declares at least as many columns as its longest row holds cells.
     ''' </summary>
-    Private Sub DeclareColumns(ByVal Table As XmlElement)
+    Private Sub DeclareColumns(ByVal Table As System.Xml.XmlElement)
         Dim Needed As Integer = 1
-        For Each Row As XmlElement In RowElements(Table)
+        For Each Row As System.Xml.XmlElement In RowElements(Table)
             Needed = Math.Max(Needed, CountOf(CellElements(Row), ColumnsRepeated))
         Next
-        Dim Columns As List(Of XmlElement) = ColumnElements(Table)
+        Dim Columns As List(Of System.Xml.XmlElement) = ColumnElements(Table)
         Dim Missing As Integer = Needed - CountOf(Columns, ColumnsRepeated)
         If Missing <= 0 Then Exit Sub
-        Dim Column As XmlElement = Content.CreateElement("table", "table-column", NsTable)
+        Dim Column As System.Xml.XmlElement = Content.CreateElement("table", "table-column", NsTable)
         SetRepeat(Column, ColumnsRepeated, Missing)
         If Columns.Count > 0 Then
             Columns(Columns.Count - 1).ParentNode.InsertAfter(Column, Columns(Columns.Count - 1))
         Else
-            Dim First As XmlNode = Nothing
-            For Each Node As XmlNode In Table.ChildNodes
+            Dim First As System.Xml.XmlNode = Nothing
+            For Each Node As System.Xml.XmlNode In Table.ChildNodes
                 If IsElement(Node, NsTable, "table-row", "table-header-rows", "table-rows", "table-row-group") Then First = Node : Exit For
             Next
             Table.InsertBefore(Column, First)

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The named cells and ranges of a spreadsheet document (table:named-range), read and changed in
 ''' the document itself.
@@ -14,15 +12,15 @@ Public Class odsNamedCellules
     End Sub
 
     ''' <summary> Every named range of the document, those of the whole document and those of a sheet. </summary>
-    Friend Shared Function Ranges(ByVal Document As odsDocument) As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
-        For Each Node As XmlNode In Document.Content.SelectNodes("//*[local-name()='named-expressions']/*[local-name()='named-range']")
-            Result.Add(CType(Node, XmlElement))
+    Friend Shared Function Ranges(ByVal Document As odsDocument) As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
+        For Each Node As System.Xml.XmlNode In Document.Content.SelectNodes("//*[local-name()='named-expressions']/*[local-name()='named-range']")
+            Result.Add(CType(Node, System.Xml.XmlElement))
         Next
         Return Result
     End Function
 
-    Private Function Find(ByVal Name As String) As XmlElement
+    Private Function Find(ByVal Name As String) As System.Xml.XmlElement
         SyncLock mDocument.Lock
             Return Ranges(mDocument).Find(Function(R) R.GetAttribute("name", NsTable) = Name)
         End SyncLock
@@ -48,14 +46,14 @@ Public Class odsNamedCellules
 
     ''' <summary> The place the name points to, or Nothing when the document has no such name. </summary>
     Public Function NamedCellule(ByVal Name As String) As odsAddress
-        Dim Range As XmlElement = Find(Name)
+        Dim Range As System.Xml.XmlElement = Find(Name)
         If Range Is Nothing Then Return Nothing
         Return New odsAddress(Range)
     End Function
 
     Public Sub Remove(ByVal Name As String)
         SyncLock mDocument.Lock
-            Dim Range As XmlElement = Find(Name)
+            Dim Range As System.Xml.XmlElement = Find(Name)
             If Range IsNot Nothing Then Range.ParentNode.RemoveChild(Range)
         End SyncLock
     End Sub

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' One row (table:table-row) of a sheet.
 ''' </summary>
@@ -7,9 +5,9 @@ Public Class odsRow
     Implements IDisposable
 
     Friend Sheet As odsWorkSheet
-    Friend Element As XmlElement
+    Friend Element As System.Xml.XmlElement
 
-    Friend Sub New(ByVal Sheet As odsWorkSheet, ByVal Element As XmlElement)
+    Friend Sub New(ByVal Sheet As odsWorkSheet, ByVal Element As System.Xml.XmlElement)
         Me.Sheet = Sheet
         Me.Element = Element
     End Sub
@@ -42,12 +40,12 @@ Public Class odsRow
     ''' </summary>
     Public Property PageBreakAfter() As Boolean
         Get
-            Dim Style As XmlElement = FindStyle(AutomaticStyles(Sheet.Document.Content), "table-row", Element.GetAttribute("style-name", NsTable))
+            Dim Style As System.Xml.XmlElement = FindStyle(AutomaticStyles(Sheet.Document.Content), "table-row", Element.GetAttribute("style-name", NsTable))
             Return GetStyleProperty(Style, "table-row-properties", NsFo, "break-after") = "page"
         End Get
         Set(ByVal value As Boolean)
             SyncLock Sheet.Document.Lock
-                Dim Style As XmlElement = NewAutomaticStyle(Sheet.Document.Content, "table-row", "ro", Element.GetAttribute("style-name", NsTable))
+                Dim Style As System.Xml.XmlElement = NewAutomaticStyle(Sheet.Document.Content, "table-row", "ro", Element.GetAttribute("style-name", NsTable))
                 StyleProperties(Style, "table-row-properties").SetAttribute("break-after", NsFo, If(value, "page", "auto"))
                 Element.SetAttribute("style-name", NsTable, Style.GetAttribute("name", NsStyle))
             End SyncLock

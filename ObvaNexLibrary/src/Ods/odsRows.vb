@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The rows of a sheet. Indexes count from 0, positions from 1; a repeated row counts once per
 ''' repeat.
@@ -12,7 +10,7 @@ Public Class odsRows
         mSheet = Sheet
     End Sub
 
-    Private ReadOnly Property Doc() As XmlDocument
+    Private ReadOnly Property Doc() As System.Xml.XmlDocument
         Get
             Return mSheet.Document.Content
         End Get
@@ -33,12 +31,12 @@ Public Class odsRows
     Friend Function RowAt(ByVal Index As Integer, ByVal Create As Boolean) As odsRow
         If Index < 0 Then Return Nothing
         SyncLock mSheet.Document.Lock
-            Dim Elements As List(Of XmlElement) = RowElements(mSheet.Element)
-            Dim Element As XmlElement = ElementAt(Elements, RowsRepeated, Index)
+            Dim Elements As List(Of System.Xml.XmlElement) = RowElements(mSheet.Element)
+            Dim Element As System.Xml.XmlElement = ElementAt(Elements, RowsRepeated, Index)
             If Element Is Nothing AndAlso Create Then
                 Dim Missing As Integer = Index - CountOf(Elements, RowsRepeated)
                 If Missing > 0 Then
-                    Dim Gap As XmlElement = NewRow(Doc)
+                    Dim Gap As System.Xml.XmlElement = NewRow(Doc)
                     SetRepeat(Gap, RowsRepeated, Missing)
                     Append(Gap, Elements)
                     Elements.Add(Gap)
@@ -51,7 +49,7 @@ Public Class odsRows
         End SyncLock
     End Function
 
-    Private Sub Append(ByVal Element As XmlElement, ByVal Elements As List(Of XmlElement))
+    Private Sub Append(ByVal Element As System.Xml.XmlElement, ByVal Elements As List(Of System.Xml.XmlElement))
         If Elements.Count > 0 Then
             Elements(Elements.Count - 1).ParentNode.InsertAfter(Element, Elements(Elements.Count - 1))
         Else
@@ -75,7 +73,7 @@ Public Class odsRows
     ''' </summary>
     Public Function Add(Optional ByVal After As odsRow = Nothing, Optional ByVal Rows As odsRow() = Nothing, Optional ByVal Model As odsRow = Nothing) As odsRow
         SyncLock mSheet.Document.Lock
-            Dim Sources As New List(Of XmlElement)
+            Dim Sources As New List(Of System.Xml.XmlElement)
             If Rows IsNot Nothing Then
                 For Each Source As odsRow In Rows
                     Sources.Add(Source.Element)
@@ -85,17 +83,17 @@ Public Class odsRows
             Else
                 Sources.Add(Nothing)
             End If
-            Dim Previous As XmlElement = Nothing
+            Dim Previous As System.Xml.XmlElement = Nothing
             If After IsNot Nothing Then Previous = After.Element
-            Dim Elements As List(Of XmlElement) = RowElements(mSheet.Element)
-            For Each Source As XmlElement In Sources
-                Dim Element As XmlElement
+            Dim Elements As List(Of System.Xml.XmlElement) = RowElements(mSheet.Element)
+            For Each Source As System.Xml.XmlElement In Sources
+                Dim Element As System.Xml.XmlElement
                 If Source Is Nothing Then
                     Element = NewRow(Doc)
                 ElseIf Source.OwnerDocument Is Doc Then
-                    Element = CType(Source.CloneNode(True), XmlElement)
+                    Element = CType(Source.CloneNode(True), System.Xml.XmlElement)
                 Else
-                    Element = CType(Doc.ImportNode(Source, True), XmlElement)
+                    Element = CType(Doc.ImportNode(Source, True), System.Xml.XmlElement)
                 End If
                 If Previous IsNot Nothing Then
                     Previous.ParentNode.InsertAfter(Element, Previous)
@@ -113,7 +111,7 @@ Public Class odsRows
     Public Sub AddAtEnd(ByVal Count As Integer)
         If Count <= 0 Then Exit Sub
         SyncLock mSheet.Document.Lock
-            Dim Element As XmlElement = NewRow(Doc)
+            Dim Element As System.Xml.XmlElement = NewRow(Doc)
             SetRepeat(Element, RowsRepeated, Count)
             Append(Element, RowElements(mSheet.Element))
         End SyncLock

@@ -1,19 +1,17 @@
-Imports System.Xml
-
 ''' <summary>
 ''' A named cell style of a spreadsheet document.
 ''' </summary>
 Public Class odsStyle
 
     Private mDocument As odsDocument
-    Private mElement As XmlElement
+    Private mElement As System.Xml.XmlElement
 
-    Friend Sub New(ByVal Document As odsDocument, ByVal Element As XmlElement)
+    Friend Sub New(ByVal Document As odsDocument, ByVal Element As System.Xml.XmlElement)
         mDocument = Document
         mElement = Element
     End Sub
 
-    Friend Shared Function ShownName(ByVal Style As XmlElement) As String
+    Friend Shared Function ShownName(ByVal Style As System.Xml.XmlElement) As String
         If Style.HasAttribute("display-name", NsStyle) Then Return Style.GetAttribute("display-name", NsStyle)
         Return Style.GetAttribute("name", NsStyle)
     End Function
@@ -39,9 +37,9 @@ Public Class odsStyle
                 Dim NewName As String = Encode(value)
                 mElement.SetAttribute("name", NsStyle, NewName)
                 If NewName = value Then mElement.RemoveAttribute("display-name", NsStyle) Else mElement.SetAttribute("display-name", NsStyle, value)
-                For Each Doc As XmlDocument In New XmlDocument() {mDocument.Content, mDocument.StylesXml}
-                    For Each Node As XmlNode In Doc.SelectNodes("//@*[local-name()='style-name' or local-name()='parent-style-name' or local-name()='default-cell-style-name']")
-                        Dim Owner As XmlElement = CType(Node, XmlAttribute).OwnerElement
+                For Each Doc As System.Xml.XmlDocument In New System.Xml.XmlDocument() {mDocument.Content, mDocument.StylesXml}
+                    For Each Node As System.Xml.XmlNode In Doc.SelectNodes("//@*[local-name()='style-name' or local-name()='parent-style-name' or local-name()='default-cell-style-name']")
+                        Dim Owner As System.Xml.XmlElement = CType(Node, System.Xml.XmlAttribute).OwnerElement
                         Dim IsCellStyle As Boolean = IsElement(Owner, NsTable, "table-cell", "covered-table-cell") OrElse
                             (IsElement(Owner, NsTable, "table-column") AndAlso Node.LocalName = "default-cell-style-name") OrElse
                             (IsElement(Owner, NsStyle, "style") AndAlso Owner.GetAttribute("family", NsStyle) = "table-cell" AndAlso Node.LocalName = "parent-style-name")

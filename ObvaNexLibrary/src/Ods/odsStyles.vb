@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The named styles of a spreadsheet document (office:styles of styles.xml).
 ''' </summary>
@@ -11,16 +9,16 @@ Public Class odsStyles
         mDocument = Document
     End Sub
 
-    Friend Function CellStyles() As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
-        For Each Node As XmlNode In mDocument.StylesXml.SelectNodes("/*/*[local-name()='styles']/*[local-name()='style']")
-            If CType(Node, XmlElement).GetAttribute("family", NsStyle) = "table-cell" Then Result.Add(CType(Node, XmlElement))
+    Friend Function CellStyles() As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
+        For Each Node As System.Xml.XmlNode In mDocument.StylesXml.SelectNodes("/*/*[local-name()='styles']/*[local-name()='style']")
+            If CType(Node, System.Xml.XmlElement).GetAttribute("family", NsStyle) = "table-cell" Then Result.Add(CType(Node, System.Xml.XmlElement))
         Next
         Return Result
     End Function
 
     ''' <summary> The named cell style whose internal name (style:name) is Name, or Nothing. </summary>
-    Friend Function Find(ByVal Name As String) As XmlElement
+    Friend Function Find(ByVal Name As String) As System.Xml.XmlElement
         Return CellStyles.Find(Function(S) S.GetAttribute("name", NsStyle) = Name)
     End Function
 
@@ -30,7 +28,7 @@ Public Class odsStyles
     Public ReadOnly Property CelluleStyles(ByVal Name As String) As odsStyle
         Get
             SyncLock mDocument.Lock
-                Dim Style As XmlElement = CellStyles.Find(Function(S) odsStyle.ShownName(S) = Name)
+                Dim Style As System.Xml.XmlElement = CellStyles.Find(Function(S) odsStyle.ShownName(S) = Name)
                 If Style Is Nothing Then Return Nothing
                 Return New odsStyle(mDocument, Style)
             End SyncLock

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' One sheet (table:table) of a spreadsheet document.
 ''' </summary>
@@ -7,9 +5,9 @@ Public Class odsWorkSheet
     Implements IDisposable
 
     Friend Document As odsDocument
-    Friend Element As XmlElement
+    Friend Element As System.Xml.XmlElement
 
-    Friend Sub New(ByVal Document As odsDocument, ByVal Element As XmlElement)
+    Friend Sub New(ByVal Document As odsDocument, ByVal Element As System.Xml.XmlElement)
         Me.Document = Document
         Me.Element = Element
     End Sub
@@ -25,7 +23,7 @@ Public Class odsWorkSheet
             SyncLock Document.Lock
                 Dim Previous As String = Name
                 Element.SetAttribute("name", NsTable, value)
-                For Each Range As XmlElement In odsNamedCellules.Ranges(Document)
+                For Each Range As System.Xml.XmlElement In odsNamedCellules.Ranges(Document)
                     For Each Attribute As String In New String() {"cell-range-address", "base-cell-address"}
                         Dim Address As String = Range.GetAttribute(Attribute, NsTable)
                         If Address.Length = 0 Then Continue For
@@ -42,12 +40,12 @@ Public Class odsWorkSheet
     ''' </summary>
     Public Property Visible() As Boolean
         Get
-            Dim Style As XmlElement = FindStyle(AutomaticStyles(Document.Content), "table", Element.GetAttribute("style-name", NsTable))
+            Dim Style As System.Xml.XmlElement = FindStyle(AutomaticStyles(Document.Content), "table", Element.GetAttribute("style-name", NsTable))
             Return GetStyleProperty(Style, "table-properties", NsTable, "display") <> "false"
         End Get
         Set(ByVal value As Boolean)
             SyncLock Document.Lock
-                Dim Style As XmlElement = NewAutomaticStyle(Document.Content, "table", "ta", Element.GetAttribute("style-name", NsTable))
+                Dim Style As System.Xml.XmlElement = NewAutomaticStyle(Document.Content, "table", "ta", Element.GetAttribute("style-name", NsTable))
                 If Not Style.HasAttribute("master-page-name", NsStyle) Then Style.SetAttribute("master-page-name", NsStyle, "Default")
                 StyleProperties(Style, "table-properties").SetAttribute("display", NsTable, If(value, "true", "false"))
                 Element.SetAttribute("style-name", NsTable, Style.GetAttribute("name", NsStyle))

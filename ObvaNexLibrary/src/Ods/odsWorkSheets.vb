@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The sheets of a spreadsheet document, in their order, and the document's named cells.
 ''' </summary>
@@ -11,16 +9,16 @@ Public Class odsWorkSheets
         mDocument = Document
     End Sub
 
-    Friend ReadOnly Property Spreadsheet() As XmlElement
+    Friend ReadOnly Property Spreadsheet() As System.Xml.XmlElement
         Get
-            Return CType(mDocument.Content.SelectSingleNode("/*[local-name()='document-content']/*[local-name()='body']/*[local-name()='spreadsheet']"), XmlElement)
+            Return CType(mDocument.Content.SelectSingleNode("/*[local-name()='document-content']/*[local-name()='body']/*[local-name()='spreadsheet']"), System.Xml.XmlElement)
         End Get
     End Property
 
-    Friend Function Tables() As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
-        For Each Node As XmlNode In Spreadsheet.ChildNodes
-            If IsElement(Node, NsTable, "table") Then Result.Add(CType(Node, XmlElement))
+    Friend Function Tables() As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
+        For Each Node As System.Xml.XmlNode In Spreadsheet.ChildNodes
+            If IsElement(Node, NsTable, "table") Then Result.Add(CType(Node, System.Xml.XmlElement))
         Next
         Return Result
     End Function
@@ -33,14 +31,14 @@ Public Class odsWorkSheets
 
     ''' <summary> The sheet at Index (from 0), or Nothing. </summary>
     Public Function WorkSheet(ByVal Index As Integer) As odsWorkSheet
-        Dim List As List(Of XmlElement) = Tables()
+        Dim List As List(Of System.Xml.XmlElement) = Tables()
         If Index < 0 OrElse Index >= List.Count Then Return Nothing
         Return New odsWorkSheet(mDocument, List(Index))
     End Function
 
     ''' <summary> The sheet named Name, or Nothing. </summary>
     Public Function WorkSheet(ByVal Name As String) As odsWorkSheet
-        For Each Table As XmlElement In Tables()
+        For Each Table As System.Xml.XmlElement In Tables()
             If Table.GetAttribute("name", NsTable) = Name Then Return New odsWorkSheet(mDocument, Table)
         Next
         Return Nothing
@@ -56,11 +54,11 @@ Public Class odsWorkSheets
     ''' </summary>
     Public Function Add(ByVal Name As String, Optional ByVal After As odsWorkSheet = Nothing, Optional ByVal Before As odsWorkSheet = Nothing, Optional ByVal Model As odsWorkSheet = Nothing) As odsWorkSheet
         SyncLock mDocument.Lock
-            Dim Table As XmlElement
+            Dim Table As System.Xml.XmlElement
             If Model IsNot Nothing Then
-                Table = CType(Model.Element.CloneNode(True), XmlElement)
+                Table = CType(Model.Element.CloneNode(True), System.Xml.XmlElement)
                 ' Names local to the model sheet stay with the model.
-                For Each Node As XmlNode In New ArrayList(Table.ChildNodes)
+                For Each Node As System.Xml.XmlNode In New ArrayList(Table.ChildNodes)
                     If IsElement(Node, NsTable, "named-expressions") Then Table.RemoveChild(Node)
                 Next
             Else
@@ -69,7 +67,7 @@ Public Class odsWorkSheets
                 Table.AppendChild(NewRow(mDocument.Content))
             End If
             Table.SetAttribute("name", NsTable, Name)
-            Dim List As List(Of XmlElement) = Tables()
+            Dim List As List(Of System.Xml.XmlElement) = Tables()
             If After IsNot Nothing Then
                 Spreadsheet.InsertAfter(Table, After.Element)
             ElseIf Before IsNot Nothing Then

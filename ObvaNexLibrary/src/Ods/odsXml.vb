@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' Names and helpers shared by the OpenDocument spreadsheet classes: namespaces, repeated rows and
 ''' cells, paragraph text and automatic styles.
@@ -16,15 +14,15 @@ Friend Module odsXml
     Friend Const RowsRepeated As String = "number-rows-repeated"
     Friend Const ColumnsRepeated As String = "number-columns-repeated"
 
-    Friend Function IsElement(ByVal Node As XmlNode, ByVal Ns As String, ByVal ParamArray Names As String()) As Boolean
-        Return Node.NodeType = XmlNodeType.Element AndAlso Node.NamespaceURI = Ns AndAlso Array.IndexOf(Names, Node.LocalName) >= 0
+    Friend Function IsElement(ByVal Node As System.Xml.XmlNode, ByVal Ns As String, ByVal ParamArray Names As String()) As Boolean
+        Return Node.NodeType = System.Xml.XmlNodeType.Element AndAlso Node.NamespaceURI = Ns AndAlso Array.IndexOf(Names, Node.LocalName) >= 0
     End Function
 
     ''' <summary>
     ''' Rows of a sheet in order, also those inside header rows and row groups.
     ''' </summary>
-    Friend Function RowElements(ByVal Table As XmlElement) As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
+    Friend Function RowElements(ByVal Table As System.Xml.XmlElement) As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
         AddChildren(Table, Result, "table-row", "table-header-rows", "table-rows", "table-row-group")
         Return Result
     End Function
@@ -32,18 +30,18 @@ Friend Module odsXml
     ''' <summary>
     ''' Column declarations of a sheet in order, also those inside header columns and column groups.
     ''' </summary>
-    Friend Function ColumnElements(ByVal Table As XmlElement) As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
+    Friend Function ColumnElements(ByVal Table As System.Xml.XmlElement) As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
         AddChildren(Table, Result, "table-column", "table-header-columns", "table-columns", "table-column-group")
         Return Result
     End Function
 
-    Private Sub AddChildren(ByVal Parent As XmlElement, ByVal Into As List(Of XmlElement), ByVal Item As String, ByVal ParamArray Groups As String())
-        For Each Node As XmlNode In Parent.ChildNodes
+    Private Sub AddChildren(ByVal Parent As System.Xml.XmlElement, ByVal Into As List(Of System.Xml.XmlElement), ByVal Item As String, ByVal ParamArray Groups As String())
+        For Each Node As System.Xml.XmlNode In Parent.ChildNodes
             If IsElement(Node, NsTable, Item) Then
-                Into.Add(CType(Node, XmlElement))
+                Into.Add(CType(Node, System.Xml.XmlElement))
             ElseIf IsElement(Node, NsTable, Groups) Then
-                AddChildren(CType(Node, XmlElement), Into, Item, Groups)
+                AddChildren(CType(Node, System.Xml.XmlElement), Into, Item, Groups)
             End If
         Next
     End Sub
@@ -51,21 +49,21 @@ Friend Module odsXml
     ''' <summary>
     ''' Cells of a row in order; a covered cell takes its column like any other.
     ''' </summary>
-    Friend Function CellElements(ByVal Row As XmlElement) As List(Of XmlElement)
-        Dim Result As New List(Of XmlElement)
-        For Each Node As XmlNode In Row.ChildNodes
-            If IsElement(Node, NsTable, "table-cell", "covered-table-cell") Then Result.Add(CType(Node, XmlElement))
+    Friend Function CellElements(ByVal Row As System.Xml.XmlElement) As List(Of System.Xml.XmlElement)
+        Dim Result As New List(Of System.Xml.XmlElement)
+        For Each Node As System.Xml.XmlNode In Row.ChildNodes
+            If IsElement(Node, NsTable, "table-cell", "covered-table-cell") Then Result.Add(CType(Node, System.Xml.XmlElement))
         Next
         Return Result
     End Function
 
-    Friend Function GetRepeat(ByVal Element As XmlElement, ByVal Attribute As String) As Integer
+    Friend Function GetRepeat(ByVal Element As System.Xml.XmlElement, ByVal Attribute As String) As Integer
         Dim Value As String = Element.GetAttribute(Attribute, NsTable)
         If Value.Length = 0 Then Return 1
         Return Math.Max(1, CInt(Value))
     End Function
 
-    Friend Sub SetRepeat(ByVal Element As XmlElement, ByVal Attribute As String, ByVal Count As Integer)
+    Friend Sub SetRepeat(ByVal Element As System.Xml.XmlElement, ByVal Attribute As String, ByVal Count As Integer)
         If Count <= 1 Then
             Element.RemoveAttribute(Attribute, NsTable)
         Else
@@ -77,19 +75,19 @@ Friend Module odsXml
     ''' Returns the element standing at Index in the list, counting repeats. An element repeated
     ''' several times is split so that the returned one stands alone. Nothing past the end.
     ''' </summary>
-    Friend Function ElementAt(ByVal Elements As List(Of XmlElement), ByVal Attribute As String, ByVal Index As Integer) As XmlElement
+    Friend Function ElementAt(ByVal Elements As List(Of System.Xml.XmlElement), ByVal Attribute As String, ByVal Index As Integer) As System.Xml.XmlElement
         Dim Position As Integer = 0
-        For Each Element As XmlElement In Elements
+        For Each Element As System.Xml.XmlElement In Elements
             Dim Count As Integer = GetRepeat(Element, Attribute)
             If Index < Position + Count Then
                 Dim Offset As Integer = Index - Position
                 If Offset > 0 Then
-                    Dim Before As XmlElement = CType(Element.CloneNode(True), XmlElement)
+                    Dim Before As System.Xml.XmlElement = CType(Element.CloneNode(True), System.Xml.XmlElement)
                     SetRepeat(Before, Attribute, Offset)
                     Element.ParentNode.InsertBefore(Before, Element)
                 End If
                 If Count - Offset - 1 > 0 Then
-                    Dim After As XmlElement = CType(Element.CloneNode(True), XmlElement)
+                    Dim After As System.Xml.XmlElement = CType(Element.CloneNode(True), System.Xml.XmlElement)
                     SetRepeat(After, Attribute, Count - Offset - 1)
                     Element.ParentNode.InsertAfter(After, Element)
                 End If
@@ -101,9 +99,9 @@ Friend Module odsXml
         Return Nothing
     End Function
 
-    Friend Function CountOf(ByVal Elements As List(Of XmlElement), ByVal Attribute As String) As Integer
+    Friend Function CountOf(ByVal Elements As List(Of System.Xml.XmlElement), ByVal Attribute As String) As Integer
         Dim Count As Integer = 0
-        For Each Element As XmlElement In Elements
+        For Each Element As System.Xml.XmlElement In Elements
             Count += GetRepeat(Element, Attribute)
         Next
         Return Count
@@ -112,17 +110,17 @@ Friend Module odsXml
     ''' <summary>
     ''' Index of the first column or row the element stands for, counting repeats; -1 if absent.
     ''' </summary>
-    Friend Function IndexOfElement(ByVal Elements As List(Of XmlElement), ByVal Attribute As String, ByVal Element As XmlElement) As Integer
+    Friend Function IndexOfElement(ByVal Elements As List(Of System.Xml.XmlElement), ByVal Attribute As String, ByVal Element As System.Xml.XmlElement) As Integer
         Dim Position As Integer = 0
-        For Each Item As XmlElement In Elements
+        For Each Item As System.Xml.XmlElement In Elements
             If Item Is Element Then Return Position
             Position += GetRepeat(Item, Attribute)
         Next
         Return -1
     End Function
 
-    Friend Function NewRow(ByVal Doc As XmlDocument) As XmlElement
-        Dim Row As XmlElement = Doc.CreateElement("table", "table-row", NsTable)
+    Friend Function NewRow(ByVal Doc As System.Xml.XmlDocument) As System.Xml.XmlElement
+        Dim Row As System.Xml.XmlElement = Doc.CreateElement("table", "table-row", NsTable)
         Row.AppendChild(Doc.CreateElement("table", "table-cell", NsTable))
         Return Row
     End Function
@@ -130,9 +128,9 @@ Friend Module odsXml
     ''' <summary>
     ''' Text of a cell: its paragraphs joined by line breaks, spaces, tabs and spans expanded.
     ''' </summary>
-    Friend Function GetText(ByVal Cell As XmlElement) As String
+    Friend Function GetText(ByVal Cell As System.Xml.XmlElement) As String
         Dim Text As New System.Text.StringBuilder
-        For Each Node As XmlNode In Cell.ChildNodes
+        For Each Node As System.Xml.XmlNode In Cell.ChildNodes
             If IsElement(Node, NsText, "p", "h") Then
                 If Text.Length > 0 Then Text.Append(vbCrLf)
                 AppendText(Node, Text)
@@ -141,14 +139,14 @@ Friend Module odsXml
         Return Text.ToString
     End Function
 
-    Private Sub AppendText(ByVal Parent As XmlNode, ByVal Text As System.Text.StringBuilder)
-        For Each Node As XmlNode In Parent.ChildNodes
+    Private Sub AppendText(ByVal Parent As System.Xml.XmlNode, ByVal Text As System.Text.StringBuilder)
+        For Each Node As System.Xml.XmlNode In Parent.ChildNodes
             Select Case Node.NodeType
-                Case XmlNodeType.Text, XmlNodeType.Whitespace, XmlNodeType.SignificantWhitespace
+                Case System.Xml.XmlNodeType.Text, System.Xml.XmlNodeType.Whitespace, System.Xml.XmlNodeType.SignificantWhitespace
                     Text.Append(Node.Value)
-                Case XmlNodeType.Element
+                Case System.Xml.XmlNodeType.Element
                     If IsElement(Node, NsText, "s") Then
-                        Dim Count As String = CType(Node, XmlElement).GetAttribute("c", NsText)
+                        Dim Count As String = CType(Node, System.Xml.XmlElement).GetAttribute("c", NsText)
                         Text.Append(" "c, If(Count.Length = 0, 1, CInt(Count)))
                     ElseIf IsElement(Node, NsText, "tab") Then
                         Text.Append(vbTab)
@@ -164,14 +162,14 @@ Friend Module odsXml
     ''' <summary>
     ''' Replaces the paragraphs of a cell by one paragraph per line of Value.
     ''' </summary>
-    Friend Sub SetText(ByVal Cell As XmlElement, ByVal Value As String)
-        For Each Node As XmlNode In New ArrayList(Cell.ChildNodes)
+    Friend Sub SetText(ByVal Cell As System.Xml.XmlElement, ByVal Value As String)
+        For Each Node As System.Xml.XmlNode In New ArrayList(Cell.ChildNodes)
             If IsElement(Node, NsText, "p", "h") Then Cell.RemoveChild(Node)
         Next
         If String.IsNullOrEmpty(Value) Then Exit Sub
-        Dim First As XmlNode = Cell.FirstChild
+        Dim First As System.Xml.XmlNode = Cell.FirstChild
         For Each Line As String In Value.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(CChar(vbLf))
-            Dim P As XmlElement = Cell.OwnerDocument.CreateElement("text", "p", NsText)
+            Dim P As System.Xml.XmlElement = Cell.OwnerDocument.CreateElement("text", "p", NsText)
             P.InnerText = Line
             Cell.InsertBefore(P, First)
         Next
@@ -180,25 +178,25 @@ Friend Module odsXml
     ''' <summary>
     ''' Automatic styles of content.xml (office:automatic-styles), made if missing.
     ''' </summary>
-    Friend Function AutomaticStyles(ByVal Doc As XmlDocument) As XmlElement
-        Dim Root As XmlElement = Doc.DocumentElement
-        For Each Node As XmlNode In Root.ChildNodes
-            If IsElement(Node, NsOffice, "automatic-styles") Then Return CType(Node, XmlElement)
+    Friend Function AutomaticStyles(ByVal Doc As System.Xml.XmlDocument) As System.Xml.XmlElement
+        Dim Root As System.Xml.XmlElement = Doc.DocumentElement
+        For Each Node As System.Xml.XmlNode In Root.ChildNodes
+            If IsElement(Node, NsOffice, "automatic-styles") Then Return CType(Node, System.Xml.XmlElement)
         Next
-        Dim Styles As XmlElement = Doc.CreateElement("office", "automatic-styles", NsOffice)
-        Dim Body As XmlNode = Nothing
-        For Each Node As XmlNode In Root.ChildNodes
+        Dim Styles As System.Xml.XmlElement = Doc.CreateElement("office", "automatic-styles", NsOffice)
+        Dim Body As System.Xml.XmlNode = Nothing
+        For Each Node As System.Xml.XmlNode In Root.ChildNodes
             If IsElement(Node, NsOffice, "body") Then Body = Node
         Next
         Root.InsertBefore(Styles, Body)
         Return Styles
     End Function
 
-    Friend Function FindStyle(ByVal Styles As XmlElement, ByVal Family As String, ByVal Name As String) As XmlElement
+    Friend Function FindStyle(ByVal Styles As System.Xml.XmlElement, ByVal Family As String, ByVal Name As String) As System.Xml.XmlElement
         If Styles Is Nothing OrElse String.IsNullOrEmpty(Name) Then Return Nothing
-        For Each Node As XmlNode In Styles.ChildNodes
+        For Each Node As System.Xml.XmlNode In Styles.ChildNodes
             If IsElement(Node, NsStyle, "style") Then
-                Dim Style As XmlElement = CType(Node, XmlElement)
+                Dim Style As System.Xml.XmlElement = CType(Node, System.Xml.XmlElement)
                 If Style.GetAttribute("family", NsStyle) = Family AndAlso Style.GetAttribute("name", NsStyle) = Name Then Return Style
             End If
         Next
@@ -209,15 +207,15 @@ Friend Module odsXml
     ''' Makes a new automatic style of the family: a copy of the automatic style Source when there is
     ''' one, else an empty style. Its name is Prefix followed by the first free number.
     ''' </summary>
-    Friend Function NewAutomaticStyle(ByVal Doc As XmlDocument, ByVal Family As String, ByVal Prefix As String, ByVal Source As String) As XmlElement
-        Dim Styles As XmlElement = AutomaticStyles(Doc)
-        Dim Copy As XmlElement = FindStyle(Styles, Family, Source)
-        Dim Style As XmlElement
+    Friend Function NewAutomaticStyle(ByVal Doc As System.Xml.XmlDocument, ByVal Family As String, ByVal Prefix As String, ByVal Source As String) As System.Xml.XmlElement
+        Dim Styles As System.Xml.XmlElement = AutomaticStyles(Doc)
+        Dim Copy As System.Xml.XmlElement = FindStyle(Styles, Family, Source)
+        Dim Style As System.Xml.XmlElement
         If Copy Is Nothing Then
             Style = Doc.CreateElement("style", "style", NsStyle)
             Style.SetAttribute("family", NsStyle, Family)
         Else
-            Style = CType(Copy.CloneNode(True), XmlElement)
+            Style = CType(Copy.CloneNode(True), System.Xml.XmlElement)
         End If
         Dim Number As Integer = Styles.ChildNodes.Count + 1
         Do While FindStyle(Styles, Family, Prefix & Number) IsNot Nothing
@@ -231,17 +229,17 @@ Friend Module odsXml
     ''' <summary>
     ''' Child element of properties (e.g. style:text-properties) of a style, made if missing.
     ''' </summary>
-    Friend Function StyleProperties(ByVal Style As XmlElement, ByVal Kind As String) As XmlElement
-        For Each Node As XmlNode In Style.ChildNodes
-            If IsElement(Node, NsStyle, Kind) Then Return CType(Node, XmlElement)
+    Friend Function StyleProperties(ByVal Style As System.Xml.XmlElement, ByVal Kind As String) As System.Xml.XmlElement
+        For Each Node As System.Xml.XmlNode In Style.ChildNodes
+            If IsElement(Node, NsStyle, Kind) Then Return CType(Node, System.Xml.XmlElement)
         Next
-        Return CType(Style.AppendChild(Style.OwnerDocument.CreateElement("style", Kind, NsStyle)), XmlElement)
+        Return CType(Style.AppendChild(Style.OwnerDocument.CreateElement("style", Kind, NsStyle)), System.Xml.XmlElement)
     End Function
 
-    Friend Function GetStyleProperty(ByVal Style As XmlElement, ByVal Kind As String, ByVal Ns As String, ByVal Name As String) As String
+    Friend Function GetStyleProperty(ByVal Style As System.Xml.XmlElement, ByVal Kind As String, ByVal Ns As String, ByVal Name As String) As String
         If Style Is Nothing Then Return ""
-        For Each Node As XmlNode In Style.ChildNodes
-            If IsElement(Node, NsStyle, Kind) Then Return CType(Node, XmlElement).GetAttribute(Name, Ns)
+        For Each Node As System.Xml.XmlNode In Style.ChildNodes
+            If IsElement(Node, NsStyle, Kind) Then Return CType(Node, System.Xml.XmlElement).GetAttribute(Name, Ns)
         Next
         Return ""
     End Function

@@ -1,7 +1,3 @@
-Imports System.Globalization
-Imports PdfSharp.Pdf
-Imports PdfSharp.Pdf.IO
-
 ''' <summary>
 ''' The form (AcroForm) of a PDF file, read and filled through PDFsharp. Fields are numbered from 1
 ''' in document order, and so are the sub-items of a field (the states of a check box or radio
@@ -11,8 +7,8 @@ Imports PdfSharp.Pdf.IO
 Public Class PDFLibrary
     Implements IDisposable
 
-    Private mDocument As PdfDocument
-    Private mFields As New List(Of PdfDictionary)
+    Private mDocument As PdfSharp.Pdf.PdfDocument
+    Private mFields As New List(Of PdfSharp.Pdf.PdfDictionary)
     Private mTitles As New List(Of String)
     Private mLastErrorMessage As String = ""
 
@@ -22,11 +18,11 @@ Public Class PDFLibrary
     Private Const FlagMultiline As Integer = 1 << 12
     Private Const AnnotationHidden As Integer = 2
 
-    Private Sub New(ByVal Document As PdfDocument)
+    Private Sub New(ByVal Document As PdfSharp.Pdf.PdfDocument)
         mDocument = Document
-        Dim Form As PdfDictionary = mDocument.AcroForm
+        Dim Form As PdfSharp.Pdf.PdfDictionary = mDocument.AcroForm
         If Form Is Nothing Then Exit Sub
-        Dim Fields As PdfArray = Form.Elements.GetArray("/Fields")
+        Dim Fields As PdfSharp.Pdf.PdfArray = Form.Elements.GetArray("/Fields")
         If Fields Is Nothing Then Exit Sub
         For i As Integer = 0 To Fields.Elements.Count - 1
             AddField(Fields.Elements.GetDictionary(i), "")
@@ -37,19 +33,19 @@ Public Class PDFLibrary
     ''' Opens the PDF FileName to read and fill its form; the file itself is read once and left free.
     ''' </summary>
     Public Shared Function GetPDFLibrary(ByVal FileName As String) As PDFLibrary
-        Return New PDFLibrary(PdfReader.Open(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(FileName)), PdfDocumentOpenMode.Modify))
+        Return New PDFLibrary(PdfSharp.Pdf.IO.PdfReader.Open(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(FileName)), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify))
     End Function
 
     ''' <summary> Keeps the terminal fields (those whose kids, if any, are only widgets). </summary>
-    Private Sub AddField(ByVal Field As PdfDictionary, ByVal Prefix As String)
+    Private Sub AddField(ByVal Field As PdfSharp.Pdf.PdfDictionary, ByVal Prefix As String)
         If Field Is Nothing Then Exit Sub
         Dim Title As String = Field.Elements.GetString("/T")
         If Prefix.Length > 0 Then Title = Prefix & "." & Title
-        Dim Kids As PdfArray = Field.Elements.GetArray("/Kids")
+        Dim Kids As PdfSharp.Pdf.PdfArray = Field.Elements.GetArray("/Kids")
         Dim HasChildFields As Boolean = False
         If Kids IsNot Nothing Then
             For i As Integer = 0 To Kids.Elements.Count - 1
-                Dim Kid As PdfDictionary = Kids.Elements.GetDictionary(i)
+                Dim Kid As PdfSharp.Pdf.PdfDictionary = Kids.Elements.GetDictionary(i)
                 If Kid IsNot Nothing AndAlso Kid.Elements.ContainsKey("/T") Then
                     HasChildFields = True
                     AddField(Kid, Title)
@@ -75,16 +71,16 @@ Public Class PDFLibrary
         End Get
     End Property
 
-    Private Function Field(ByVal Index As Integer) As PdfDictionary
+    Private Function Field(ByVal Index As Integer) As PdfSharp.Pdf.PdfDictionary
         If Index < 1 OrElse Index > mFields.Count Then Return Nothing
         Return mFields(Index - 1)
     End Function
 
     ''' <summary> An entry of the field or, when absent, of its nearest parent that has it. </summary>
-    Private Shared Function Inherited(ByVal Dictionary As PdfDictionary, ByVal Key As String) As PdfItem
+    Private Shared Function Inherited(ByVal Dictionary As PdfSharp.Pdf.PdfDictionary, ByVal Key As String) As PdfSharp.Pdf.PdfItem
         Do While Dictionary IsNot Nothing
             If Dictionary.Elements.ContainsKey(Key) Then
-                Dim Item As PdfItem = Dictionary.Elements(Key)
+                Dim Item As PdfSharp.Pdf.PdfItem = Dictionary.Elements(Key)
                 If TypeOf Item Is PdfSharp.Pdf.Advanced.PdfReference Then Item = CType(Item, PdfSharp.Pdf.Advanced.PdfReference).Value
                 Return Item
             End If
@@ -93,22 +89,22 @@ Public Class PDFLibrary
         Return Nothing
     End Function
 
-    Private Shared Function InheritedInteger(ByVal Dictionary As PdfDictionary, ByVal Key As String) As Integer
-        Dim Item As PdfItem = Inherited(Dictionary, Key)
-        If TypeOf Item Is PdfInteger Then Return CType(Item, PdfInteger).Value
+    Private Shared Function InheritedInteger(ByVal Dictionary As PdfSharp.Pdf.PdfDictionary, ByVal Key As String) As Integer
+        Dim Item As PdfSharp.Pdf.PdfItem = Inherited(Dictionary, Key)
+        If TypeOf Item Is PdfSharp.Pdf.PdfInteger Then Return CType(Item, PdfSharp.Pdf.PdfInteger).Value
         Return 0
     End Function
 
     ''' <summary> The widgets (annotations) showing the field: its kids, or the field itself. </summary>
-    Private Function Widgets(ByVal Field As PdfDictionary) As List(Of PdfDictionary)
-        Dim Result As New List(Of PdfDictionary)
+    Private Function Widgets(ByVal Field As PdfSharp.Pdf.PdfDictionary) As List(Of PdfSharp.Pdf.PdfDictionary)
+        Dim Result As New List(Of PdfSharp.Pdf.PdfDictionary)
         If Field Is Nothing Then Return Result
-        Dim Kids As PdfArray = Field.Elements.GetArray("/Kids")
+        Dim Kids As PdfSharp.Pdf.PdfArray = Field.Elements.GetArray("/Kids")
         If Kids Is Nothing Then
             Result.Add(Field)
         Else
             For i As Integer = 0 To Kids.Elements.Count - 1
-                Dim Kid As PdfDictionary = Kids.Elements.GetDictionary(i)
+                Dim Kid As PdfSharp.Pdf.PdfDictionary = Kids.Elements.GetDictionary(i)
                 If Kid IsNot Nothing Then Result.Add(Kid)
             Next
         End If
@@ -120,9 +116,9 @@ Public Class PDFLibrary
     ''' 6 signature, 0 unknown (or no such field).
     ''' </summary>
     Public Function GetFormFieldType(ByVal Index As Integer) As Integer
-        Dim Item As PdfItem = Inherited(Field(Index), "/FT")
-        If Not TypeOf Item Is PdfName Then Return 0
-        Select Case CType(Item, PdfName).Value
+        Dim Item As PdfSharp.Pdf.PdfItem = Inherited(Field(Index), "/FT")
+        If Not TypeOf Item Is PdfSharp.Pdf.PdfName Then Return 0
+        Select Case CType(Item, PdfSharp.Pdf.PdfName).Value
             Case "/Tx" : Return 1
             Case "/Btn"
                 Dim Flags As Integer = InheritedInteger(Field(Index), "/Ff")
@@ -153,23 +149,23 @@ Public Class PDFLibrary
         Dim Result As New List(Of String)
         Select Case GetFormFieldType(Index)
             Case 3, 4
-                For Each Widget As PdfDictionary In Widgets(Field(Index))
-                    Dim Appearance As PdfDictionary = Widget.Elements.GetDictionary("/AP")
+                For Each Widget As PdfSharp.Pdf.PdfDictionary In Widgets(Field(Index))
+                    Dim Appearance As PdfSharp.Pdf.PdfDictionary = Widget.Elements.GetDictionary("/AP")
                     If Appearance Is Nothing OrElse Appearance.Elements.GetDictionary("/N") Is Nothing Then Continue For
                     For Each State As String In Appearance.Elements.GetDictionary("/N").Elements.Keys
                         If State <> "/Off" AndAlso Not Result.Contains(State.Substring(1)) Then Result.Add(State.Substring(1))
                     Next
                 Next
             Case 5
-                Dim Options As PdfArray = TryCast(Inherited(Field(Index), "/Opt"), PdfArray)
+                Dim Options As PdfSharp.Pdf.PdfArray = TryCast(Inherited(Field(Index), "/Opt"), PdfSharp.Pdf.PdfArray)
                 If Options IsNot Nothing Then
                     For i As Integer = 0 To Options.Elements.Count - 1
-                        Dim Item As PdfItem = Options.Elements(i)
+                        Dim Item As PdfSharp.Pdf.PdfItem = Options.Elements(i)
                         If TypeOf Item Is PdfSharp.Pdf.Advanced.PdfReference Then Item = CType(Item, PdfSharp.Pdf.Advanced.PdfReference).Value
-                        If TypeOf Item Is PdfArray Then
-                            Result.Add(CType(Item, PdfArray).Elements.GetString(0))
-                        ElseIf TypeOf Item Is PdfString Then
-                            Result.Add(CType(Item, PdfString).Value)
+                        If TypeOf Item Is PdfSharp.Pdf.PdfArray Then
+                            Result.Add(CType(Item, PdfSharp.Pdf.PdfArray).Elements.GetString(0))
+                        ElseIf TypeOf Item Is PdfSharp.Pdf.PdfString Then
+                            Result.Add(CType(Item, PdfSharp.Pdf.PdfString).Value)
                         End If
                     Next
                 End If
@@ -197,16 +193,16 @@ Public Class PDFLibrary
     ''' </summary>
     Public Function GetXFAFormFieldNameIndexOf(ByVal Name As String) As Integer
         If mDocument.AcroForm Is Nothing Then Return 0
-        Dim Xfa As PdfItem = Inherited(mDocument.AcroForm, "/XFA")
-        Dim Template As PdfDictionary = Nothing
-        If TypeOf Xfa Is PdfArray Then
+        Dim Xfa As PdfSharp.Pdf.PdfItem = Inherited(mDocument.AcroForm, "/XFA")
+        Dim Template As PdfSharp.Pdf.PdfDictionary = Nothing
+        If TypeOf Xfa Is PdfSharp.Pdf.PdfArray Then
             ' Pairs of a packet name and its stream.
-            Dim Packets As PdfArray = CType(Xfa, PdfArray)
+            Dim Packets As PdfSharp.Pdf.PdfArray = CType(Xfa, PdfSharp.Pdf.PdfArray)
             For i As Integer = 0 To Packets.Elements.Count - 2 Step 2
                 If Packets.Elements.GetString(i) = "template" Then Template = Packets.Elements.GetDictionary(i + 1)
             Next
-        ElseIf TypeOf Xfa Is PdfDictionary Then
-            Template = CType(Xfa, PdfDictionary)
+        ElseIf TypeOf Xfa Is PdfSharp.Pdf.PdfDictionary Then
+            Template = CType(Xfa, PdfSharp.Pdf.PdfDictionary)
         End If
         If Template Is Nothing OrElse Template.Stream Is Nothing Then Return 0
         Dim Xml As New System.Xml.XmlDocument
@@ -224,7 +220,7 @@ Public Class PDFLibrary
     ''' </summary>
     Public Function SetFormFieldValue(ByVal Index As Integer, ByVal Value As String) As Boolean
         Try
-            Dim Target As PdfDictionary = Field(Index)
+            Dim Target As PdfSharp.Pdf.PdfDictionary = Field(Index)
             Select Case GetFormFieldType(Index)
                 Case 1, 5
                     Target.Elements.SetString("/V", Value)
@@ -235,8 +231,8 @@ Public Class PDFLibrary
                         Return False
                     End If
                     Target.Elements.SetName("/V", "/" & Value)
-                    For Each Widget As PdfDictionary In Widgets(Target)
-                        Dim Appearance As PdfDictionary = Widget.Elements.GetDictionary("/AP")
+                    For Each Widget As PdfSharp.Pdf.PdfDictionary In Widgets(Target)
+                        Dim Appearance As PdfSharp.Pdf.PdfDictionary = Widget.Elements.GetDictionary("/AP")
                         Dim IsOn As Boolean = Appearance IsNot Nothing AndAlso Appearance.Elements.GetDictionary("/N") IsNot Nothing AndAlso Appearance.Elements.GetDictionary("/N").Elements.ContainsKey("/" & Value)
                         Widget.Elements.SetName("/AS", If(IsOn, "/" & Value, "/Off"))
                     Next
@@ -252,21 +248,21 @@ Public Class PDFLibrary
     End Function
 
     Public Function GetFormFieldValue(ByVal Index As Integer) As String
-        Dim Item As PdfItem = Inherited(Field(Index), "/V")
-        If TypeOf Item Is PdfName Then Return CType(Item, PdfName).Value.Substring(1)
-        If TypeOf Item Is PdfString Then Return CType(Item, PdfString).Value
+        Dim Item As PdfSharp.Pdf.PdfItem = Inherited(Field(Index), "/V")
+        If TypeOf Item Is PdfSharp.Pdf.PdfName Then Return CType(Item, PdfSharp.Pdf.PdfName).Value.Substring(1)
+        If TypeOf Item Is PdfSharp.Pdf.PdfString Then Return CType(Item, PdfSharp.Pdf.PdfString).Value
         Return ""
     End Function
 
     ''' <summary> Whether the field is shown (its first widget is not hidden). </summary>
     Public Function GetFormFieldVisible(ByVal Index As Integer) As Boolean
-        Dim List As List(Of PdfDictionary) = Widgets(Field(Index))
+        Dim List As List(Of PdfSharp.Pdf.PdfDictionary) = Widgets(Field(Index))
         Return List.Count > 0 AndAlso (List(0).Elements.GetInteger("/F") And AnnotationHidden) = 0
     End Function
 
     ''' <summary> Shows (Visible 1) or hides (Visible 0) every widget of the field. </summary>
     Public Sub SetFormFieldVisible(ByVal Index As Integer, ByVal Visible As Integer)
-        For Each Widget As PdfDictionary In Widgets(Field(Index))
+        For Each Widget As PdfSharp.Pdf.PdfDictionary In Widgets(Field(Index))
             Dim Flags As Integer = Widget.Elements.GetInteger("/F")
             Widget.Elements.SetInteger("/F", If(Visible <> 0, Flags And Not AnnotationHidden, Flags Or AnnotationHidden))
         Next
@@ -283,22 +279,22 @@ Public Class PDFLibrary
     End Sub
 
     Private Sub SetCharacteristic(ByVal Index As Integer, ByVal Key As String, ByVal Red As Double, ByVal Green As Double, ByVal Blue As Double)
-        For Each Widget As PdfDictionary In Widgets(Field(Index))
-            Dim Characteristics As PdfDictionary = Widget.Elements.GetDictionary("/MK")
+        For Each Widget As PdfSharp.Pdf.PdfDictionary In Widgets(Field(Index))
+            Dim Characteristics As PdfSharp.Pdf.PdfDictionary = Widget.Elements.GetDictionary("/MK")
             If Characteristics Is Nothing Then
-                Characteristics = New PdfDictionary(mDocument)
+                Characteristics = New PdfSharp.Pdf.PdfDictionary(mDocument)
                 Widget.Elements("/MK") = Characteristics
             End If
-            Characteristics.Elements(Key) = New PdfArray(mDocument, New PdfReal(Red), New PdfReal(Green), New PdfReal(Blue))
+            Characteristics.Elements(Key) = New PdfSharp.Pdf.PdfArray(mDocument, New PdfSharp.Pdf.PdfReal(Red), New PdfSharp.Pdf.PdfReal(Green), New PdfSharp.Pdf.PdfReal(Blue))
         Next
     End Sub
 
     ''' <summary> Page (from 1) showing the field's first widget, or 0. </summary>
     Public Function GetFormFieldPage(ByVal Index As Integer) As Integer
-        Dim List As List(Of PdfDictionary) = Widgets(Field(Index))
+        Dim List As List(Of PdfSharp.Pdf.PdfDictionary) = Widgets(Field(Index))
         If List.Count = 0 Then Return 0
         For Page As Integer = 0 To mDocument.Pages.Count - 1
-            Dim Annotations As PdfArray = mDocument.Pages(Page).Elements.GetArray("/Annots")
+            Dim Annotations As PdfSharp.Pdf.PdfArray = mDocument.Pages(Page).Elements.GetArray("/Annots")
             If Annotations Is Nothing Then Continue For
             For i As Integer = 0 To Annotations.Elements.Count - 1
                 If Annotations.Elements.GetDictionary(i) Is List(0) Then Return Page + 1
@@ -314,26 +310,26 @@ Public Class PDFLibrary
     ''' </summary>
     Public Function UpdateAppearanceStream(ByVal Index As Integer) As Boolean
         Try
-            Dim Target As PdfDictionary = Field(Index)
+            Dim Target As PdfSharp.Pdf.PdfDictionary = Field(Index)
             Dim Type As Integer = GetFormFieldType(Index)
             If Type = 2 OrElse Type = 3 OrElse Type = 4 Then Return True
             If Type <> 1 AndAlso Type <> 5 Then Return False
-            Dim Appearance As String = TryCast(Inherited(Target, "/DA"), PdfString)?.Value
-            If String.IsNullOrEmpty(Appearance) Then Appearance = TryCast(Inherited(mDocument.AcroForm, "/DA"), PdfString)?.Value
+            Dim Appearance As String = TryCast(Inherited(Target, "/DA"), PdfSharp.Pdf.PdfString)?.Value
+            If String.IsNullOrEmpty(Appearance) Then Appearance = TryCast(Inherited(mDocument.AcroForm, "/DA"), PdfSharp.Pdf.PdfString)?.Value
             If String.IsNullOrEmpty(Appearance) Then Appearance = "/Helv 0 Tf 0 g"
             Dim Font As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Appearance, "/([^\s/]+)\s+([0-9.]+)\s+Tf")
             Dim FontName As String = If(Font.Success, Font.Groups(1).Value, "Helv")
-            Dim Resources As PdfDictionary = FontResources(FontName)
+            Dim Resources As PdfSharp.Pdf.PdfDictionary = FontResources(FontName)
             Dim Multiline As Boolean = (InheritedInteger(Target, "/Ff") And FlagMultiline) <> 0
             Dim Lines As String() = GetFormFieldValue(Index).Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(CChar(vbLf))
             If Not Multiline Then ReDim Preserve Lines(0)
 
-            For Each Widget As PdfDictionary In Widgets(Target)
-                Dim Rectangle As PdfRectangle = Widget.Elements.GetRectangle("/Rect")
+            For Each Widget As PdfSharp.Pdf.PdfDictionary In Widgets(Target)
+                Dim Rectangle As PdfSharp.Pdf.PdfRectangle = Widget.Elements.GetRectangle("/Rect")
                 Dim Width As Double = Math.Abs(Rectangle.Width), Height As Double = Math.Abs(Rectangle.Height)
-                Dim Size As Double = If(Font.Success, Double.Parse(Font.Groups(2).Value, CultureInfo.InvariantCulture), 0)
+                Dim Size As Double = If(Font.Success, Double.Parse(Font.Groups(2).Value, System.Globalization.CultureInfo.InvariantCulture), 0)
                 If Size <= 0 Then Size = If(Multiline, 10, Math.Max(4, Math.Min(12, (Height - 4) * 0.75)))
-                Dim Characteristics As PdfDictionary = Widget.Elements.GetDictionary("/MK")
+                Dim Characteristics As PdfSharp.Pdf.PdfDictionary = Widget.Elements.GetDictionary("/MK")
                 Dim Content As New System.Text.StringBuilder("/Tx BMC q ")
                 If Characteristics IsNot Nothing AndAlso Characteristics.Elements.GetArray("/BG") IsNot Nothing Then
                     Content.Append(ColorOperator(Characteristics.Elements.GetArray("/BG"), False) & " 0 0 " & Number(Width) & " " & Number(Height) & " re f ")
@@ -350,16 +346,16 @@ Public Class PDFLibrary
                 Next
                 Content.Append(" ET Q EMC")
 
-                Dim Form As New PdfDictionary(mDocument)
+                Dim Form As New PdfSharp.Pdf.PdfDictionary(mDocument)
                 Form.Elements.SetName("/Type", "/XObject")
                 Form.Elements.SetName("/Subtype", "/Form")
-                Form.Elements("/BBox") = New PdfArray(mDocument, New PdfReal(0), New PdfReal(0), New PdfReal(Width), New PdfReal(Height))
+                Form.Elements("/BBox") = New PdfSharp.Pdf.PdfArray(mDocument, New PdfSharp.Pdf.PdfReal(0), New PdfSharp.Pdf.PdfReal(0), New PdfSharp.Pdf.PdfReal(Width), New PdfSharp.Pdf.PdfReal(Height))
                 Form.Elements("/Resources") = Resources
                 Form.CreateStream(System.Text.Encoding.ASCII.GetBytes(Content.ToString))
                 mDocument.Internals.AddObject(Form)
-                Dim Appearances As PdfDictionary = Widget.Elements.GetDictionary("/AP")
+                Dim Appearances As PdfSharp.Pdf.PdfDictionary = Widget.Elements.GetDictionary("/AP")
                 If Appearances Is Nothing Then
-                    Appearances = New PdfDictionary(mDocument)
+                    Appearances = New PdfSharp.Pdf.PdfDictionary(mDocument)
                     Widget.Elements("/AP") = Appearances
                 End If
                 Appearances.Elements("/N") = Form.Reference
@@ -375,21 +371,21 @@ Public Class PDFLibrary
     ''' Resources naming the font FontName as the form's default resources (DR) do; a font they
     ''' lack is added to them as Helvetica.
     ''' </summary>
-    Private Function FontResources(ByVal FontName As String) As PdfDictionary
-        Dim Form As PdfDictionary = mDocument.AcroForm
-        Dim Defaults As PdfDictionary = Form.Elements.GetDictionary("/DR")
+    Private Function FontResources(ByVal FontName As String) As PdfSharp.Pdf.PdfDictionary
+        Dim Form As PdfSharp.Pdf.PdfDictionary = mDocument.AcroForm
+        Dim Defaults As PdfSharp.Pdf.PdfDictionary = Form.Elements.GetDictionary("/DR")
         If Defaults Is Nothing Then
-            Defaults = New PdfDictionary(mDocument)
+            Defaults = New PdfSharp.Pdf.PdfDictionary(mDocument)
             Form.Elements("/DR") = Defaults
         End If
-        Dim Fonts As PdfDictionary = Defaults.Elements.GetDictionary("/Font")
+        Dim Fonts As PdfSharp.Pdf.PdfDictionary = Defaults.Elements.GetDictionary("/Font")
         If Fonts Is Nothing Then
-            Fonts = New PdfDictionary(mDocument)
+            Fonts = New PdfSharp.Pdf.PdfDictionary(mDocument)
             Defaults.Elements("/Font") = Fonts
         End If
-        Dim Font As PdfDictionary = Fonts.Elements.GetDictionary("/" & FontName)
+        Dim Font As PdfSharp.Pdf.PdfDictionary = Fonts.Elements.GetDictionary("/" & FontName)
         If Font Is Nothing Then
-            Font = New PdfDictionary(mDocument)
+            Font = New PdfSharp.Pdf.PdfDictionary(mDocument)
             Font.Elements.SetName("/Type", "/Font")
             Font.Elements.SetName("/Subtype", "/Type1")
             Font.Elements.SetName("/BaseFont", "/Helvetica")
@@ -397,18 +393,18 @@ Public Class PDFLibrary
         End If
         If Font.Reference Is Nothing Then mDocument.Internals.AddObject(Font)
         Fonts.Elements("/" & FontName) = Font.Reference
-        Dim Resources As New PdfDictionary(mDocument)
-        Dim Used As New PdfDictionary(mDocument)
+        Dim Resources As New PdfSharp.Pdf.PdfDictionary(mDocument)
+        Dim Used As New PdfSharp.Pdf.PdfDictionary(mDocument)
         Used.Elements("/" & FontName) = Font.Reference
         Resources.Elements("/Font") = Used
         Return Resources
     End Function
 
     Private Shared Function Number(ByVal Value As Double) As String
-        Return Value.ToString("0.###", CultureInfo.InvariantCulture)
+        Return Value.ToString("0.###", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function ColorOperator(ByVal Color As PdfArray, ByVal Stroke As Boolean) As String
+    Private Shared Function ColorOperator(ByVal Color As PdfSharp.Pdf.PdfArray, ByVal Stroke As Boolean) As String
         Dim Parts As New List(Of String)
         For i As Integer = 0 To Color.Elements.Count - 1
             Parts.Add(Number(Color.Elements.GetReal(i)))
