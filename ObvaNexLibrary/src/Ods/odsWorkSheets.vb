@@ -58,7 +58,7 @@ Public Class odsWorkSheets
             If Model IsNot Nothing Then
                 Table = CType(Model.Element.CloneNode(True), System.Xml.XmlElement)
                 ' Names local to the model sheet stay with the model.
-                For Each Node As System.Xml.XmlNode In New ArrayList(Table.ChildNodes)
+                For Each Node As System.Xml.XmlNode In Children(Table)
                     If IsElement(Node, NsTable, "named-expressions") Then Table.RemoveChild(Node)
                 Next
             Else

@@ -14,6 +14,15 @@ Friend Module odsXml
     Friend Const RowsRepeated As String = "number-rows-repeated"
     Friend Const ColumnsRepeated As String = "number-columns-repeated"
 
+    ''' <summary> The child nodes of Parent, as a list that stays whole while they are removed. </summary>
+    Friend Function Children(ByVal Parent As System.Xml.XmlNode) As List(Of System.Xml.XmlNode)
+        Dim Result As New List(Of System.Xml.XmlNode)
+        For Each Node As System.Xml.XmlNode In Parent.ChildNodes
+            Result.Add(Node)
+        Next
+        Return Result
+    End Function
+
     Friend Function IsElement(ByVal Node As System.Xml.XmlNode, ByVal Ns As String, ByVal ParamArray Names As String()) As Boolean
         Return Node.NodeType = System.Xml.XmlNodeType.Element AndAlso Node.NamespaceURI = Ns AndAlso Array.IndexOf(Names, Node.LocalName) >= 0
     End Function
@@ -163,7 +172,7 @@ Friend Module odsXml
     ''' Replaces the paragraphs of a cell by one paragraph per line of Value.
     ''' </summary>
     Friend Sub SetText(ByVal Cell As System.Xml.XmlElement, ByVal Value As String)
-        For Each Node As System.Xml.XmlNode In New ArrayList(Cell.ChildNodes)
+        For Each Node As System.Xml.XmlNode In Children(Cell)
             If IsElement(Node, NsText, "p", "h") Then Cell.RemoveChild(Node)
         Next
         If String.IsNullOrEmpty(Value) Then Exit Sub
