@@ -251,6 +251,9 @@ Public Class OdsPdfTests
             Xunit.Assert.Equal(0, Pdf.FindFormFieldByTitle("Choice"))
             Xunit.Assert.Equal(0, Pdf.GetXFAFormFieldNameIndexOf("Name"))
             Xunit.Assert.Equal(1, Pdf.GetFormFieldPage(3))
+            ' A widget at y 700 to 720 on a page 842 points high stands 122 points from its top.
+            Xunit.Assert.Equal(122, Pdf.GetFormFieldBound(1, 1), 3)
+            Xunit.Assert.Equal(200, Pdf.GetFormFieldBound(1, 2), 3)
 
             Xunit.Assert.True(Pdf.SetFormFieldValue(Pdf.FindFormFieldByTitle("Name"), "Dupont (été)"))
             Xunit.Assert.True(Pdf.SetFormFieldValue(2, Pdf.GetFormFieldSubName(2, 1)))

@@ -11,6 +11,7 @@ Public Class PDFLibrary
     Private mFields As New List(Of PdfSharp.Pdf.PdfDictionary)
     Private mTitles As New List(Of String)
     Private mLastErrorMessage As String = ""
+    Private mPage As Integer = 1
 
     ' Field flags (Ff) of button fields and annotation flag (F) of a hidden widget.
     Private Const FlagRadio As Integer = 1 << 15
@@ -302,6 +303,50 @@ Public Class PDFLibrary
         Next
         Return 0
     End Function
+
+    ''' <summary>
+    ''' Edge of the field's first widget on its page, in points from the top left corner of the
+    ''' page: 0 left, 1 top, 2 width, 3 height.
+    ''' </summary>
+    Public Function GetFormFieldBound(ByVal Index As Integer, ByVal Edge As Integer) As Double
+        Dim List As List(Of PdfSharp.Pdf.PdfDictionary) = Widgets(Field(Index))
+        If List.Count = 0 Then Return 0
+        Dim Rectangle As PdfSharp.Pdf.PdfRectangle = List(0).Elements.GetRectangle("/Rect")
+        Dim Page As Integer = GetFormFieldPage(Index)
+        Dim Box As PdfSharp.Pdf.PdfRectangle = mDocument.Pages(If(Page > 0, Page, mPage) - 1).MediaBox
+        Select Case Edge
+            Case 0 : Return Math.Min(Rectangle.X1, Rectangle.X2) - Box.X1
+            Case 1 : Return Box.Y2 - Math.Max(Rectangle.Y1, Rectangle.Y2)
+            Case 2 : Return Math.Abs(Rectangle.Width)
+            Case 3 : Return Math.Abs(Rectangle.Height)
+            Case Else : Return 0
+        End Select
+    End Function
+
+    Public ReadOnly Property PageCount() As Integer
+        Get
+            Return mDocument.Pages.Count
+        End Get
+    End Property
+
+    ''' <summary> Makes Page (from 1) the page that PageWidth and PageHeight measure. </summary>
+    Public Sub SelectPage(ByVal Page As Integer)
+        If Page >= 1 AndAlso Page <= PageCount Then mPage = Page
+    End Sub
+
+    ''' <summary> Width of the selected page, in points. </summary>
+    Public ReadOnly Property PageWidth() As Double
+        Get
+            Return Math.Abs(mDocument.Pages(mPage - 1).MediaBox.Width)
+        End Get
+    End Property
+
+    ''' <summary> Height of the selected page, in points. </summary>
+    Public ReadOnly Property PageHeight() As Double
+        Get
+            Return Math.Abs(mDocument.Pages(mPage - 1).MediaBox.Height)
+        End Get
+    End Property
 
     ''' <summary>
     ''' Redraws the normal appearance of a text or list field's widgets from its value, its default
