@@ -123,6 +123,7 @@ Public Class odsDocument
         SyncLock Lock
             For Each Table As System.Xml.XmlElement In mWorkSheets.Tables
                 DeclareColumns(Table)
+                BreakBeforeNextRows(Table)
             Next
             Using Zip As New Ionic.Zip.ZipFile
                 Zip.EmitTimesInWindowsFormatWhenSaving = False
@@ -160,6 +161,28 @@ Public Class odsDocument
             Next
             Table.InsertBefore(Column, First)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' A page break after a row is also written as a break before the next row, the form
+    ''' spreadsheet programs read.
+    ''' </summary>
+    Private Sub BreakBeforeNextRows(ByVal Table As System.Xml.XmlElement)
+        Dim Rows As List(Of System.Xml.XmlElement) = RowElements(Table)
+        For i As Integer = 0 To Rows.Count - 2
+            Dim Style As System.Xml.XmlElement = FindStyle(AutomaticStyles(Content), "table-row", Rows(i).GetAttribute("style-name", NsTable))
+            If GetStyleProperty(Style, "table-row-properties", NsFo, "break-after") <> "page" Then Continue For
+            Dim NextRow As System.Xml.XmlElement = ElementAt(New List(Of System.Xml.XmlElement) From {Rows(i + 1)}, RowsRepeated, 0)
+            Dim Made As String = Nothing
+            Dim Key As String = NextRow.GetAttribute("style-name", NsTable) & vbTab & "break-before"
+            If Not StyleCache.TryGetValue(Key, Made) Then
+                Dim Before As System.Xml.XmlElement = NewAutomaticStyle(Content, "table-row", "ro", NextRow.GetAttribute("style-name", NsTable))
+                StyleProperties(Before, "table-row-properties").SetAttribute("break-before", NsFo, "page")
+                Made = Before.GetAttribute("name", NsStyle)
+                StyleCache(Key) = Made
+            End If
+            NextRow.SetAttribute("style-name", NsTable, Made)
+        Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
