@@ -85,7 +85,7 @@ Public Class odsRows
             End If
             Dim Previous As System.Xml.XmlElement = Nothing
             If After IsNot Nothing Then Previous = After.Element
-            Dim Elements As List(Of System.Xml.XmlElement) = RowElements(mSheet.Element)
+            Dim Elements As List(Of System.Xml.XmlElement) = If(Previous Is Nothing, RowElements(mSheet.Element), Nothing)
             For Each Source As System.Xml.XmlElement In Sources
                 Dim Element As System.Xml.XmlElement
                 If Source Is Nothing Then
@@ -100,8 +100,8 @@ Public Class odsRows
                 Else
                     Append(Element, Elements)
                 End If
+                If Previous Is Nothing Then Elements.Add(Element)
                 Previous = Element
-                Elements.Add(Element)
             Next
             Return New odsRow(mSheet, Previous)
         End SyncLock
