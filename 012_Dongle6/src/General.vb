@@ -8,6 +8,19 @@ Module General
     Public mSentinelServer As String = "RNBO_SPN_SERVER_MODES"
 
     ''' <summary>
+    ''' The start: the messages, the list of the keys attached and the main window, which runs until
+    ''' it is closed. The licences a read took are then given back.
+    ''' </summary>
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        cMess = New clMessage
+        Dongles = New HardDongle
+        fDongle = New DongleDefinition
+        Application.Run(fDongle)
+        Dongles.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' The result always ends with a backslash, so callers can append a file name directly.
     ''' </summary>
     Public Function Path() As String

@@ -1,7 +1,6 @@
 Partial Friend Class HardDongle
     Implements IDisposable
 
-    Private Declare Function cnrm Lib "CNRMC078.DLL" Alias "cnrm" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
 
 #Region "Modules"
 

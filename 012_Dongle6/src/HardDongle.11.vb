@@ -3,17 +3,6 @@ Imports System.Runtime.InteropServices
 Partial Friend Class HardDongle
     Implements System.IDisposable
 
-#Disable Warning BC42105 ' Function ne renvoie pas une valeur sur tous les chemins d'accès du code
-    <DllImport("CNRMC078.DLL", EntryPoint:="cnrm", SetLastError:=True,
-           CharSet:=CharSet.Ansi, ExactSpelling:=True)>
-    Private Shared Function cnrm(ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-    End Function
-
-    <DllImport("CNRMC330.DLL", EntryPoint:="cnrm", SetLastError:=True,
-           CharSet:=CharSet.Ansi, ExactSpelling:=True)>
-    Private Shared Function cnrm_sft(ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-    End Function
-#Enable Warning BC42105 ' Function ne renvoie pas une valeur sur tous les chemins d'accès du code
 
     Private Sub SetCodeModuleAPC(ByRef Dng As HardDongle.DongleDef, ByVal CodeValue As String)
         Dim slot As Integer = 0

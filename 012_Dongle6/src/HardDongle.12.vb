@@ -9,14 +9,6 @@ Imports System
 Partial Friend Class HardDongle
 
 
-#Region "Dll cryptage"
-    'Cryptage et décryptage
-    Private Declare Function cnrm Lib "CNRMC078.DLL" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, _
-ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-
-    Private Declare Function cnrm_sft Lib "CNRMC330.DLL" Alias "cnrm" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, _
-ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-#End Region
 
     Private Function SetCodeDateDe(ByRef oSuperPro As Superpro, CodeValue As String) As Boolean
         Dim A As Integer = 0

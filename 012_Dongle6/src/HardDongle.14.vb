@@ -5,7 +5,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class HardDongle
 	Implements IDisposable
 
-    Private Declare Function cnrm_sft Lib "CNRMC330.DLL" Alias "cnrm" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
 
 ''' <summary>
 ''' Allows users to update the value of the location life timer

@@ -1,30 +1,6 @@
 Partial Friend Class HardDongle
     Implements IDisposable
 
-#Region "Hard Key functions"
-    Private Declare Function cnrm Lib "CNRMC078.DLL" (ByRef V1 As Integer,
-                                                      ByRef v2 As Integer,
-                                                      ByRef v3 As Integer,
-                                                      ByRef v4 As Integer,
-                                                      ByRef v5 As Integer,
-                                                      ByRef v6 As Integer,
-                                                      ByRef v7 As Integer,
-                                                      ByRef v8 As Integer) As Integer
-
-    ''' <summary>
-    ''' Both declarations bind an entry point named cnrm from different DLLs. Alias lets them
-    ''' coexist under two names.
-    ''' </summary>
-    Private Declare Function cnrm_sft Lib "CNRMC330.DLL" Alias "cnrm" (ByRef V1 As Integer,
-                                                                       ByRef v2 As Integer,
-                                                                       ByRef v3 As Integer,
-                                                                       ByRef v4 As Integer,
-                                                                       ByRef v5 As Integer,
-                                                                       ByRef v6 As Integer,
-                                                                       ByRef v7 As Integer,
-                                                                       ByRef v8 As Integer) As Integer
-
-#End Region
 
 
     Public Function GetChecksum(ByVal IndexDng As Integer, ByVal Index As String) As Integer

@@ -5,17 +5,6 @@ Partial Friend Class HardDongle
     Implements IDisposable
 
 
-#Region "Pour razaction... antinoob"
-    ''' <summary>
-    ''' Native entry point "cnrm". All eight arguments are by reference; var1 and var7 are read back
-    ''' as the status and the value.
-    ''' </summary>
-    <DllImport("CNRMC330.DLL", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True, EntryPoint:="cnrm")> _
-    Private Shared Function cnrm_sft(ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-    End Function
-
-#End Region
-
 
 
 

@@ -837,7 +837,19 @@ Partial Friend Class HardDongle
 #End Region
 
 #Region "Méthodes partagées de la classe HardDongle"
+    ''' <summary>
+    ''' The binary digits of Value, e.g. 5 gives "101" and -1 thirty-two "1".
+    ''' </summary>
+    Private Shared Function ToBinary(ByVal Value As Integer) As String
+        Return Convert.ToString(Value, 2)
+    End Function
 
+    ''' <summary>
+    ''' The value of a string of binary digits, e.g. "0000000000000101" gives 5.
+    ''' </summary>
+    Private Shared Function ToInteger(ByVal Binary As String) As Integer
+        Return Convert.ToInt32(Binary, 2)
+    End Function
 #End Region
 
 End Class

@@ -5,8 +5,6 @@ Partial Friend Class HardDongle
 
     Public ReadOnly Dongles() As DongleDef
 
-    Private Declare Ansi Function cnrm Lib "CNRMC078.DLL" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-    Private Declare Ansi Function cnrmoff Lib "CNRMC078.DLL" (<MarshalAs(UnmanagedType.VBByRefStr)> ByRef s As String) As Integer
 
     Private Sub UnCryptFunc(ByRef CodeFunc As String, ByVal Serial As String)
 

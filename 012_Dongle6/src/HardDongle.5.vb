@@ -7,14 +7,6 @@ Partial Friend Class HardDongle
     Implements IDisposable
 
 
-#Region "Interface SafeNet"
-    ''' <summary>
-    ''' All eight arguments are ByRef, and the call overwrites them with its results. That is why
-    ''' every call below sets var1 to var8 again first.
-    ''' </summary>
-    Private Declare Function cnrm_sft Lib "CNRMC330.DLL" Alias "cnrm" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-#End Region
-
 
     ''' <summary>
     ''' Finds the plugged key whose serial equals Dng.Serial, wipes it and writes every licence cell

@@ -7,7 +7,7 @@ Partial Friend Class HardDongle
 
     Implements IDisposable
 
-    Private Sub SetCodeVersionBraviroCAD(ByRef Dng As DongleDef, ByVal CodeValue As String)
+    Private Sub SetCodeVersionKutchCAD(ByRef Dng As DongleDef, ByVal CodeValue As String)
         Const Multi As Integer = 65536
         Dim lpSerial As Long
         Dim ConstString As Integer
@@ -191,7 +191,7 @@ Err:
 
     End Sub
 
-    Private Function SetCodeVersionBraviroCAD(ByRef oSuperPro As Superpro, ByVal CodeValue As String) As Boolean
+    Private Function SetCodeVersionKutchCAD(ByRef oSuperPro As Superpro, ByVal CodeValue As String) As Boolean
         Const Multi As Integer = 65536
         Dim ConstString As Integer
 

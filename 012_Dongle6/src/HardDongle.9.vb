@@ -4,8 +4,6 @@ Option Explicit On
 Partial Friend Class HardDongle
     Implements IDisposable
 
-    Private Declare Function cnrm Lib "CNRMC078.DLL" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
-    Private Declare Function cnrm_sft Lib "CNRMC330.DLL" Alias "cnrm" (ByRef V1 As Integer, ByRef v2 As Integer, ByRef v3 As Integer, ByRef v4 As Integer, ByRef v5 As Integer, ByRef v6 As Integer, ByRef v7 As Integer, ByRef v8 As Integer) As Integer
 
     Private Sub SetCodeVersionAPC(ByRef Dng As DongleDef, ByVal CodeValue As String)
         Dim Query As Integer

@@ -2,7 +2,6 @@ Imports System.Security.Principal
 
 Partial Class HardDongle
 
-    Private Declare Function cnrm Lib "CNRMC078.DLL" (ByRef V1 As Int32, ByRef v2 As Int32, ByRef v3 As Int32, ByRef v4 As Int32, ByRef v5 As Int32, ByRef v6 As Int32, ByRef v7 As Int32, ByRef v8 As Int32) As Int32
     Dim cfgLog As Int32
     Dim var1 As Int32
     Dim var2 As Int32
