@@ -581,9 +581,9 @@ Partial Friend Class HardDongle
             ' Only the right-most 16 characters are kept, parsed as a number and formatted back to
             ' 16 digits to restore leading zeros, so the string is always exactly 16 characters
             ' long. For example "101" becomes "0000000000000101".
-            TempStr = Format(CType(Right(ToBinary(var7), 16), Integer), "0000000000000000")
+            TempStr = Format(CLng(Right(ToBinary(var7), 16)), "0000000000000000")
         Else
-            TempStr = Format(CType(Right(ToBinary(DongleReg(24)), 16), Integer), "0000000000000000")
+            TempStr = Format(CLng(Right(ToBinary(DongleReg(24)), 16)), "0000000000000000")
         End If
 
         'AJV => 2
@@ -634,9 +634,9 @@ Partial Friend Class HardDongle
             cfgLog = cnrm_sft(var1, var2, var3, var4, var5, var6, var7, var8)
             If cfgLog = 0 OrElse var1 <> 2583 Then Throw New Exception(cMess.Lang("ClefAbsente", "", "Hardware lock not found!"))
             ' Same 16-character form as variable 24. Only its lowest two-character field is used.
-            TempStr = Format(CType(Right(ToBinary(var7), 16), Integer), "0000000000000000")
+            TempStr = Format(CLng(Right(ToBinary(var7), 16)), "0000000000000000")
         Else
-            TempStr = Format(CType(Right(ToBinary(DongleReg(5)), 16), Integer), "0000000000000000")
+            TempStr = Format(CLng(Right(ToBinary(DongleReg(5)), 16)), "0000000000000000")
         End If
 
         'ArchiWIZARD
