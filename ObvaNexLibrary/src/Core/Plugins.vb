@@ -107,22 +107,23 @@ Public Interface IConversionLibrary
     Sub Start(ByRef Plugin As IDefinePlugin, ByRef Connexion As System.Data.Common.DbConnection, ByRef FileName As String)
 End Interface
 
+Namespace Global.ObvaNex
 ''' <summary>
 ''' Lets a table report through its plug-in: the plug-in's own SendErr (Friend in the plug-in)
-''' raises its SendError or SendErrorEx.
+''' raises its SendError or SendErrorEx. In the namespace ObvaNex, so that every part finds it.
 ''' </summary>
 Public Module PluginErrors
 
     <Extension()>
-    Public Sub SendErr(ByVal Plugin As IDefinePlugin, ByVal Message As String)
+    Public Sub SendErr(ByVal Plugin As Library.IDefinePlugin, ByVal Message As String)
         CallSendErr(Plugin, GetType(String), Message)
     End Sub
     <Extension()>
-    Public Sub SendErr(ByVal Plugin As IDefinePlugin, ByVal Ex As Exception)
+    Public Sub SendErr(ByVal Plugin As Library.IDefinePlugin, ByVal Ex As Exception)
         CallSendErr(Plugin, GetType(Exception), Ex)
     End Sub
 
-    Private Sub CallSendErr(ByVal Plugin As IDefinePlugin, ByVal Type As Type, ByVal Value As Object)
+    Private Sub CallSendErr(ByVal Plugin As Library.IDefinePlugin, ByVal Type As Type, ByVal Value As Object)
         If Plugin Is Nothing Then Return
         For Each Method As MethodInfo In Plugin.GetType.GetMethods(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
             If Method.Name <> "SendErr" Then Continue For
@@ -138,6 +139,7 @@ Public Module PluginErrors
     End Sub
 
 End Module
+End Namespace
 
 ''' <summary>
 ''' A plug-in assembly found in the plug-in folder, with an instance of its definition.
