@@ -90,46 +90,4 @@ Public NotInheritable Class SQL
         End Select
     End Function
 
-#Region "Commands"
-    ''' <summary>
-    ''' A command of the connection's own provider (OleDb, Odbc, SqlClient, …); the caller disposes it.
-    ''' </summary>
-    Public Shared Function GetCommand(ByVal Requete As String, ByVal Connexion As Common.DbConnection) As Common.DbCommand
-        Dim Command As Common.DbCommand = Connexion.CreateCommand
-        Command.CommandText = Requete
-        Return Command
-    End Function
-
-    ''' <summary>
-    ''' A data adapter of the connection's provider, selecting with the query.
-    ''' </summary>
-    Public Shared Function GetAdapter(ByVal Requete As String, ByVal Connexion As Common.DbConnection) As Common.DbDataAdapter
-        Dim Adapter As Common.DbDataAdapter
-        If TypeOf Connexion Is OleDb.OleDbConnection Then
-            Adapter = New OleDb.OleDbDataAdapter
-        ElseIf TypeOf Connexion Is Odbc.OdbcConnection Then
-            Adapter = New Odbc.OdbcDataAdapter
-        ElseIf TypeOf Connexion Is SqlClient.SqlConnection Then
-            Adapter = New SqlClient.SqlDataAdapter
-        Else
-            Adapter = Common.DbProviderFactories.GetFactory(Connexion).CreateDataAdapter
-        End If
-        Adapter.SelectCommand = GetCommand(Requete, Connexion)
-        Return Adapter
-    End Function
-
-    ''' <summary>
-    ''' Adds a parameter (Nothing is NULL) to the command: OleDb and Odbc take the parameters in the
-    ''' order of the ? of the query, SqlClient by their name (@NameColumn).
-    ''' </summary>
-    Public Shared Function AddParameter(ByVal Command As Common.DbCommand, ByVal NameColumn As String, ByVal Value As Object) As Common.DbParameter
-        Dim Parameter As Common.DbParameter = Command.CreateParameter
-        Parameter.ParameterName = If(TypeOf Command Is SqlClient.SqlCommand AndAlso Not NameColumn.StartsWith("@"), "@" & NameColumn, NameColumn)
-        Parameter.Value = If(Value, DBNull.Value)
-        Command.Parameters.Add(Parameter)
-        Return Parameter
-    End Function
-
-#End Region
-
 End Class
