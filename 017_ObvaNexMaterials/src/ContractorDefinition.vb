@@ -8,6 +8,9 @@ Imports ObvaNex.Library.Translation
 Partial Public Class ContractorDefinition
     Implements ObvaNex.Library.IElementCode
 
+    Private mParent As ContractorsDefinition
+    Private Row As ObvaNex.Library.Row
+
     ''' <summary>
     '''  Contractor definiton Ctor with a Row
     ''' </summary>

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation
 Imports ObvaNex.Library.TableViewStyle
@@ -59,7 +58,7 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
 
     Private mParent As Materials_Class = Nothing                        ' Parent object
-    Private sData As ITable1 = Nothing                                      ' Liste des données
+    Friend sData As ITable1 = Nothing                                      ' Liste des données
     Private mSelections As SelectionsDefinition = Nothing                   ' Select data
     Private mIncludeLinkWork As Boolean
     Private mIncludeLinkArticle As Boolean
@@ -508,7 +507,7 @@ Public Class ContractorsDefinition
             ' One filter and one value set are built once and retargeted for each key through
             ' index 0, which is their only entry.
             Using Filtre As New FiltersDefinition(mParent.Works.sDataContractorsLink.Columns)
-                Filtre.Add(FilterCondition.[Optional], "CodeContractor", FilterOperator.Equal, mKeys(0))
+                Filtre.Add(FilterCondition.Facultatif, "CodeContractor", FilterOperator.Equal, mKeys(0))
                 Using Values As New ValuesDefinition(mParent.Works.sDataContractorsLink.Columns)
                     Values.Add("CodeContractor", Result(mKeys(0)))
                     For ikey As Integer = 0 To mKeys.Length - 1
@@ -528,7 +527,7 @@ Public Class ContractorsDefinition
         If mParent.Articles IsNot Nothing AndAlso mParent.Articles.sDataContractorsLink IsNot Nothing Then
             ' Same steps as for works, applied to the article link table.
             Using Filtre As New FiltersDefinition(mParent.Articles.sDataContractorsLink.Columns)
-                Filtre.Add(FilterCondition.[Optional], "CodeContractor", FilterOperator.Equal, mKeys(0))
+                Filtre.Add(FilterCondition.Facultatif, "CodeContractor", FilterOperator.Equal, mKeys(0))
                 Using Values As New ValuesDefinition(mParent.Articles.sDataContractorsLink.Columns)
                     Values.Add("CodeContractor", Result(mKeys(0)))
                     For ikey As Integer = 0 To mKeys.Length - 1

@@ -99,6 +99,14 @@ Public Class DimensionDefinition
             Parent = mParent
         End Get
     End Property
+    ''' <summary>
+    ''' The unit of this dimension under Code (see UnitsDefinition.Units).
+    ''' </summary>
+    Public ReadOnly Property Units(ByVal Code As String) As UnitDefinition
+        Get
+            Return mUnits.Units(Code)
+        End Get
+    End Property
     Public ReadOnly Property Units() As UnitsDefinition
         Get
             Return mUnits

@@ -6,6 +6,7 @@ Partial Public Class TechnicalSpecificationDefinition
     Implements ObvaNex.Library.IElementDescription
     '_______________________________________________ [LOCAL VARIABLES]
     Private mParent As TechnicalSpecificationsDefinition
+    Private Row As Row
 
     '_______________________________________________ [CONSTRUCTOR - DISPOSE]
     Sub New(ByRef Parent As TechnicalSpecificationsDefinition, ByRef Row As Row)

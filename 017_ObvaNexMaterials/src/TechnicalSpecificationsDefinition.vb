@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation
 Imports ObvaNex.Library.TableViewStyle
@@ -15,7 +14,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' Holds the rows keyed by hierarchical code. Every member reads or changes the list
     ''' through it.
     ''' </summary>
-    Private sData As ITable1
+    Friend sData As ITable1
 
     Private mParent As Materials_Class
     Private mSelections As ObvaNex.Library.SelectionsDefinition

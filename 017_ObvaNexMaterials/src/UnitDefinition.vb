@@ -281,7 +281,7 @@ Public Class UnitDefinition
                             Dim keysW() As String = .Works.sData.GetKeys(FltW)
                             If Not keysW Is Nothing AndAlso keysW.Length > 0 Then
                                 For iW As Integer = 0 To keysW.Length - 1
-                                    Using currentWork As WorkDefinition = .Works.Rows(keysW(iW))
+                                    Using currentWork As WorkDefinition = .Works.Item(keysW(iW))
 
                                         ' A work in this unit is recalculated in this loop, so it
                                         ' is taken off the list to avoid recalculating it a second
@@ -307,7 +307,7 @@ Public Class UnitDefinition
                             ' quantities were re-rounded.
                             If WorkCodeAlreadyUpdate.Count > 0 Then
                                 For indexWorks As Integer = 0 To WorkCodeAlreadyUpdate.Count - 1
-                                    Using currentWork As WorkDefinition = .Works.Rows(WorkCodeAlreadyUpdate(indexWorks))
+                                    Using currentWork As WorkDefinition = .Works.Item(WorkCodeAlreadyUpdate(indexWorks))
                                         If currentWork.Formula.Length > 0 Then
                                             currentWork.Formula = currentWork.Formula
                                         End If

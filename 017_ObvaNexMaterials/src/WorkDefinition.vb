@@ -52,7 +52,7 @@ Public Class WorkDefinition
     ''' Builds a detached work with no parent and no links, optionally copying another row's values
     ''' under a new code.
     ''' </summary>
-    Public Sub New(ByRef Materials As Materials_Class, ByVal Code As String, ByRef CopyFromRow As Row)
+    Public Sub New(ByRef Materials As Materials_Class, ByVal Code As String, Optional ByRef CopyFromRow As Row = Nothing)
         If Len(Code) = 0 Then Throw New ExceptionTranslated(Translation.Message.IsNull, "Code")
         If Materials Is Nothing Then Throw New ExceptionTranslated(Translation.Message.IsNull, "Materials")
 
