@@ -54,10 +54,12 @@ Public Class CoreTests
     <Fact>
     Public Sub GetNextValeurCarries()
         Assert.Equal("02", Generals.GetNextValeur("01"))
-        Assert.Equal("100", Generals.GetNextValeur("99"))
-        Assert.Equal("A10", Generals.GetNextValeur("A9", True, False, False))
-        Assert.Equal("001.003", Generals.GetNextValeur("001.002", True, False, False))
-        Assert.Equal("BA", Generals.GetNextValeur("AZ", True, False, True))
+        ' Without Extend a full run keeps its length (the fixed-width suffixes of 009).
+        Assert.Equal("00", Generals.GetNextValeur("99"))
+        Assert.Equal("100", Generals.GetNextValeur("99", True, False, True))
+        Assert.Equal("B0", Generals.GetNextValeur("A9"))
+        Assert.Equal("001.003", Generals.GetNextValeur("001.002"))
+        Assert.Equal("AA", Generals.GetNextValeur("Z", True, False, True))
         Assert.Equal("6", Generals.GetNextValeur("5", True, True, False))
         Assert.Equal("06", Generals.GetNextValeur("05", True, True, False))
     End Sub

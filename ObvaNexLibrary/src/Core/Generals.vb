@@ -138,45 +138,40 @@ Public Module Generals
 
     ''' <summary>
     ''' The code that follows this one at its level, formatted ("01.002" gives "01.003"; the seed
-    ''' "01.0" gives the first child "01.001"). With Numeric, the end code is read as a number.
+    ''' "01.0" gives the first child "01.001", "99" gives "100" where the format may grow). With
+    ''' Numeric, the end code is read as a number.
     ''' </summary>
     Public Function GetNextCode(ByVal Code As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean, Optional ByVal Numeric As Boolean = False) As String
         Dim Parent As String = GetParentCode(Code, CodeDelimitation)
-        Dim EndCode As String = GetNextValeur(GetEndCode(Code, CodeDelimitation), True, Numeric, False)
+        Dim EndCode As String = GetNextValeur(GetEndCode(Code, CodeDelimitation), True, Numeric, True)
         If Parent.Length > 0 Then EndCode = Parent & CodeDelimitation & EndCode
         Return MakeFormatCode(EndCode, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
     End Function
 
     ''' <summary>
-    ''' The value one step on (or back): a Numeric value counts as a number ("9" gives "10", "05"
-    ''' keeps its width and gives "06"); otherwise its last digits are stepped with their carry
-    ''' ("01" gives "02", "A09" gives "A10", "99" gives "100"), and with Letters its last letters step
-    ''' too ("A" gives "B", "AZ" gives "BA"). A value without such characters gets a "1" added.
+    ''' The value one step on (or back). A Numeric value counts as a number ("9" gives "10", "05"
+    ''' keeps its width and gives "06"). Otherwise its last run of digits and letters steps like a
+    ''' counter, each character in its own range ("01" gives "02", "A9" gives "B0", "001.002" gives
+    ''' "001.003"); when the whole run is full, Extend adds a character ("99" gives "100", "Z" gives
+    ''' "AA"), else the run starts again at the same length ("99" gives "00"). A value without
+    ''' digits or letters gets a "1" added.
     ''' </summary>
-    Public Function GetNextValeur(ByVal Value As String, Optional ByVal Increase As Boolean = True, Optional ByVal Numeric As Boolean = False, Optional ByVal Letters As Boolean = False) As String
+    Public Function GetNextValeur(ByVal Value As String, Optional ByVal Increase As Boolean = True, Optional ByVal Numeric As Boolean = False, Optional ByVal Extend As Boolean = False) As String
         If Value Is Nothing Then Value = ""
-        Dim StepBy As Integer = If(Increase, 1, -1)
         If Numeric Then
-            Dim Number As Long = CLng(Val(Value)) + StepBy
+            Dim Number As Long = CLng(Val(Value)) + If(Increase, 1, -1)
             Return Number.ToString.PadLeft(Value.Trim.Length, "0"c)
         End If
         Dim Chars() As Char = Value.ToCharArray
         Dim i As Integer = Chars.Length - 1
-        ' The run stepped is the last run of digits (or letters).
-        Do While i >= 0 AndAlso Not (Char.IsDigit(Chars(i)) OrElse (Letters AndAlso IsLetter(Chars(i))))
+        Do While i >= 0 AndAlso Not IsDigitOrLetter(Chars(i))
             i -= 1
         Loop
         If i < 0 Then Return Value & "1"
-        Dim Last As Integer = i
-        Do While i >= 0
-            Dim First As Char, Final As Char
-            If Char.IsDigit(Chars(i)) Then
-                First = "0"c : Final = "9"c
-            ElseIf Letters AndAlso IsLetter(Chars(i)) Then
-                If Char.IsUpper(Chars(i)) Then First = "A"c : Final = "Z"c Else First = "a"c : Final = "z"c
-            Else
-                Exit Do
-            End If
+        Do While i >= 0 AndAlso IsDigitOrLetter(Chars(i))
+            Dim First As Char = "0"c, Final As Char = "9"c
+            If Chars(i) >= "A"c AndAlso Chars(i) <= "Z"c Then First = "A"c : Final = "Z"c
+            If Chars(i) >= "a"c AndAlso Chars(i) <= "z"c Then First = "a"c : Final = "z"c
             If Increase AndAlso Chars(i) <> Final Then
                 Chars(i) = ChrW(AscW(Chars(i)) + 1) : Return New String(Chars)
             ElseIf Not Increase AndAlso Chars(i) <> First Then
@@ -186,9 +181,9 @@ Public Module Generals
             Chars(i) = If(Increase, First, Final)
             i -= 1
         Loop
-        ' The run is full: it grows by one character ("99" gives "100", "Z" gives "AA").
-        Dim Grown As String = If(Char.IsDigit(Chars(i + 1)), "1", CStr(If(Char.IsUpper(Chars(i + 1)), "A"c, "a"c)))
-        If Not Increase Then Return New String(Chars)
+        If Not (Extend AndAlso Increase) Then Return New String(Chars)
+        ' The run is full: it grows by one character of the range of its first one.
+        Dim Grown As String = If(Char.IsDigit(Chars(i + 1)), "1", CStr(Chars(i + 1)))
         Return New String(Chars, 0, i + 1) & Grown & New String(Chars, i + 1, Chars.Length - i - 1)
     End Function
 
@@ -198,8 +193,8 @@ Public Module Generals
         Next
         Return True
     End Function
-    Private Function IsLetter(ByVal c As Char) As Boolean
-        Return (c >= "A"c AndAlso c <= "Z"c) OrElse (c >= "a"c AndAlso c <= "z"c)
+    Private Function IsDigitOrLetter(ByVal c As Char) As Boolean
+        Return (c >= "0"c AndAlso c <= "9"c) OrElse (c >= "A"c AndAlso c <= "Z"c) OrElse (c >= "a"c AndAlso c <= "z"c)
     End Function
 #End Region
 
