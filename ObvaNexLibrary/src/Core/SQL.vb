@@ -1,11 +1,11 @@
 Imports System.Globalization
 
 ''' <summary>
-''' The kind of database a query is written for, or the way a table plug-in reads its table.
-''' Names that say the same thing share one value.
+''' The kind of database a table reads or a query is written for (the tables' plug-ins name it
+''' each in their way; the names of one kind share one value).
 ''' </summary>
 Public Enum TypeQuerySQL As Integer
-    ''' <summary>Access (Jet) through OLE DB: dates as #MM/dd/yyyy HH:mm:ss#.</summary>
+    ''' <summary>Access (Jet) through OLE DB, dBASE files through Jet too: dates as #MM/dd/yyyy HH:mm:ss#.</summary>
     OLEDB = 0
     Access = 0
     AccessOleDb = 0
@@ -15,21 +15,17 @@ Public Enum TypeQuerySQL As Integer
     Generic = 0
     SELECTquery = 0
     Insert = 0
+    Read = 0
+    SimpleTable = 0
+    joinNoSubQuery = 0
     ''' <summary>SQL Server: dates as 'yyyy-MM-ddTHH:mm:ss'.</summary>
     SQL = 1
     SQLServer = 1
     SqlServerOleDb = 1
-    ''' <summary>ODBC: dates in the {ts '…'} escape.</summary>
+    ''' <summary>An ODBC data source: dates in the {ts '…'} escape.</summary>
     ODBC = 2
-    ''' <summary>The table is read row by row through a data reader.</summary>
-    Reader = 3
-    Read = 3
-    ''' <summary>The query limits its rows with TOP.</summary>
-    TOP = 4
-    ''' <summary>The query joins its tables instead of using sub-queries.</summary>
-    joinNoSubQuery = 5
-    ''' <summary>The query reads one table, without joins.</summary>
-    SimpleTable = 6
+    Reader = 2
+    TOP = 2
 End Enum
 
 ''' <summary>
