@@ -120,8 +120,10 @@ Public Class CoreTests
         Assert.Equal(Translator.Translate(Translation.Message.F52337_SureToRemove), Translator.Translate(CType(52337, Translation.Message)))
         ' Values that are messages are translated first.
         Assert.Contains(Translator.Translate(Translation.Message.WorksLink), Translator.Translate(Translation.Message.CanNotClear, Translation.Message.WorksLink))
-        ' A placeholder without its value stays empty.
-        Assert.DoesNotContain("{", Translator.Translate(Translation.Message.MSG_52308))
+        ' A placeholder without its value is left out, with its space.
+        Dim Empty As String = Translator.Translate(Translation.Message.MSG_52308)
+        Assert.DoesNotContain("{", Empty)
+        Assert.DoesNotContain("  ", Empty)
     End Sub
 
     <Fact>

@@ -79,7 +79,11 @@ Partial Public Class Translation
         Dim Filled(System.Math.Max(Values.Length, 10) - 1) As Object
         Values.CopyTo(Filled, 0)
         Try
-            Return String.Format(Text, Filled)
+            Dim OrigText As String = Text
+            Text = String.Format(Text, Filled)
+            ' The space around a placeholder left empty is written once.
+            If OrigText.Contains("{" & Values.Length & "}") Then Text = Text.Replace("  ", " ").Replace(" .", ".")
+            Return Text
         Catch ex As FormatException
             Return Text
         End Try
