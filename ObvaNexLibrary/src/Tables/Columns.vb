@@ -1,0 +1,145 @@
+''' <summary>
+''' One column of a table: its name in the suite (Name), its name in the database (NameInDB) and the
+''' table holding it there (NameOfTable).
+''' </summary>
+Public Class Column
+    Public Property Name As String = ""
+    Public Property NameInDB As String = ""
+    Public Property NameOfTable As String = ""
+    Public Property Caption As String = ""
+    Public Property Type As ColumnTypeDefinition = ColumnTypeDefinition.String
+    ''' <summary>Maximum length of a text; -1 for no limit.</summary>
+    Public Property MaxLength As Integer = -1
+    Public Property IsPrimaryKey As Boolean = False
+    Public Property Unique As Boolean = False
+    Public Property DefaultValue As Object = Nothing
+    ''' <summary>NameInDB is an SQL expression rather than a column name.</summary>
+    Public Property IsFormula As Boolean = False
+
+    Public Sub New()
+    End Sub
+    Public Sub New(ByVal Name As String, ByVal NameInDB As String, ByVal NameOfTable As String)
+        Me.Name = Name
+        Me.NameInDB = NameInDB
+        Me.NameOfTable = NameOfTable
+        Me.Caption = Name
+    End Sub
+
+    ''' <summary>
+    ''' The column as SQL: [Table].[Column], or the expression of a formula column.
+    ''' </summary>
+    Public Function ToSQL(Optional ByVal WithTable As Boolean = True) As String
+        If IsFormula Then Return NameInDB
+        If WithTable AndAlso Len(NameOfTable) > 0 Then Return "[" & NameOfTable & "].[" & NameInDB & "]"
+        Return "[" & NameInDB & "]"
+    End Function
+End Class
+
+''' <summary>
+''' The columns of a table, in order, found by name (ignoring case) or by position.
+''' </summary>
+Public Class Columns
+    Implements IDisposable
+
+    Private mList As New List(Of Column)
+    Private mNameOfTable As String = ""
+
+    Public Sub New()
+    End Sub
+    Public Sub New(ByVal NameOfTable As String)
+        mNameOfTable = NameOfTable
+    End Sub
+
+    Public ReadOnly Property NameOfTable() As String
+        Get
+            Return mNameOfTable
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Adds a column of this table with the same name in the database.
+    ''' </summary>
+    Public Function Add(ByVal Name As String) As Column
+        Return Add(Name, Name, mNameOfTable)
+    End Function
+    Public Function Add(ByVal Name As String, ByVal NameInDB As String, ByVal NameOfTable As String) As Column
+        Return Add(New Column(Name, NameInDB, NameOfTable))
+    End Function
+    ''' <summary>
+    ''' Adds a column; one whose name is already there replaces it.
+    ''' </summary>
+    Public Function Add(ByVal NewColumn As Column) As Column
+        If Len(NewColumn.NameInDB) = 0 Then NewColumn.NameInDB = NewColumn.Name
+        If Len(NewColumn.NameOfTable) = 0 Then NewColumn.NameOfTable = mNameOfTable
+        If Len(NewColumn.Caption) = 0 Then NewColumn.Caption = NewColumn.Name
+        Dim Index As Integer = IndexOf(NewColumn.Name)
+        If Index >= 0 Then mList(Index) = NewColumn Else mList.Add(NewColumn)
+        Return NewColumn
+    End Function
+    Public Sub AddRange(ByVal NewColumns As IEnumerable(Of Column))
+        For Each NewColumn As Column In NewColumns
+            Add(NewColumn)
+        Next
+    End Sub
+
+    Public Function IndexOf(ByVal Name As String) As Integer
+        Return mList.FindIndex(Function(c) String.Compare(c.Name, Name, StringComparison.OrdinalIgnoreCase) = 0)
+    End Function
+    Public Function ContainsKey(ByVal Name As String) As Boolean
+        Return IndexOf(Name) >= 0
+    End Function
+    ''' <summary>
+    ''' The column of that name in the database, or Nothing.
+    ''' </summary>
+    Public Function FindInDB(ByVal NameInDB As String) As Column
+        Return mList.Find(Function(c) String.Compare(c.NameInDB, NameInDB, StringComparison.OrdinalIgnoreCase) = 0)
+    End Function
+
+    Default Public ReadOnly Property Item(ByVal Index As Integer) As Column
+        Get
+            Return mList(Index)
+        End Get
+    End Property
+    Default Public ReadOnly Property Item(ByVal Name As String) As Column
+        Get
+            Dim Index As Integer = IndexOf(Name)
+            If Index < 0 Then Throw New KeyNotFoundException(Name)
+            Return mList(Index)
+        End Get
+    End Property
+
+    Public ReadOnly Property Count() As Integer
+        Get
+            Return mList.Count
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The names of all the columns, in order.
+    ''' </summary>
+    Public ReadOnly Property KeysAll() As String()
+        Get
+            Return mList.ConvertAll(Function(c) c.Name).ToArray
+        End Get
+    End Property
+    Public ReadOnly Property Keys() As String()
+        Get
+            Return KeysAll
+        End Get
+    End Property
+    Public Function ToArray() As Column()
+        Return mList.ToArray
+    End Function
+
+    Public Sub Remove(ByVal Name As String)
+        Dim Index As Integer = IndexOf(Name)
+        If Index >= 0 Then mList.RemoveAt(Index)
+    End Sub
+    Public Sub Clear()
+        mList.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mList.Clear()
+    End Sub
+End Class
