@@ -162,8 +162,8 @@ Public Class FilterDefinition
     ''' <summary>
     ''' The condition as SQL, with the value written by the SQL helpers for its column's type.
     ''' </summary>
-    Public Function ToSQL(ByVal Columns As Columns, ByVal WithTable As Boolean) As String
-        If SubFilter.Count > 0 Then Return "(" & SubFilter.ToSQL(WithTable) & ")"
+    Public Function ToSQL(ByVal Columns As Columns, ByVal WithTable As Boolean, ByVal TypeQuery As TypeQuerySQL) As String
+        If SubFilter.Count > 0 Then Return "(" & SubFilter.ToSQL(WithTable, TypeQuery) & ")"
         Dim ColumnSQL As String = "[" & NameOfColumn & "]"
         Dim Type As ColumnTypeDefinition = ColumnTypeDefinition.String
         If Columns IsNot Nothing AndAlso Columns.IndexOf(NameOfColumn) >= 0 Then
@@ -179,7 +179,7 @@ Public Class FilterDefinition
             Case ColumnTypeDefinition.Boolean : ValueSQL = SQL.GetBooleanForDB(Value)
             Case ColumnTypeDefinition.Double : ValueSQL = SQL.GetDoubleForDB(Value)
             Case ColumnTypeDefinition.Integer : ValueSQL = SQL.GetIntegerForDB(Value)
-            Case ColumnTypeDefinition.Date : ValueSQL = SQL.GetDateForDB(Value)
+            Case ColumnTypeDefinition.Date : ValueSQL = SQL.GetDateForDB(Value, TypeQuery)
             Case Else : ValueSQL = SQL.GetStringForDB(CStr(Value))
         End Select
         Return ColumnSQL & If([Operator] = FilterOperator.NotEqual, "<>", "=") & ValueSQL
@@ -256,20 +256,20 @@ Public Class FiltersDefinition
     ''' The WHERE clause of the filters (without the word WHERE), columns with their tables.
     ''' </summary>
     Public Function ToSQL(ByVal Type As TypeQuerySQL) As String
-        Return ToSQL(True)
+        Return ToSQL(True, Type)
     End Function
     ''' <summary>
     ''' As ToSQL, the columns without their tables.
     ''' </summary>
     Public Function ToSQLNoTable(ByVal Type As TypeQuerySQL) As String
-        Return ToSQL(False)
+        Return ToSQL(False, Type)
     End Function
 
-    Friend Function ToSQL(ByVal WithTable As Boolean) As String
+    Friend Function ToSQL(ByVal WithTable As Boolean, ByVal Type As TypeQuerySQL) As String
         Dim Ands As New List(Of String)
         Dim Ors As New List(Of String)
         For Each Filter As FilterDefinition In mList
-            If IsOr(Filter) Then Ors.Add(Filter.ToSQL(mColumns, WithTable)) Else Ands.Add(Filter.ToSQL(mColumns, WithTable))
+            If IsOr(Filter) Then Ors.Add(Filter.ToSQL(mColumns, WithTable, Type)) Else Ands.Add(Filter.ToSQL(mColumns, WithTable, Type))
         Next
         If Ors.Count > 0 Then Ands.Add("(" & String.Join(" OR ", Ors) & ")")
         Return String.Join(" AND ", Ands)
