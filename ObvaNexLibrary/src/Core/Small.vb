@@ -7,13 +7,6 @@ Public Enum GammeOfProgram As Integer
 End Enum
 
 ''' <summary>
-''' A Dictionary kept by the tables between two reads (unit conversions).
-''' </summary>
-Public Class SerializableDictionary(Of TKey, TValue)
-    Inherits Dictionary(Of TKey, TValue)
-End Class
-
-''' <summary>
 ''' Texts of values for messages.
 ''' </summary>
 Public NotInheritable Class RoutinesValidations

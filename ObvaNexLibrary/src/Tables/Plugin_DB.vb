@@ -80,27 +80,40 @@ Public Class Plugin_DB
     End Sub
     Friend Shared Function ReadColumns(ByVal Connexion As DbConnection, ByVal NameTable As String, ByVal Convert As ConvertNameColumns, ByVal Codes() As String) As Columns
         Dim Result As New Columns(NameTable)
-        Using Table As New DataTable(NameTable)
-            Using Adapter As DbDataAdapter = SQL.GetAdapter("SELECT * FROM [" & NameTable & "] WHERE 1=0;", Connexion)
-                Adapter.Fill(Table)
+        Using Command As DbCommand = GetCommand("SELECT * FROM [" & NameTable & "] WHERE 1=0;", Connexion)
+            Using Reader As DbDataReader = Command.ExecuteReader
+                For i As Integer = 0 To Reader.FieldCount - 1
+                    Dim NameInDB As String = Reader.GetName(i)
+                    Dim Name As String = NameInDB
+                    Dim NameOfTable As String = NameTable
+                    If Convert IsNot Nothing AndAlso Convert.ContainsKey(Name) Then
+                        NameOfTable = Convert(Name).NameOfTableInDB
+                        Name = Convert(Name).ColumnNameInDevisCAD
+                    End If
+                    Dim NewColumn As Column = Result.Add(Name, NameInDB, NameOfTable)
+                    NewColumn.Type = ColumnType(Reader.GetFieldType(i))
+                    If Array.Exists(Codes, Function(c) String.Compare(c, Name, StringComparison.OrdinalIgnoreCase) = 0) Then
+                        NewColumn.IsPrimaryKey = True
+                        NewColumn.Unique = Codes.Length = 1
+                    End If
+                Next
             End Using
-            For Each DBColumn As DataColumn In Table.Columns
-                Dim Name As String = DBColumn.ColumnName
-                Dim NameOfTable As String = NameTable
-                If Convert IsNot Nothing AndAlso Convert.ContainsKey(Name) Then
-                    NameOfTable = Convert(Name).NameOfTableInDB
-                    Name = Convert(Name).ColumnNameInDevisCAD
-                End If
-                Dim NewColumn As Column = Result.Add(Name, DBColumn.ColumnName, NameOfTable)
-                NewColumn.Type = SQL.DataTypeToColumnTypeDefinition(DBColumn.DataType)
-                If DBColumn.DataType Is GetType(String) Then NewColumn.MaxLength = DBColumn.MaxLength
-                If Array.Exists(Codes, Function(c) String.Compare(c, Name, StringComparison.OrdinalIgnoreCase) = 0) Then
-                    NewColumn.IsPrimaryKey = True
-                    NewColumn.Unique = Codes.Length = 1
-                End If
-            Next
         End Using
         Return Result
+    End Function
+
+    ''' <summary>
+    ''' The column type of the values of a type of the provider.
+    ''' </summary>
+    Friend Shared Function ColumnType(ByVal DataType As Type) As ColumnTypeDefinition
+        Select Case Type.GetTypeCode(DataType)
+            Case TypeCode.String, TypeCode.Char : Return ColumnTypeDefinition.String
+            Case TypeCode.Boolean : Return ColumnTypeDefinition.Boolean
+            Case TypeCode.Double, TypeCode.Single, TypeCode.Decimal : Return ColumnTypeDefinition.Double
+            Case TypeCode.Int16, TypeCode.Int32, TypeCode.Int64, TypeCode.Byte, TypeCode.SByte, TypeCode.UInt16, TypeCode.UInt32, TypeCode.UInt64 : Return ColumnTypeDefinition.Integer
+            Case TypeCode.DateTime : Return ColumnTypeDefinition.Date
+            Case Else : Return ColumnTypeDefinition.None
+        End Select
     End Function
 
 #Region "SQL"
@@ -150,18 +163,29 @@ Public Class Plugin_DB
         Return "SELECT " & Fields & " FROM " & From & WhereSQL(Condition) & " ORDER BY " & CodeSQL() & ";"
     End Function
 
-    Protected Function GetCommand(ByVal Requete As String, ByVal Connexion As DbConnection) As DbCommand
-        Return SQL.GetCommand(Requete, Connexion)
+    ''' <summary>A command of the provider of the connection.</summary>
+    Protected Friend Shared Function GetCommand(ByVal Requete As String, ByVal Connexion As DbConnection) As DbCommand
+        Dim Command As DbCommand = Connexion.CreateCommand
+        Command.CommandText = Requete
+        Return Command
     End Function
     ''' <summary>A command on the connection of the table.</summary>
     Protected Function GetCommand(ByVal Requete As String) As DbCommand
-        Return SQL.GetCommand(Requete, mConnexion)
+        Return GetCommand(Requete, mConnexion)
     End Function
-    Protected Function GetAdapter(ByVal Requete As String, ByVal Connexion As DbConnection) As DbDataAdapter
-        Return SQL.GetAdapter(Requete, Connexion)
+    ''' <summary>An adapter of the provider of the connection (ODBC, OLE DB or SQL Server).</summary>
+    Protected Shared Function GetAdapter(ByVal Requete As String, ByVal Connexion As DbConnection) As DbDataAdapter
+        If TypeOf Connexion Is Odbc.OdbcConnection Then Return New Odbc.OdbcDataAdapter(Requete, CType(Connexion, Odbc.OdbcConnection))
+        If TypeOf Connexion Is OleDb.OleDbConnection Then Return New OleDb.OleDbDataAdapter(Requete, CType(Connexion, OleDb.OleDbConnection))
+        Return New SqlClient.SqlDataAdapter(Requete, CType(Connexion, SqlClient.SqlConnection))
     End Function
-    Protected Function AddParameter(ByVal Command As DbCommand, ByVal NameColumn As String, ByVal Value As Object) As DbParameter
-        Return SQL.AddParameter(Command, NameColumn, Value)
+    ''' <summary>Adds a parameter (named @NameColumn) with its value to the command.</summary>
+    Protected Friend Shared Function AddParameter(ByVal Command As DbCommand, ByVal NameColumn As String, ByVal Value As Object) As DbParameter
+        Dim Parameter As DbParameter = Command.CreateParameter
+        Parameter.ParameterName = "@" & NameColumn
+        Parameter.Value = If(Value, DBNull.Value)
+        Command.Parameters.Add(Parameter)
+        Return Parameter
     End Function
 
     ''' <summary>
@@ -204,9 +228,9 @@ Public Class Plugin_DB
         Return Execute(mConnexion, Requete, Values)
     End Function
     Friend Shared Function Execute(ByVal Connexion As DbConnection, ByVal Requete As String, ByVal Values() As Object) As Integer
-        Using Command As DbCommand = SQL.GetCommand(Requete, Connexion)
+        Using Command As DbCommand = GetCommand(Requete, Connexion)
             For i As Integer = 0 To Values.Length - 1
-                SQL.AddParameter(Command, "p" & i, If(Values(i), DBNull.Value))
+                AddParameter(Command, "p" & i, Values(i))
             Next
             Return Command.ExecuteNonQuery
         End Using

@@ -52,10 +52,10 @@ Public MustInherit Class Plugin_DBLink
 
 #Region "SQL"
     Protected Function GetCommand(ByVal Requete As String, ByVal Connexion As DbConnection) As DbCommand
-        Return SQL.GetCommand(Requete, Connexion)
+        Return Plugin_DB.GetCommand(Requete, Connexion)
     End Function
     Protected Function AddParameter(ByVal Command As DbCommand, ByVal NameColumn As String, ByVal Value As Object) As DbParameter
-        Return SQL.AddParameter(Command, NameColumn, Value)
+        Return Plugin_DB.AddParameter(Command, NameColumn, Value)
     End Function
     Private Function Mark(ByVal i As Integer) As String
         Return Plugin_DB.ParameterSQL(mConnexion, "p" & i)
