@@ -22,6 +22,10 @@ Public Class ValueDefinition
             Return CBool(Value)
         End Get
     End Property
+    ''' <summary>The value as text.</summary>
+    Public Overrides Function ToString() As String
+        Return Value1
+    End Function
 End Class
 
 ''' <summary>

@@ -67,6 +67,31 @@ Public Class Row
     End Property
 
     ''' <summary>
+    ''' Item1 to Item4 under the other names the parts give them.
+    ''' </summary>
+    Public Overloads Function ToString(ByVal Key As String) As String
+        Return Item1(Key)
+    End Function
+    Public Function ToInteger(ByVal Key As String) As Integer
+        Return Item2(Key)
+    End Function
+    Public Function ValueInt(ByVal Key As String) As Integer
+        Return Item2(Key)
+    End Function
+    Public Function ToDouble(ByVal Key As String) As Double
+        Return Item3(Key)
+    End Function
+    Public Function ValueDbl(ByVal Key As String) As Double
+        Return Item3(Key)
+    End Function
+    Public Function ToBoolean(ByVal Key As String) As Boolean
+        Return Item4(Key)
+    End Function
+    Public Function ValueBoo(ByVal Key As String) As Boolean
+        Return Item4(Key)
+    End Function
+
+    ''' <summary>
     ''' As Item1 to Item4, but a missing column gives the empty value of the type.
     ''' </summary>
     Public Function TryGetValue1(ByVal Key As String) As String
