@@ -331,7 +331,7 @@ Public Class SelectionsDefinition
 
     Private Function ChildrenOf(ByVal Code As String) As String()
         Dim Table As ITable1 = TryCast(mData, ITable1)
-        If Table Is Nothing OrElse Table.Keys Is Nothing Then Return New String() {}
+        If Table Is Nothing OrElse Table.Keys Is Nothing OrElse Len(Table.CodeDelimitation) = 0 Then Return New String() {}
         Dim Prefix As String = Code & Table.CodeDelimitation
         Return Array.FindAll(Table.Keys, Function(k) k.StartsWith(Prefix, StringComparison.Ordinal))
     End Function
