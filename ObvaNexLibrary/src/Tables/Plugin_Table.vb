@@ -108,7 +108,7 @@ Public MustInherit Class Plugin_Table
         End Get
         Set(ByVal value As eTypeSort)
             mTypeSortKey = value
-            MakeKeys()
+            If MyDefPlugin IsNot Nothing OrElse mKeys IsNot Nothing Then MakeKeys()
         End Set
     End Property
     Public ReadOnly Property NotHaveTitle() As Boolean Implements ITable1.NotHaveTitle
