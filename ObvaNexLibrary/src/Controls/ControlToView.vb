@@ -41,6 +41,9 @@ Public Interface ControlToView
     End Enum
 
     Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition)
+    Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition, ByRef Linked As ITable1)
+    ''' <summary>Lets go of the table before it is closed; Initialize takes the view up again.</summary>
+    Sub Disconnect()
     Sub Refresh()
     ReadOnly Property Data() As ITable1
     ReadOnly Property Selections() As SelectionsDefinition
@@ -48,6 +51,9 @@ Public Interface ControlToView
     Property ShowTitle() As Boolean
     Property TitleColumn() As String
     Property ReservedColumn() As String
+    Property SubTitle() As String
+    Property CodeEndColumn() As String
+    Property AffectedColumn() As String
     Property SelectedNode() As String
     Function GetKeys() As String()
     Sub OpenAll()

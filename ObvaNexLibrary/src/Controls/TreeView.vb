@@ -66,9 +66,16 @@ Public Class TreeView
     ''' Also shows, under each node, the rows of Linked whose AffectedColumn holds its code (the
     ''' estimate lines of a building contract line).
     ''' </summary>
-    Public Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition, ByRef Linked As ITable1)
+    Public Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition, ByRef Linked As ITable1) Implements ControlToView.Initialize
         mLinked = Linked
         Initialize(Data, ArroundPrice, ArroundQuantity, ArroundRate, Selections)
+    End Sub
+    Public Sub Disconnect() Implements ControlToView.Disconnect
+        mData = Nothing
+        mLinked = Nothing
+        mSelections = Nothing
+        Nodes.Clear()
+        mNodes.Clear()
     End Sub
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
@@ -314,7 +321,7 @@ Public Class TreeView
         End Set
     End Property
     <DefaultValue("")>
-    Public Property SubTitle() As String
+    Public Property SubTitle() As String Implements ControlToView.SubTitle
         Get
             Return mSubTitle
         End Get
@@ -323,7 +330,7 @@ Public Class TreeView
         End Set
     End Property
     <DefaultValue("")>
-    Public Property CodeEndColumn() As String
+    Public Property CodeEndColumn() As String Implements ControlToView.CodeEndColumn
         Get
             Return mCodeEndColumn
         End Get
@@ -332,7 +339,7 @@ Public Class TreeView
         End Set
     End Property
     <DefaultValue("")>
-    Public Property AffectedColumn() As String
+    Public Property AffectedColumn() As String Implements ControlToView.AffectedColumn
         Get
             Return mAffectedColumn
         End Get
