@@ -113,6 +113,28 @@ Public Class ControlsTests
         Assert.Equal("", New DragAndDrop(New DataObject(DataFormats.Text, "x")).Source)
     End Sub
 
+    ''' <summary>A table (019) keeps its layout as the UTF-16 text of the saved bytes.</summary>
+    <Fact>
+    Public Sub ViewStyle_ComesBackFromTheTextATableKeepsItIn()
+        Dim Encoding As System.Text.Encoding = System.Text.Encoding.Unicode
+        Dim Layout As New TableViewStyle.ViewStyle
+        Dim Column As New TableViewStyle.GridElement
+        Column.Name = "Quantity"
+        Column.Caption = "Qté ± € ü"
+        Layout.Data.Grid.Columns.Add(Column)
+        Layout.Data.Grid.BreakByLevel0 = True
+        Layout.Data.Grid.SecondaryData = 2
+        Dim Bytes As Byte() = Nothing
+        Layout.Save(Bytes)
+        Dim Stored As String = New String(Encoding.GetChars(Bytes))
+
+        Dim Read As New TableViewStyle.ViewStyle
+        Read.Open(Encoding.GetBytes(Stored))
+        Assert.Equal("Qté ± € ü", Read.Data.Grid.Columns(0).Caption)
+        Assert.True(Read.Data.Grid.BreakByLevel0)
+        Assert.Equal(2, Read.Data.Grid.SecondaryData)
+    End Sub
+
     <Fact>
     Public Sub NumericBox_KeepsOnlyNumbers()
         Using Box As New NumericBox

@@ -297,25 +297,50 @@ Public Class CollectorView
         mPrintIndex = 0
     End Sub
     ''' <summary>
-    ''' One line a row, as the tree shows it, indented by its level; as many pages as it takes.
+    ''' One line a row, as the tree shows it, indented by its level, with the values of the layout's
+    ''' grid columns on the right; a row of the first level starts a page with BreakByLevel0.
     ''' </summary>
     Private Sub mDocument_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles mDocument.PrintPage
         If Not IsPrinted() Then Exit Sub
         Dim Keys As String() = mTree.GetKeys
+        Dim Columns As TableViewStyle.GridElement() = mTree.GetGridColumns
         Dim Y As Single = e.MarginBounds.Top
         Using Font As New Font(mTree.Font.FontFamily, 9)
             Dim LineHeight As Single = Font.GetHeight(e.Graphics)
+            Dim Right As Single = e.MarginBounds.Right
+            For Each Column As TableViewStyle.GridElement In Columns
+                Right -= Column.Width
+            Next
+            If Columns.Length > 0 Then
+                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, Function(Column) Column.Caption)
+                Y += LineHeight
+            End If
+            Dim First As Boolean = True
             Do While mPrintIndex < Keys.Length AndAlso Y + LineHeight <= e.MarginBounds.Bottom
                 Dim Code As String = Keys(mPrintIndex)
-                Dim Node As TreeNode() = mTree.Nodes.Find(Code, True)
-                Dim Text As String = If(Node.Length > 0, Node(0).Text, Code)
-                Dim X As Single = e.MarginBounds.Left + 15 * GetLevelCode(Code, mTree.Data.CodeDelimitation)
-                e.Graphics.DrawString(Text, Font, Brushes.Black, New RectangleF(X, Y, e.MarginBounds.Right - X, LineHeight))
+                Dim Level As Integer = GetLevelCode(Code, mTree.Data.CodeDelimitation)
+                If Not First AndAlso Level = 0 AndAlso mTree.Data.Layout IsNot Nothing AndAlso mTree.Data.Layout.Data.Grid.BreakByLevel0 Then Exit Do
+                First = False
+                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, Function(Column) mTree.GetColumnText(Code, Column))
+                Dim Text As String = mTree.GetNodeText(Code)
+                Dim X As Single = e.MarginBounds.Left + 15 * Level
+                e.Graphics.DrawString(Text, Font, Brushes.Black, New RectangleF(X, Y, Math.Max(Right - X, 1), LineHeight))
                 Y += LineHeight
                 mPrintIndex += 1
             Loop
         End Using
         e.HasMorePages = mPrintIndex < Keys.Length
+    End Sub
+
+    ''' <summary>One line of the grid columns, right-aligned, the last ending at Right.</summary>
+    Private Shared Sub PrintColumns(ByVal Graphics As Graphics, ByVal Font As Font, ByVal Columns As TableViewStyle.GridElement(), ByVal Y As Single, ByVal LineHeight As Single, ByVal Right As Single, ByVal Text As Func(Of TableViewStyle.GridElement, String))
+        Using Format As New StringFormat
+            Format.Alignment = StringAlignment.Far
+            For Index As Integer = Columns.Length - 1 To 0 Step -1
+                Right -= Columns(Index).Width
+                Graphics.DrawString(Text(Columns(Index)), Font, Brushes.Black, New RectangleF(Right, Y, Columns(Index).Width - 4, LineHeight), Format)
+            Next
+        End Using
     End Sub
 
 #End Region

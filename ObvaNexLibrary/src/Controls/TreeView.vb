@@ -133,6 +133,7 @@ Public Class TreeView
         Dim Current As String = SelectedNode
         Dim Top As String = If(TopNode Is Nothing, "", CStr(TopNode.Tag))
 
+        DrawMode = If(GetGridColumns().Length > 0, TreeViewDrawMode.OwnerDrawText, TreeViewDrawMode.Normal)
         BeginUpdate()
         mSynchronizing = True
         Try
@@ -223,6 +224,51 @@ Public Class TreeView
         Return Shown
     End Function
 
+    ''' <summary>
+    ''' The columns of the table's layout (its grid), shown on the right of the nodes and printed.
+    ''' </summary>
+    Public Function GetGridColumns() As TableViewStyle.GridElement()
+        If mData Is Nothing OrElse mData.Layout Is Nothing Then Return New TableViewStyle.GridElement() {}
+        Return mData.Layout.Data.Grid.Columns.ToArray
+    End Function
+    ''' <summary>
+    ''' The value of a grid column for a code: a number is written as the rounding of prices,
+    ''' quantities or rates asks for the row's unit (by the column's name), else as it is.
+    ''' </summary>
+    Public Function GetColumnText(ByVal Code As String, ByVal Column As TableViewStyle.GridElement) As String
+        If mData Is Nothing OrElse Not mNodes.ContainsKey(Code) Then Return ""
+        Dim Value As Object = mData.Rows(Code, Column.Name)
+        If Value Is Nothing OrElse IsDBNull(Value) Then Return ""
+        If Not (TypeOf Value Is Double OrElse TypeOf Value Is Single OrElse TypeOf Value Is Decimal) Then Return CStr(Value)
+        Dim Arround As IArround = Nothing
+        If Column.Name.Contains("Price") Then
+            Arround = mArroundPrice
+        ElseIf Column.Name.Contains("Quantity") Then
+            Arround = mArroundQuantity
+        ElseIf Column.Name.Contains("Rate") Then
+            Arround = mArroundRate
+        End If
+        If Arround Is Nothing Then Return CStr(Value)
+        Return Arround.GetFormated(CDbl(Value), CStr(If(mData.Rows(Code, "Unit"), "")))
+    End Function
+
+    ''' <summary>With grid columns, each node draws its text, then their values on the right.</summary>
+    Protected Overrides Sub OnDrawNode(ByVal e As DrawTreeNodeEventArgs)
+        MyBase.OnDrawNode(e)
+        If e.Node Is Nothing OrElse e.Bounds.IsEmpty Then Exit Sub
+        Dim Selected As Boolean = (e.State And TreeNodeStates.Selected) <> 0
+        Dim Fore As Color = If(Selected AndAlso Focused, SystemColors.HighlightText, If(e.Node.ForeColor.IsEmpty, ForeColor, e.Node.ForeColor))
+        If Selected AndAlso Focused Then e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
+        TextRenderer.DrawText(e.Graphics, e.Node.Text, Font, e.Bounds.Location, Fore)
+        Dim X As Integer = ClientSize.Width
+        Dim Columns As TableViewStyle.GridElement() = GetGridColumns()
+        For Index As Integer = Columns.Length - 1 To 0 Step -1
+            X -= Columns(Index).Width
+            Dim Cell As New Rectangle(X, e.Bounds.Top, Columns(Index).Width - 4, e.Bounds.Height)
+            TextRenderer.DrawText(e.Graphics, GetColumnText(CStr(e.Node.Tag), Columns(Index)), Font, Cell, ForeColor, TextFormatFlags.Right Or TextFormatFlags.EndEllipsis)
+        Next
+    End Sub
+
     Private Function TitleOf(ByVal Row As Row) As String
         Return ValueOf(Row, mTitleColumn).Replace(vbCrLf, " ").Replace(vbLf, " ")
     End Function
@@ -263,6 +309,11 @@ Public Class TreeView
             Return SelectedNode
         End Get
     End Property
+    ''' <summary>The text the node of a code shows ("" for a code not shown).</summary>
+    Public Function GetNodeText(ByVal Code As String) As String
+        If Code Is Nothing OrElse Not mNodes.ContainsKey(Code) Then Return ""
+        Return mNodes.Item(Code).Text
+    End Function
     Public Function IsOpened(ByVal Code As String) As Boolean
         Return Code IsNot Nothing AndAlso mNodes.ContainsKey(Code) AndAlso mNodes.Item(Code).IsExpanded
     End Function
