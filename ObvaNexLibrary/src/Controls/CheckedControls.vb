@@ -1,36 +1,22 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' A label with a box before it. In the property dialogs that edit several rows at once, the box
-''' says whether the field it names (ObjectLink) is to be written: changing that control ticks it.
+''' A field of the property dialogs that edit several rows at once, with a box before it that says
+''' whether the field is to be written (CheckedBox); a change made in the field by the user ticks it.
 ''' </summary>
-Public Class CheckedLabel
+Public Class CheckedBoxControl
     Inherits UserControl
 
-    Private WithEvents mBox As New CheckBox
-    Private mLabel As New Label
-    Private WithEvents mObjectLink As Control = Nothing
+    Protected mBox As New CheckBox
+    Private mBoxVisible As Boolean = True
 
     Public Sub New()
         MyBase.New()
         mBox.AutoSize = True
         mBox.Dock = DockStyle.Left
-        mLabel.Dock = DockStyle.Fill
-        mLabel.TextAlign = ContentAlignment.MiddleLeft
-        Controls.Add(mLabel)
         Controls.Add(mBox)
-        Size = New Size(100, 20)
     End Sub
 
-    <Browsable(True), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)>
-    Public Overrides Property Text() As String
-        Get
-            Return mLabel.Text
-        End Get
-        Set(ByVal value As String)
-            mLabel.Text = value
-        End Set
-    End Property
     <DefaultValue(False)>
     Public Property CheckedBox() As Boolean
         Get
@@ -52,10 +38,44 @@ Public Class CheckedLabel
     <DefaultValue(True)>
     Public Property CheckedBoxVisible() As Boolean
         Get
-            Return mBox.Visible
+            Return mBoxVisible
         End Get
         Set(ByVal value As Boolean)
+            mBoxVisible = value
             mBox.Visible = value
+        End Set
+    End Property
+    ''' <summary>Ticks the box when the user changed Field (it has the focus) and the box is offered.</summary>
+    Protected Sub TickFor(ByVal Field As Control)
+        If mBoxVisible AndAlso mBox.Enabled AndAlso Field IsNot Nothing AndAlso Field.Focused Then mBox.Checked = True
+    End Sub
+End Class
+
+''' <summary>
+''' A label with the box of the field it names (ObjectLink): changing that control ticks it.
+''' </summary>
+Public Class CheckedLabel
+    Inherits CheckedBoxControl
+
+    Private mLabel As New Label
+    Private WithEvents mObjectLink As Control = Nothing
+
+    Public Sub New()
+        MyBase.New()
+        mLabel.Dock = DockStyle.Fill
+        mLabel.TextAlign = ContentAlignment.MiddleLeft
+        Controls.Add(mLabel)
+        mLabel.BringToFront()
+        Size = New Size(100, 20)
+    End Sub
+
+    <Browsable(True), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)>
+    Public Overrides Property Text() As String
+        Get
+            Return mLabel.Text
+        End Get
+        Set(ByVal value As String)
+            mLabel.Text = value
         End Set
     End Property
     ''' <summary>The control of the field; a change of its text ticks the box while it is shown.</summary>
@@ -69,7 +89,7 @@ Public Class CheckedLabel
         End Set
     End Property
     Private Sub mObjectLink_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles mObjectLink.TextChanged, mObjectLink.Click
-        If mBox.Visible AndAlso mBox.Enabled AndAlso mObjectLink.Focused Then mBox.Checked = True
+        TickFor(mObjectLink)
     End Sub
 End Class
 
@@ -148,51 +168,21 @@ Public Class CheckedCheckBox
 End Class
 
 ''' <summary>
-''' A rich text box with a box in its corner that says whether its text is to be written (see
-''' CheckedLabel). Typing in it ticks the box.
+''' A rich text box with the box that says whether its text is to be written. Typing in it ticks
+''' the box.
 ''' </summary>
 Public Class RichTextForm
-    Inherits UserControl
+    Inherits CheckedBoxControl
 
-    Private WithEvents mBox As New CheckBox
     Private WithEvents mText As New RichTextBoxExtanded
 
     Public Sub New()
         MyBase.New()
-        mBox.AutoSize = True
-        mBox.Dock = DockStyle.Left
         mText.Dock = DockStyle.Fill
         Controls.Add(mText)
-        Controls.Add(mBox)
+        mText.BringToFront()
     End Sub
 
-    <DefaultValue(False)>
-    Public Property CheckedBox() As Boolean
-        Get
-            Return mBox.Checked
-        End Get
-        Set(ByVal value As Boolean)
-            mBox.Checked = value
-        End Set
-    End Property
-    <DefaultValue(True)>
-    Public Property CheckedBoxEnabled() As Boolean
-        Get
-            Return mBox.Enabled
-        End Get
-        Set(ByVal value As Boolean)
-            mBox.Enabled = value
-        End Set
-    End Property
-    <DefaultValue(True)>
-    Public Property CheckedBoxVisible() As Boolean
-        Get
-            Return mBox.Visible
-        End Get
-        Set(ByVal value As Boolean)
-            mBox.Visible = value
-        End Set
-    End Property
     <DefaultValue(True)>
     Public Property DetectUrls() As Boolean
         Get
@@ -239,7 +229,7 @@ Public Class RichTextForm
         End Set
     End Property
     Private Sub mText_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles mText.TextChanged
-        If mBox.Visible AndAlso mBox.Enabled AndAlso mText.Focused Then mBox.Checked = True
+        TickFor(mText)
         OnTextChanged(e)
     End Sub
     Private Sub mText_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles mText.GotFocus
