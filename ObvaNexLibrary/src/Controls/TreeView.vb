@@ -42,6 +42,7 @@ Public Class TreeView
     ' The node of each code shown, and the code the mouse is over while something is dragged.
     Private mNodes As New Dictionary(Of String, TreeNode)(StringComparer.Ordinal)
     Private mActifNode As String = ""
+    Private mDragEffect As DragDropEffects = DragDropEffects.None
     ' Set while the boxes are written from the selections, so that AfterCheck does not take it
     ' for a click.
     Private mSynchronizing As Boolean = False
@@ -545,9 +546,15 @@ Public Class TreeView
         Dim Keys As String() = If(mSelections Is Nothing, New String() {}, mSelections.Keys)
         DoDragDrop(DragAndDrop.MakeData(mDragName, SelectedNode, Keys), DragDropEffects.Copy Or DragDropEffects.Move)
     End Sub
+    ''' <summary>The effect the DragEnter handlers chose holds while the mouse moves over the tree.</summary>
+    Protected Overrides Sub OnDragEnter(ByVal e As DragEventArgs)
+        MyBase.OnDragEnter(e)
+        mDragEffect = e.Effect
+    End Sub
     Protected Overrides Sub OnDragOver(ByVal e As DragEventArgs)
         Dim Node As TreeNode = GetNodeAt(PointToClient(New Point(e.X, e.Y)))
         mActifNode = If(Node Is Nothing, "", CStr(Node.Tag))
+        If e.Effect = DragDropEffects.None Then e.Effect = mDragEffect And e.AllowedEffect
         MyBase.OnDragOver(e)
     End Sub
     Protected Overrides Sub OnDragDrop(ByVal e As DragEventArgs)
