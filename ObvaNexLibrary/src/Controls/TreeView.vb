@@ -124,7 +124,8 @@ Public Class TreeView
     End Function
 
     ''' <summary>
-    ''' Builds the nodes again from the table; the open nodes, the current node and the scroll stay.
+    ''' Builds the nodes again from the table; the open nodes, the current node (without raising
+    ''' SelectedNode_Changed) and the scroll stay.
     ''' </summary>
     Public Overrides Sub Refresh() Implements ControlToView.Refresh
         Dim Opened As New List(Of String)
@@ -150,12 +151,12 @@ Public Class TreeView
                     If mNodes.ContainsKey(Code) Then mNodes.Item(Code).Expand()
                 Next
             End If
+            If mNodes.ContainsKey(Current) Then MyBase.SelectedNode = mNodes.Item(Current)
+            If mNodes.ContainsKey(Top) Then TopNode = mNodes.Item(Top)
         Finally
             mSynchronizing = False
             EndUpdate()
         End Try
-        If mNodes.ContainsKey(Current) Then MyBase.SelectedNode = mNodes.Item(Current)
-        If mNodes.ContainsKey(Top) Then TopNode = mNodes.Item(Top)
         MyBase.Refresh()
     End Sub
 
@@ -507,7 +508,7 @@ Public Class TreeView
 
     Protected Overrides Sub OnAfterSelect(ByVal e As TreeViewEventArgs)
         MyBase.OnAfterSelect(e)
-        RaiseEvent SelectedNode_Changed(SelectedNode)
+        If Not mSynchronizing Then RaiseEvent SelectedNode_Changed(SelectedNode)
     End Sub
 
     ''' <summary>A box the user ticks adds the code (and the codes under it) to the selections.</summary>
