@@ -103,6 +103,34 @@ Public Class ControlsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' 018's building contract view: the estimate lines affected to a contract line hang under it,
+    ''' shown by their end code and their contract title.
+    ''' </summary>
+    <Fact>
+    Public Sub CollectorView_ShowsTheLinesAffectedToARow()
+        Dim Form As Form = Nothing, Table As WorksInMemory = Nothing
+        Dim View As CollectorView = NewView(Form, Table)
+        Try
+            Dim Estimate As New WorksInMemory
+            Dim Line As New Row
+            Line.Add("BuildingContract_CodeAffected", "02")
+            Line.Add("BuildingContract_CodeEnd", "a")
+            Line.Add("BuildingContract_Title", "Tiles")
+            Estimate.Add("03", Line)
+            View.AffectedColumn = "BuildingContract_CodeAffected"
+            View.CodeEndColumn = "BuildingContract_CodeEnd"
+            View.SubTitle = "BuildingContract_Title"
+            View.Initialize(Table, Nothing, Nothing, Nothing, New SelectionsDefinition(Table), Estimate, Nothing)
+            Dim Roof As TreeNode = View.GetTreeView.Nodes(1)
+            Assert.Equal(1, Roof.Nodes.Count)
+            Assert.Equal("a - Tiles", Roof.Nodes(0).Text)
+            Assert.Equal(New String() {"01", "01.01", "01.02", "02"}, View.GetKeys)
+        Finally
+            Form.Dispose()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CollectorView_DragCarriesSourceAndCodes()
         Dim Data As DataObject = DragAndDrop.MakeData("5-Materials.Works", "01.01", New String() {"01.01", "01.02"})

@@ -56,20 +56,20 @@ Public Class TreeView
 #Region "ControlToView"
 
     Public Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition) Implements ControlToView.Initialize
-        mData = Data
-        mArroundPrice = ArroundPrice
-        mArroundQuantity = ArroundQuantity
-        mArroundRate = ArroundRate
-        mSelections = Selections
-        Refresh()
+        Initialize(Data, ArroundPrice, ArroundQuantity, ArroundRate, Selections, Nothing)
     End Sub
     ''' <summary>
     ''' Also shows, under each node, the rows of Linked whose AffectedColumn holds its code (the
     ''' estimate lines of a building contract line).
     ''' </summary>
     Public Sub Initialize(ByRef Data As ITable1, ByRef ArroundPrice As IArround, ByRef ArroundQuantity As IArround, ByRef ArroundRate As IArround, ByRef Selections As SelectionsDefinition, ByRef Linked As ITable1) Implements ControlToView.Initialize
+        mData = Data
         mLinked = Linked
-        Initialize(Data, ArroundPrice, ArroundQuantity, ArroundRate, Selections)
+        mArroundPrice = ArroundPrice
+        mArroundQuantity = ArroundQuantity
+        mArroundRate = ArroundRate
+        mSelections = Selections
+        Refresh()
     End Sub
     Public Sub Disconnect() Implements ControlToView.Disconnect
         mData = Nothing
