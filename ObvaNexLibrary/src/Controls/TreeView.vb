@@ -124,10 +124,15 @@ Public Class TreeView
     End Function
 
     ''' <summary>
-    ''' Builds the nodes again from the table; the open nodes, the current node (without raising
-    ''' SelectedNode_Changed) and the scroll stay.
+    ''' Builds the nodes again from the table, on the window's thread; the open nodes, the current
+    ''' node (without raising SelectedNode_Changed) and the scroll stay.
     ''' </summary>
     Public Overrides Sub Refresh() Implements ControlToView.Refresh
+        ' The collections also refresh their views from their background threads.
+        If InvokeRequired AndAlso IsHandleCreated Then
+            BeginInvoke(New MethodInvoker(AddressOf Refresh))
+            Exit Sub
+        End If
         Dim Opened As New List(Of String)
         For Each Item As KeyValuePair(Of String, TreeNode) In mNodes
             If Item.Value.IsExpanded Then Opened.Add(Item.Key)
