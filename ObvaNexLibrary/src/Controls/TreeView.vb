@@ -516,6 +516,12 @@ Public Class TreeView
         If Not mSynchronizing Then RaiseEvent SelectedNode_Changed(SelectedNode)
     End Sub
 
+    ''' <summary>A right click makes its node current before the node's menu opens.</summary>
+    Protected Overrides Sub OnNodeMouseClick(ByVal e As TreeNodeMouseClickEventArgs)
+        If e.Button = MouseButtons.Right AndAlso e.Node IsNot Nothing Then MyBase.SelectedNode = e.Node
+        MyBase.OnNodeMouseClick(e)
+    End Sub
+
     ''' <summary>A box the user ticks adds the code (and the codes under it) to the selections.</summary>
     Protected Overrides Sub OnAfterCheck(ByVal e As TreeViewEventArgs)
         MyBase.OnAfterCheck(e)
