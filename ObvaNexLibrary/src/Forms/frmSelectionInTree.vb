@@ -8,7 +8,7 @@
 Public Class frmSelectionInTree
     Inherits frmIOkCancel
 
-    Friend WithEvents cvLibrary As ControlToView
+    Friend WithEvents tvLibrary As TreeView
     Friend WithEvents btOther As System.Windows.Forms.Button
 
     Private mFolderIsSelectable As Boolean = True
@@ -19,14 +19,14 @@ Public Class frmSelectionInTree
     End Sub
 
     Private Sub InitializeComponent()
-        cvLibrary = New ControlToView()
+        tvLibrary = New TreeView()
         btOther = New System.Windows.Forms.Button()
         SuspendLayout()
-        cvLibrary.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-        cvLibrary.Location = New Point(8, 8)
-        cvLibrary.Name = "cvLibrary"
-        cvLibrary.Size = New Size(368, 376)
-        cvLibrary.TabIndex = 0
+        tvLibrary.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
+        tvLibrary.Location = New Point(8, 8)
+        tvLibrary.Name = "tvLibrary"
+        tvLibrary.Size = New Size(368, 376)
+        tvLibrary.TabIndex = 0
         btOther.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         btOther.DialogResult = System.Windows.Forms.DialogResult.Retry
         btOther.Location = New Point(8, 394)
@@ -36,7 +36,7 @@ Public Class frmSelectionInTree
         btOther.Text = "Other..."
         btOther.Visible = False
         ClientSize = New Size(384, 425)
-        Controls.Add(cvLibrary)
+        Controls.Add(tvLibrary)
         Controls.Add(btOther)
         MinimumSize = New Size(260, 260)
         Name = "frmSelectionInTree"
@@ -49,17 +49,17 @@ Public Class frmSelectionInTree
     ''' <summary>The view the caller fills with SetToControlView.</summary>
     Public ReadOnly Property LibraryView() As ControlToView
         Get
-            Return cvLibrary
+            Return tvLibrary
         End Get
     End Property
 
     ''' <summary>Code of the row chosen (or to show chosen when the dialog opens).</summary>
     Public Property SelectedCode() As String
         Get
-            Return cvLibrary.SelectedNode
+            Return LibraryView.SelectedNode
         End Get
         Set(ByVal value As String)
-            cvLibrary.SelectedNode = value
+            LibraryView.SelectedNode = value
         End Set
     End Property
 
@@ -82,7 +82,7 @@ Public Class frmSelectionInTree
     Private Sub frmSelectionInTree_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If DialogResult <> System.Windows.Forms.DialogResult.OK Then Return
         Dim Code As String = SelectedCode
-        Dim Table As Object = cvLibrary.Data
+        Dim Table As Object = LibraryView.Data
         If Len(Code) = 0 OrElse (Not mFolderIsSelectable AndAlso Table IsNot Nothing AndAlso Generals.IsFolder(Table.Keys, Code, Table.CodeDelimitation)) Then
             MsgBox(New ExceptionTranslated(Translation.Message.SelectNothingClassCollection).Message, MsgBoxStyle.Exclamation)
             e.Cancel = True
