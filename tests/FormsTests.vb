@@ -1,0 +1,93 @@
+Imports System.ComponentModel
+Imports System.Windows.Forms
+Imports ObvaNex.Library
+Imports Xunit
+
+''' <summary>
+''' The library's dialogs as the windows of the parts use them: shown modally, driven by their
+''' buttons once shown.
+''' </summary>
+Public Class FormsTests
+
+    ''' <summary>Shows Form modally, runs Press once it is shown and returns the dialog's result.</summary>
+    Private Shared Function ShowAndPress(ByVal Form As Form, ByVal Press As Action) As DialogResult
+        AddHandler Form.Shown, Sub(s, e) Form.BeginInvoke(Press)
+        Return Form.ShowDialog()
+    End Function
+
+    ''' <summary>An options dialog like the plug-ins' frmOption: OK is refused while the check fails.</summary>
+    Private Class OptionForm
+        Inherits frmIOkCancel
+        Public Accept As Boolean = False
+        Public Refused As Integer = 0
+        Public Sub PressOK()
+            btOK.PerformClick()
+        End Sub
+        Public Sub PressCancel()
+            btCancel.PerformClick()
+        End Sub
+        Private Sub OptionForm_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+            If DialogResult = DialogResult.OK AndAlso Not Accept Then
+                Refused += 1
+                OkEnabled = False
+                e.Cancel = True
+            End If
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub OkCancelDialogReturnsTheButtonPressed()
+        Using F As New OptionForm With {.Accept = True}
+            Assert.Equal(DialogResult.OK, ShowAndPress(F, AddressOf F.PressOK))
+        End Using
+        Using F As New OptionForm With {.Accept = True}
+            Assert.Equal(DialogResult.Cancel, ShowAndPress(F, AddressOf F.PressCancel))
+        End Using
+        ' A refused OK keeps the dialog open with OK disabled; Cancel still closes it.
+        Using F As New OptionForm
+            Assert.Equal(DialogResult.Cancel, ShowAndPress(F, Sub()
+                                                                  F.PressOK()
+                                                                  Assert.True(F.Visible)
+                                                                  Assert.False(F.OkEnabled)
+                                                                  F.PressCancel()
+                                                              End Sub))
+            Assert.Equal(1, F.Refused)
+        End Using
+    End Sub
+
+    Private Shared Function Worker(ByVal Done As List(Of String), ByVal Name As String, Optional ByVal Fails As Boolean = False) As BackgroundWorker
+        Dim W As New BackgroundWorker()
+        AddHandler W.DoWork, Sub(s, e)
+                                 CType(s, BackgroundWorker).ReportProgress(50)
+                                 If Fails Then Throw New InvalidOperationException(Name & " failed")
+                                 SyncLock Done
+                                     Done.Add(Name)
+                                 End SyncLock
+                             End Sub
+        Return W
+    End Function
+
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub ProgressRunsItsWorkersInTurnAndStopsAtAFailure(ByVal MultiThread As Boolean)
+        Dim Done As New List(Of String)
+        Using P As New Progress("Export", True, True, MultiThread, False)
+            P.Add(Worker(Done, "VATs"), "VATs")
+            P.Add(Worker(Done, "Works"), "Works")
+            Assert.Equal(DialogResult.OK, P.ShowDialog())
+            Assert.Null(P.Response.Error)
+        End Using
+        Assert.Equal(New String() {"VATs", "Works"}, Done.ToArray)
+
+        Done.Clear()
+        Using P As New Progress("Export", True, True, MultiThread, False)
+            P.Add(Worker(Done, "VATs", True), "VATs")
+            P.Add(Worker(Done, "Works"), "Works")
+            Assert.NotEqual(DialogResult.OK, P.ShowDialog())
+            Assert.Equal("VATs failed", P.Response.Error.Message)
+        End Using
+        Assert.Empty(Done)
+    End Sub
+
+End Class
