@@ -90,4 +90,45 @@ Public Class FormsTests
         Assert.Empty(Done)
     End Sub
 
+    ''' <summary>A link table of two columns: the codes linked to each code.</summary>
+    Public Class LinkTable
+        Public Links As New Dictionary(Of String, String())
+        Public Function Keys(ByVal Code As String) As String()
+            Return If(Links.ContainsKey(Code), Links(Code), Nothing)
+        End Function
+    End Class
+
+    ''' <summary>A selection dialog like frmEstimatedSpecification's: rows picked by their links.</summary>
+    Private Class SelectionForm
+        Inherits frmIProperty
+        Public Sub New()
+            MyBase.New(Nothing, enMode.Selection, False)
+        End Sub
+        Public Function Find(ByVal AllKeys As String(), ByVal Table As Object, ByVal AnyOf As Boolean, ByVal Equal As Boolean, ByVal ElementsOnly As Boolean, ByVal ParamArray Codes As String()) As String()
+            Dim Found As New List(Of String)
+            Selection_MergeFilter(AllKeys, Equal, Found, Selection_GetCodesFrom(AllKeys, Table, False, "CodeArticle", AnyOf, New List(Of String)(Codes)))
+            rbOptionElementOnly.Checked = ElementsOnly
+            rbOptionAll.Checked = Not ElementsOnly
+            Selection_ApplyOption(AllKeys, Found)
+            Return Found.ToArray
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub PropertyDialogSelectsRowsByTheirLinks()
+        Dim AllKeys As String() = {"01", "01.001", "01.002", "02"}
+        Dim Articles As New LinkTable
+        Articles.Links.Add("01.001", New String() {"A1", "A2"})
+        Articles.Links.Add("01.002", New String() {"A2"})
+        Using F As New SelectionForm
+            Assert.Equal(New String() {"01.001", "01.002"}, F.Find(AllKeys, Articles, True, True, False, "A1", "A2"))
+            Assert.Equal(New String() {"01.001"}, F.Find(AllKeys, Articles, False, True, False, "A1", "A2"))
+            ' "Different": the rows not linked to A1.
+            Assert.Equal(New String() {"01", "01.002", "02"}, F.Find(AllKeys, Articles, True, False, False, "A1"))
+            ' No article given: the rows linked to none; the folder 01 goes with "elements only".
+            Assert.Equal(New String() {"01", "02"}, F.Find(AllKeys, Articles, True, True, False))
+            Assert.Equal(New String() {"02"}, F.Find(AllKeys, Articles, True, True, True))
+        End Using
+    End Sub
+
 End Class
