@@ -131,4 +131,16 @@ Public Class FormsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DuplicateProposesTheNextFreeCodeAndFormatsTheOneTyped()
+        Dim Keys As String() = {"01", "01.001", "01.002"}
+        Using F As New frmDuplicate(Keys, "01.001", ".", "00.000", False)
+            Dim NewCode As Control = F.Controls.Find("txtNewCode", True)(0)
+            Assert.Equal("01.003", NewCode.Text)
+            NewCode.Text = "1.5"
+            Assert.Equal(DialogResult.OK, ShowAndPress(F, Sub() CType(F.AcceptButton, Button).PerformClick()))
+            Assert.Equal("01.005", F.NewCode)
+        End Using
+    End Sub
+
 End Class
