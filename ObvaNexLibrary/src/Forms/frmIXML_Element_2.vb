@@ -136,7 +136,7 @@ Public Class frmIXML_Element_2
 
     ''' <summary>
     ''' Writes the list as ComboListItemsParams.GetList reads it: one element a line, each field an
-    ''' attribute named after its column.
+    ''' attribute named after its column, e.g. &lt;item code="FR" name="France" /&gt;.
     ''' </summary>
     Private Shared Sub WriteList(ByVal FileName As String, ByVal Columns As String(), ByVal Rows As List(Of String()))
         Using Writer As New IO.StreamWriter(FileName, False, System.Text.Encoding.UTF8)
