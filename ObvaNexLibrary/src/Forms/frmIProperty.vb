@@ -26,9 +26,9 @@ Public Class frmIProperty
         eModify = Modify
         Properties = Modify
         Propertys = Modify
+        Show = Modify
         View = 3
         [ReadOnly] = View
-        Show = View
         Duplicate = 4
         eDuplicate = Duplicate
         MultiCreate = 5
