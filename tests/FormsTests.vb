@@ -143,4 +143,26 @@ Public Class FormsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CountriesEditorWritesTheListTheComboBoxesRead()
+        Dim FileName As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(FileName, New String() {"<item code=""FR"" name=""France"" />"})
+        Try
+            Using F As New frmCountries
+                F.FileName = FileName
+                Dim Grid As DataGridView = CType(F.Controls.Find("dgvElements", True)(0), DataGridView)
+                Assert.Equal("France", Grid.Rows(0).Cells("name").Value)
+                Grid.Rows.Add("BE", "Belgique & Luxembourg")
+                Assert.False(F.IsSaved)
+                Assert.Equal(DialogResult.OK, ShowAndPress(F, Sub() CType(F.AcceptButton, Button).PerformClick()))
+                Assert.True(F.IsSaved)
+                Dim Items As ComboListItemsParams.ComboListItem() = F.GetItems
+                Assert.Equal(New String() {"FR", "BE"}, Array.ConvertAll(Items, Function(i) i.Code))
+                Assert.Equal("Belgique & Luxembourg", Items(1).Param.Item("name"))
+            End Using
+        Finally
+            IO.File.Delete(FileName)
+        End Try
+    End Sub
+
 End Class
