@@ -57,20 +57,20 @@ Public Class Progress
         tlpWorks.ColumnCount = 2
         tlpWorks.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 40.0!))
         tlpWorks.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 60.0!))
-        tlpWorks.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         tlpWorks.Location = New Point(6, 40)
         tlpWorks.Name = "tlpWorks"
         tlpWorks.Size = New Size(388, 90)
-        btOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
+        tlpWorks.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         btOK.Location = New Point(238, 138)
         btOK.Name = "btOK"
         btOK.Size = New Size(75, 23)
+        btOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btOK.Text = "OK"
         btOK.Visible = False
-        btCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btCancel.Location = New Point(319, 138)
         btCancel.Name = "btCancel"
         btCancel.Size = New Size(75, 23)
+        btCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btCancel.Text = "Cancel"
         ClientSize = New Size(400, 168)
         Controls.Add(tlpWorks)

@@ -36,7 +36,6 @@ Public Class Progress2
         btCancel.Size = New Size(75, 23)
         btCancel.Text = "Cancel"
         ClientSize = New Size(400, 102)
-        ControlBox = False
         Controls.Add(lblTitle)
         Controls.Add(pbProgress)
         Controls.Add(btCancel)

@@ -38,15 +38,15 @@ Public Class frmGenerate
         lblOutputFileName.Location = New Point(12, 15)
         lblOutputFileName.Name = "lblOutputFileName"
         lblOutputFileName.Text = "Output file:"
-        txtOutputFileName.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         txtOutputFileName.Location = New Point(100, 12)
         txtOutputFileName.Name = "txtOutputFileName"
         txtOutputFileName.Size = New Size(238, 20)
+        txtOutputFileName.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         txtOutputFileName.TabIndex = 0
-        btOutputFileName.Anchor = AnchorStyles.Top Or AnchorStyles.Right
         btOutputFileName.Location = New Point(344, 10)
         btOutputFileName.Name = "btOutputFileName"
         btOutputFileName.Size = New Size(28, 23)
+        btOutputFileName.Anchor = AnchorStyles.Top Or AnchorStyles.Right
         btOutputFileName.TabIndex = 1
         btOutputFileName.Text = "..."
         lblEncoding.AutoSize = True

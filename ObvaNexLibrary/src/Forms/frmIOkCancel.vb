@@ -24,22 +24,22 @@ Public Class frmIOkCancel
         '
         'btOK
         '
-        btOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btOK.DialogResult = System.Windows.Forms.DialogResult.OK
         btOK.Location = New Point(216, 130)
         btOK.Name = "btOK"
         btOK.Size = New Size(75, 23)
+        btOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btOK.TabIndex = 1000
         btOK.Text = "OK"
         btOK.UseVisualStyleBackColor = True
         '
         'btCancel
         '
-        btCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         btCancel.Location = New Point(297, 130)
         btCancel.Name = "btCancel"
         btCancel.Size = New Size(75, 23)
+        btCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         btCancel.TabIndex = 1001
         btCancel.Text = "Cancel"
         btCancel.UseVisualStyleBackColor = True
@@ -55,6 +55,17 @@ Public Class frmIOkCancel
         ShowIcon = False
         StartPosition = FormStartPosition.CenterParent
         ResumeLayout(False)
+    End Sub
+
+    ''' <summary>
+    ''' Buttons that the derived form left where this class put them go to the bottom right corner
+    ''' of the size the derived form gave the window (Mono does not move anchored controls when
+    ''' the window is resized while its layout is suspended, as InitializeComponent does).
+    ''' </summary>
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        If btCancel.Location = New Point(297, 130) Then btCancel.Location = New Point(ClientSize.Width - 12 - btCancel.Width, ClientSize.Height - 8 - btCancel.Height)
+        If btOK.Location = New Point(216, 130) Then btOK.Location = New Point(btCancel.Left - 6 - btOK.Width, btCancel.Top)
+        MyBase.OnLoad(e)
     End Sub
 
     ''' <summary>

@@ -114,13 +114,13 @@ Public Class frmIProperty
         '
         'gbOption
         '
-        gbOption.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         gbOption.Controls.Add(rbOptionAll)
         gbOption.Controls.Add(rbOptionElementOnly)
         gbOption.Controls.Add(rbOptionFolderOnly)
         gbOption.Location = New Point(8, 118)
         gbOption.Name = "gbOption"
         gbOption.Size = New Size(200, 38)
+        gbOption.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         gbOption.TabIndex = 999
         gbOption.TabStop = False
         gbOption.Text = "Apply to"
@@ -129,6 +129,12 @@ Public Class frmIProperty
         gbOption.ResumeLayout(False)
         gbOption.PerformLayout()
         ResumeLayout(False)
+    End Sub
+
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        ' Beside the buttons, wherever the derived form put them (see frmIOkCancel.OnLoad).
+        If gbOption.Location = New Point(8, 118) Then gbOption.Top = ClientSize.Height - 4 - gbOption.Height
+        MyBase.OnLoad(e)
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

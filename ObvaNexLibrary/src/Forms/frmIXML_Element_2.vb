@@ -35,12 +35,12 @@ Public Class frmIXML_Element_2
         SuspendLayout()
         dgvElements.AllowUserToAddRows = True
         dgvElements.AllowUserToDeleteRows = True
-        dgvElements.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         dgvElements.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
         dgvElements.Location = New Point(8, 8)
         dgvElements.Name = "dgvElements"
         dgvElements.RowHeadersWidth = 24
         dgvElements.Size = New Size(368, 316)
+        dgvElements.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         dgvElements.TabIndex = 0
         For Each Column As String In mColumns
             Dim GridColumn As DataGridViewColumn

@@ -19,13 +19,13 @@ Public Class frmMessageRemember
         lblMessage = New System.Windows.Forms.Label()
         chkDontRemember = New System.Windows.Forms.CheckBox()
         SuspendLayout()
-        lblMessage.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         lblMessage.Location = New Point(12, 12)
         lblMessage.Name = "lblMessage"
         lblMessage.Size = New Size(360, 84)
-        chkDontRemember.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
+        lblMessage.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         chkDontRemember.AutoSize = True
         chkDontRemember.Location = New Point(12, 104)
+        chkDontRemember.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         chkDontRemember.Name = "chkDontRemember"
         chkDontRemember.TabIndex = 0
         chkDontRemember.Text = "Do not show this message again"

@@ -22,16 +22,16 @@ Public Class frmSelectionInTree
         tvLibrary = New TreeView()
         btOther = New System.Windows.Forms.Button()
         SuspendLayout()
-        tvLibrary.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         tvLibrary.Location = New Point(8, 8)
         tvLibrary.Name = "tvLibrary"
         tvLibrary.Size = New Size(368, 376)
+        tvLibrary.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         tvLibrary.TabIndex = 0
-        btOther.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         btOther.DialogResult = System.Windows.Forms.DialogResult.Retry
         btOther.Location = New Point(8, 394)
         btOther.Name = "btOther"
         btOther.Size = New Size(120, 23)
+        btOther.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
         btOther.TabIndex = 1
         btOther.Text = "Other..."
         btOther.Visible = False
