@@ -24,6 +24,8 @@ Public Class frmSelectionInTree
         SuspendLayout()
         tvLibrary.Location = New Point(8, 8)
         tvLibrary.Name = "tvLibrary"
+        ' Picking a row must not change the table's selections.
+        tvLibrary.ActiveSelection = False
         tvLibrary.Size = New Size(368, 376)
         tvLibrary.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         tvLibrary.TabIndex = 0
