@@ -26,14 +26,14 @@ Public Class ArroundDefinition
     End Sub
 
     Protected mArround As Integer
-    ReadOnly Property DefaultArround() As Integer
+    ReadOnly Property DefaultArround() As Integer Implements ObvaNex.Library.IArround.DefaultArround
         Get
             Return mArround
         End Get
     End Property
 
     Protected sFormat As String
-    ReadOnly Property DefaultFormat() As String
+    ReadOnly Property DefaultFormat() As String Implements ObvaNex.Library.IArround.DefaultFormat
         Get
             Return sFormat
         End Get

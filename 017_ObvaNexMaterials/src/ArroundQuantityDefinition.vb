@@ -19,13 +19,13 @@ Public Class ArroundQuantityDefinition
         mMatSale = Mat
     End Sub
 
-    Public ReadOnly Property DefaultArround() As Integer
+    Public ReadOnly Property DefaultArround() As Integer Implements ObvaNex.Library.IArround.DefaultArround
         Get
             Return mDefaultArround
         End Get
     End Property
 
-    Public ReadOnly Property DefaultFormat() As String
+    Public ReadOnly Property DefaultFormat() As String Implements ObvaNex.Library.IArround.DefaultFormat
         Get
             If mDefaultArround > 0 Then
                 Return "# ##0." & New String("0", mDefaultArround) & ";- # ##0." & New String("0", mDefaultArround)

@@ -1,6 +1,7 @@
 <ComClass()>
 Partial Public Class ArticleDefinition
   Implements Library.IElementPrice
+  Implements Library.IElementCode
 #Region "Dim Global"
   Private mParent As ArticlesDefinition
   Private mMaterials As Materials_Class
@@ -106,14 +107,14 @@ Partial Public Class ArticleDefinition
     Return Me
 
   End Function
-  Public Function GetCodeProperty() As Library.Code
+  Public Function GetCodeProperty() As Library.Code Implements ObvaNex.Library.IElementCode.GetCodeProperty
     ' Returns Nothing while detached.
     Return If(mParent Is Nothing, Nothing, mParent.GetCodeProperty(Row.Item("Code")))
   End Function
-  Public Function GetRow() As Library.Row
+  Public Function GetRow() As Library.Row Implements ObvaNex.Library.IElementCode.GetRow
     Return Row
   End Function
-  Public ReadOnly Property IsFolder() As Boolean
+  Public ReadOnly Property IsFolder() As Boolean Implements ObvaNex.Library.IElementCode.IsFolder
     Get
       ' A detached article is never a folder, so the folder overrides in the setters apply only
       ' when attached.
@@ -138,12 +139,12 @@ Partial Public Class ArticleDefinition
   End Property
 #End Region
 #Region "Properties"
-  Public ReadOnly Property Code() As String
+  Public ReadOnly Property Code() As String Implements ObvaNex.Library.IElementCode.Code
     Get
       Return Row.Item("Code")
     End Get
   End Property
-  Public Property Reference() As String
+  Public Property Reference() As String Implements ObvaNex.Library.IElementPrice.Reference
     Get
       Return Row.Item("Reference")
     End Get
@@ -154,7 +155,7 @@ Partial Public Class ArticleDefinition
       Row.Item("Reference") = value
     End Set
   End Property
-  Public Property Title() As String
+  Public Property Title() As String Implements ObvaNex.Library.IElementPrice.Title
     Get
       Return Row.Item("Title")
     End Get
@@ -163,7 +164,7 @@ Partial Public Class ArticleDefinition
       Row.Item("Title") = value
     End Set
   End Property
-  Public Property Description() As String
+  Public Property Description() As String Implements ObvaNex.Library.IElementPrice.Description
     Get
       Return Row.Item("Description")
     End Get
@@ -172,7 +173,7 @@ Partial Public Class ArticleDefinition
       Row.Item("Description") = value
     End Set
   End Property
-  Public Property Hidden() As Boolean
+  Public Property Hidden() As Boolean Implements ObvaNex.Library.IElementPrice.Hidden
     Get
       Return Row.Item4("Hidden")
     End Get
@@ -181,7 +182,7 @@ Partial Public Class ArticleDefinition
       Row.Item("Hidden") = value
     End Set
   End Property
-  Public Property HiddenCode() As Boolean
+  Public Property HiddenCode() As Boolean Implements ObvaNex.Library.IElementPrice.HiddenCode
     Get
       Return Row.Item4("HiddenCode")
     End Get
@@ -190,7 +191,7 @@ Partial Public Class ArticleDefinition
       Row.Item("HiddenCode") = value
     End Set
   End Property
-  Public Property HiddenQty() As Boolean
+  Public Property HiddenQty() As Boolean Implements ObvaNex.Library.IElementPrice.HiddenQty
     Get
       Return Row.Item4("HiddenQty")
     End Get
@@ -204,7 +205,7 @@ Partial Public Class ArticleDefinition
     End Set
   End Property
 
-  Public Property HiddenPrice() As Boolean
+  Public Property HiddenPrice() As Boolean Implements ObvaNex.Library.IElementPrice.HiddenPrice
     Get
       Return Row.Item4("HiddenPrice")
     End Get
@@ -239,7 +240,7 @@ Partial Public Class ArticleDefinition
       Row.Item("Unit") = value
     End Set
   End Property
-  Public Property Price_Purchase() As Double
+  Public Property Price_Purchase() As Double Implements ObvaNex.Library.IElementPrice.Price_Purchase
     Get
       Return Row.Item3("Price_Purchase")
     End Get
@@ -586,7 +587,7 @@ Partial Public Class ArticleDefinition
       End Using
     End Set
   End Property
-  Public Property Quantity_Multiple() As Double
+  Public Property Quantity_Multiple() As Double Implements ObvaNex.Library.IElementPrice.Quantity_Multiple
     Get
       Return Row.Item3("Quantity_Multiple")
     End Get
@@ -637,11 +638,41 @@ Partial Public Class ArticleDefinition
       End Try
     End Using
   End Sub
-  Public Function GetLevel() As Integer
+  Public Function GetLevel() As Integer Implements ObvaNex.Library.IElementCode.GetLevel
     ' -1 marks a detached article.
     If mParent Is Nothing Then Return -1
     Return Library.Generals.GetLevelCode(Code, mParent.CodeDelimitation)
   End Function
+#End Region
+#Region "IElementPrice"
+  ''' <summary>
+  ''' A catalogue article is its own library element and is priced by one unit, so these members
+  ''' of IElementPrice answer for a quantity of one; their setters change nothing.
+  ''' </summary>
+  Private Property IElementPrice_CodeLibrary() As String Implements Library.IElementPrice.CodeLibrary
+    Get
+      Return Code
+    End Get
+    Set(ByVal value As String)
+    End Set
+  End Property
+  Private Property IElementPrice_Quantity() As Double Implements Library.IElementPrice.Quantity
+    Get
+      Return 1
+    End Get
+    Set(ByVal value As Double)
+    End Set
+  End Property
+  Private ReadOnly Property IElementPrice_Quantity_Total() As Double Implements Library.IElementPrice.Quantity_Total
+    Get
+      Return 1
+    End Get
+  End Property
+  Private ReadOnly Property IElementPrice_Price_Total() As Double Implements Library.IElementPrice.Price_Total
+    Get
+      Return Price_Unit
+    End Get
+  End Property
 #End Region
 #Region "Private"
   Private Function GetPrice_Rounded(ByVal Value As Double) As Double

@@ -36,7 +36,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' released below. After Dispose, any member that touches sData, mSelections or mParent fails
     ''' with a NullReferenceException.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
@@ -59,22 +59,22 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     End Sub
 
 #Region "Definition général"
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements ObvaNex.Library.IElements(Of ArticleDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
     End Property
-    Public ReadOnly Property Count() As Integer
+    Public ReadOnly Property Count() As Integer Implements ObvaNex.Library.IElements(Of ArticleDefinition).Count
         Get
             Return sData.Count
         End Get
@@ -83,16 +83,16 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' Built from the current key list, so the result depends on the articles present at the time
     ''' of the call.
     ''' </summary>
-    Public Function GetCodeProperty(ByVal Code As String) As Code
+    Public Function GetCodeProperty(ByVal Code As String) As Code Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetCodeProperty
         Return New Code(Keys, Code, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
     End Function
-    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String()
+    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String() Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetKeys
         Return sData.GetKeys(Filters)
     End Function
     ''' <summary>
     ''' Returns -1 for an empty table as well as for an unknown code.
     ''' </summary>
-    Public Function IndexOf(ByVal Code As String) As Integer
+    Public Function IndexOf(ByVal Code As String) As Integer Implements ObvaNex.Library.IElements(Of ArticleDefinition).IndexOf
         Dim Keys() As String = sData.Keys
         If Keys Is Nothing OrElse Keys.Length = 0 Then Return -1
         Return Array.IndexOf(Keys, Code)
@@ -100,7 +100,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' Returns Nothing for an unknown code. Each call builds a new ArticleDefinition over the row.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal Code As String) As ArticleDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As ArticleDefinition Implements ObvaNex.Library.IElements(Of ArticleDefinition).Item
         Get
             Dim TRows As Row
             TRows = sData.Rows(Code)
@@ -108,17 +108,17 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
             Return New ArticleDefinition(Me, TRows)
         End Get
     End Property
-    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String
+    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetStringValue
         'Renvois le libellé de l'enregistrement trouvé
         Return sData.Rows(Code, NameOfColumn).ToString
     End Function
-    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double
+    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetDoubleValue
         Return GetDouble(sData.Rows(Code, NameOfColumn))
     End Function
-    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer
+    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetIntegerValue
         Return GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements ObvaNex.Library.IElements(Of ArticleDefinition).Keys
         Get
             Return sData.Keys
         End Get
@@ -133,7 +133,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
             Return mParent
         End Get
     End Property
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements ObvaNex.Library.IElements(Of ArticleDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
@@ -143,7 +143,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' RefreshAsynch, where an unhandled exception would end the process. Callers never see a
     ''' failure.
     ''' </summary>
-    Public Sub Refresh()
+    Public Sub Refresh() Implements ObvaNex.Library.IElements(Of ArticleDefinition).Refresh
         Try
             'Actualise les données
             sData.Refresh()
@@ -158,7 +158,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' Only one background refresh is tracked. A thread still in the Running state is aborted and
     ''' replaced by a new thread running Refresh.
     ''' </summary>
-    Public Sub RefreshAsynch()
+    Public Sub RefreshAsynch() Implements ObvaNex.Library.IElements(Of ArticleDefinition).RefreshAsynch
         'tResfreshAsynch s'il est en cours d'éxecution
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
@@ -171,7 +171,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' True when no background refresh was started or its thread is no longer in the Running state.
     ''' </summary>
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of ArticleDefinition).IsSynch
         Get
             'Si la tache synchrone n'éxiste pas
             If tResfreshAsynch Is Nothing Then Return True
@@ -184,7 +184,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' Blocks the caller until a running background refresh ends, and returns at once otherwise.
     ''' </summary>
-    Public Sub WaitSynch()
+    Public Sub WaitSynch() Implements ObvaNex.Library.IElements(Of ArticleDefinition).WaitSynch
         'Si la tache asynchrone existe et qu'elle est en cours d'éxecution
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = ThreadState.Running Then
@@ -193,7 +193,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
             End If
         End If
     End Sub
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements ObvaNex.Library.IElementsSelections(Of ArticleDefinition).Selections
         Get
             Return mSelections
         End Get
@@ -201,20 +201,20 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' Returns the selections typed as Object for COM callers.
     ''' </summary>
-    Public Function GetSelectionsCOM() As Object
+    Public Function GetSelectionsCOM() As Object Implements ObvaNex.Library.IElementsSelections(Of ArticleDefinition).GetSelectionsCOM
         Return mSelections
     End Function
 #End Region
 
 #Region "Modification"
-    Public Sub Add(ByVal Code As String)
+    Public Sub Add(ByVal Code As String) Implements ObvaNex.Library.IElements(Of ArticleDefinition).Add
         Me.Add(New ArticleDefinition(mParent, Code, Nothing))
     End Sub
     ''' <summary>
     ''' The read-only check comes before the null check, so a read-only table reports that error
     ''' even for Nothing.
     ''' </summary>
-    Public Sub Add(ByRef NewItem As ArticleDefinition)
+    Public Sub Add(ByRef NewItem As ArticleDefinition) Implements ObvaNex.Library.IElements(Of ArticleDefinition).Add
         Dim TCode As String
 
         'Vérifie que la table soit disponible en écriture
@@ -241,7 +241,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' Throws RECORD_NONE_RECORD on an empty table and RECORD_NOT_FOUND when nothing matched. Links
     ''' are removed first, then the rows, then the selection entries.
     ''' </summary>
-    Public Sub Remove(ByVal Code As String)
+    Public Sub Remove(ByVal Code As String) Implements ObvaNex.Library.IElements(Of ArticleDefinition).Remove
         Dim Keys() As String, mKeys As New List(Of String)
 
         'Vérifie que la table soit disponible en écriture
@@ -303,7 +303,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         RefreshControlView()
     End Sub
 
-    Public Sub Remove(ByRef ThisItem As ArticleDefinition)
+    Public Sub Remove(ByRef ThisItem As ArticleDefinition) Implements ObvaNex.Library.IElements(Of ArticleDefinition).Remove
         Dim Code As String
 
         'Traite le paramétre comme une chaine de caractères
@@ -348,7 +348,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' Supplier links are copied by default.
     ''' </summary>
-    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String) Implements ObvaNex.Library.IElements(Of ArticleDefinition).DuplicateCode
         DuplicateCode(Code, ToCode, True)
     End Sub
     Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String, ByVal IncludeContractor As Boolean) Implements IElementsPrice(Of ArticleDefinition).DuplicateCode
@@ -401,7 +401,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         'Actualise tous les contrôles liés au contener
         RefreshControlView()
     End Sub
-    Public Sub ShiftCode(ByVal Code As String)
+    Public Sub ShiftCode(ByVal Code As String) Implements ObvaNex.Library.IElements(Of ArticleDefinition).ShiftCode
         'Vérifie que la table soit disponible en écriture
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.LIBRARY_UNABLE_MODIFTAION_READ_ONLY)
         'Obtention de toutes les clés à changer de codes
@@ -522,7 +522,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' Result.Keys are the old codes and its values are the new ones. The rows are renamed first,
     ''' then the links, and then the new parent is turned into a folder.
     ''' </summary>
-    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements ObvaNex.Library.IElements(Of ArticleDefinition).ChangeCode
         'Vérifie que la table soit disponible en écriture
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.LIBRARY_UNABLE_MODIFTAION_READ_ONLY)
         'Obtention de toutes les clés à changer de codes
@@ -690,7 +690,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' A clone is returned, so changes made by the caller do not alter the stored layout. Defaults
     ''' are applied only when the layout defines no grid column.
     ''' </summary>
-    Public Function GetLayout() As TableViewStyle.ViewStyle
+    Public Function GetLayout() As TableViewStyle.ViewStyle Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetLayout
         Dim Tmp As TableViewStyle.ViewStyle = sData.Layout.Clone
         If Tmp Is Nothing Then Tmp = New TableViewStyle.ViewStyle
         If Tmp.Data.Grid.Columns.Count = 0 Then
@@ -709,7 +709,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         CView.Initialize(sData, mParent.Plugin.ArroundPrice, mParent.Plugin.ArroundQuantity, mParent.Plugin.ArroundRate, mSelections)
         If mUpdateControlView.IndexOf(CView) < 0 Then mUpdateControlView.Add(CView)
     End Sub
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements ObvaNex.Library.IElements(Of ArticleDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
     Public Sub SetToCollectorView(ByRef CView As CollectorView)
@@ -718,7 +718,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         ' For a collector, its tree view is what gets registered and refreshed.
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements ObvaNex.Library.IElements(Of ArticleDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
     ''' <summary>
@@ -742,14 +742,14 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
             If Not mParent.Works Is Nothing AndAlso Not mParent.Works.sDataArticlesLink Is Nothing Then mParent.Works.sDataArticlesLink.Refresh()
         End If
     End Sub
-    Friend Function GetUpdateControlView() As ControlToView()
+    Friend Function GetUpdateControlView() As ControlToView() Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetUpdateControlView
         Return mUpdateControlView.ToArray
     End Function
     ''' <summary>
     ''' Replaces all registered views, and Nothing clears the list. Each entry is initialized and
     ''' refreshed at once, so no entry may be Nothing.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView) Implements ObvaNex.Library.IElements(Of ArticleDefinition).SetUpdateControlView
         'Remise à zéro
         mUpdateControlView.Clear()
         'Si aucun contrôles attache le contener 
@@ -767,7 +767,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' Returns a copy of the table columns, completed with the standard article columns the table
     ''' lacks. A column already in the table keeps its own definition.
     ''' </summary>
-    Public Function GetColumns() As Library.Columns
+    Public Function GetColumns() As Library.Columns Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetColumns
         Dim Columns As New Library.Columns(sData.Columns.NameOfTable)
 
         'Ajout des colonnes par défaut
@@ -979,13 +979,13 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' <summary>
     ''' These helpers use the table's own delimiter.
     ''' </summary>
-    Public Function GetEndCode(ByVal Code As String) As String
+    Public Function GetEndCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetEndCode
         Return Generals.GetEndCode(Code, sData.CodeDelimitation)
     End Function
-    Public Function GetFormatedCode(ByVal Code As String) As String
+    Public Function GetFormatedCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetFormatedCode
         Return MakeFormatCode(Code, sData)
     End Function
-    Public Function GetParentCode(ByVal Code As String) As String
+    Public Function GetParentCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of ArticleDefinition).GetParentCode
         Return Generals.GetParentCode(Code, sData.CodeDelimitation)
     End Function
 #End Region

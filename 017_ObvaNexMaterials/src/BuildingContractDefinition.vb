@@ -109,7 +109,7 @@ Imports ObvaNex.Library
     ''' Returns Nothing for an unknown code rather than throwing. Each call wraps the row in a
     ''' new line object, which the caller owns.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal Code As String) As BuildingContract_Line Implements _BuildingContractDefinition.Item
+    Default Public ReadOnly Property Item(ByVal Code As String) As BuildingContract_Line Implements _BuildingContractDefinition.Item, ObvaNex.Library.IElements(Of BuildingContract_Line).Item
         Get
             Dim sTmp As Row = Me.sData.Rows(Code)
             If sTmp Is Nothing Then Return Nothing
@@ -206,7 +206,7 @@ Imports ObvaNex.Library
         End Get
     End Property
 
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements ObvaNex.Library.IElementsSelections(Of BuildingContract_Line).Selections
         Get
             Return Me.mSelections
         End Get
@@ -231,7 +231,7 @@ Imports ObvaNex.Library
     ''' code is passed through GeneralsMat.AddCode against the current keys and code format
     ''' before the row is stored.
     ''' </summary>
-    Public Sub Add(ByRef NewItem As BuildingContract_Line)
+    Public Sub Add(ByRef NewItem As BuildingContract_Line) Implements ObvaNex.Library.IElements(Of BuildingContract_Line).Add
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.TableReadOnly)
         If NewItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.ParameterIsNothing, New Object() {"NewItem"})
 
@@ -278,7 +278,7 @@ Imports ObvaNex.Library
         Me.RefreshControlView()
     End Sub
 
-    Public Sub Remove(ByRef ThisItem As BuildingContract_Line)
+    Public Sub Remove(ByRef ThisItem As BuildingContract_Line) Implements ObvaNex.Library.IElements(Of BuildingContract_Line).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.ParameterIsNothing, New Object() {"ThisItem"})
 
         Dim mCode As String = ThisItem.Code

@@ -1,6 +1,7 @@
 <ComClass()>
 Public Class BuildingContract_Line
 Implements Library.IElementDescription
+Implements Library.IElementCode
 
     Private mParent As BuildingContractDefinition
     Private Row As Library.Row
@@ -61,7 +62,7 @@ Implements Library.IElementDescription
     ''' After Dispose the row is gone, so properties fail and GetRow returns Nothing. The instance
     ''' must not be used again.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
 
         If Row IsNot Nothing Then
             Row.Dispose()
@@ -96,21 +97,21 @@ Implements Library.IElementDescription
     Public Function ToObject() As Object
         Return Me
     End Function
-    Function GetCodeProperty() As Library.Code
+    Function GetCodeProperty() As Library.Code Implements ObvaNex.Library.IElementCode.GetCodeProperty
         If mParent Is Nothing Then
             Return Nothing
         Else
             Return mParent.GetCodeProperty(Row("Code"))
         End If
     End Function
-    Function GetRow() As Library.Row
+    Function GetRow() As Library.Row Implements ObvaNex.Library.IElementCode.GetRow
         Return Row
     End Function
 #End Region
 
 #Region "Propriétés"
 #Region "Read-Only"
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements ObvaNex.Library.IElementCode.Code
         Get
             Return Row("Code")
         End Get
@@ -118,7 +119,7 @@ Implements Library.IElementDescription
     ''' <summary>
     ''' True for a line attached to the catalogue's building contract.
     ''' </summary>
-    ReadOnly Property IsFolder() As Boolean
+    ReadOnly Property IsFolder() As Boolean Implements ObvaNex.Library.IElementCode.IsFolder
         Get
             Return mParent IsNot Nothing
         End Get
@@ -137,7 +138,7 @@ Implements Library.IElementDescription
 
 #End Region
 
-    Public Property Description() As String
+    Public Property Description() As String Implements ObvaNex.Library.IElementDescription.Description
         Get
             Return Row("Description")
         End Get
@@ -187,7 +188,7 @@ Implements Library.IElementDescription
         End Set
     End Property
 
-    Public Property Title() As String
+    Public Property Title() As String Implements ObvaNex.Library.IElementDescription.Title
         Get
             Return Row("Title")
         End Get
@@ -228,7 +229,7 @@ Implements Library.IElementDescription
 #End Region
 
 #Region "Propriétés Mutualisées"
-    Function GetLevel() As Integer
+    Function GetLevel() As Integer Implements ObvaNex.Library.IElementCode.GetLevel
         ' A detached line has no delimiter to count levels with, so -1 marks it.
         If mParent Is Nothing Then
             Return -1

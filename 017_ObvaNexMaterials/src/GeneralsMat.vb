@@ -206,7 +206,7 @@ Friend Module GeneralsMat
     ''' </summary>
     Friend Sub ShiftCode(ByRef mKeys() As String, ByVal CodeDelimitation As String, _
                          ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean, _
-                         ByVal Code As String, ByRef Result As Library.CopyDefinition, ByRef CodeRemember As String)
+                         ByVal Code As String, ByRef Result As Library.CopyDefinition, Optional ByRef CodeRemember As String = Nothing)
         Dim LstCodeForUpdate As String
         Dim LstNewCode1 As String
         Dim lstNewCode As String

@@ -4,6 +4,8 @@ Imports ObvaNex.Library.Translation
 <ComClass()>
 Partial Public Class TechnicalSpecificationDefinition
     Implements ObvaNex.Library.IElementDescription
+    Implements ObvaNex.Library.IElementCode
+    Implements ObvaNex.Library.IElementHidden
     '_______________________________________________ [LOCAL VARIABLES]
     Private mParent As TechnicalSpecificationsDefinition
     Private Row As Row
@@ -37,7 +39,7 @@ Partial Public Class TechnicalSpecificationDefinition
         CheckRow()
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
         If Me.Row Is Nothing = False Then
             ' The entry disposes the row it holds, including a row handed in by the parent, so
             ' that row must not be used after Dispose.
@@ -67,14 +69,14 @@ Partial Public Class TechnicalSpecificationDefinition
             Return Me.Row("Code")
         End Get
     End Property
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements ObvaNex.Library.IElementCode.GetCodeProperty
         If Me.mParent Is Nothing Then Return Nothing
         Return Me.mParent.GetCodeProperty(Me.Row("Code"))
     End Function
-    Public Function GetRow() As Row
+    Public Function GetRow() As Row Implements ObvaNex.Library.IElementCode.GetRow
         Return Me.Row
     End Function
-    Public ReadOnly Property IsFolder As Boolean
+    Public ReadOnly Property IsFolder As Boolean Implements ObvaNex.Library.IElementCode.IsFolder
         Get
             ' Without a parent there are no sibling codes to compare, so this returns Nothing,
             ' which converts to False for a Boolean.
@@ -124,7 +126,7 @@ Partial Public Class TechnicalSpecificationDefinition
         End Set
     End Property
 
-    Public Property Reference As String Implements ObvaNex.Library.IElementCode.Reference
+    Public Property Reference As String Implements ObvaNex.Library.IElementDescription.Reference
         Get
             Return Me.Row("Reference")
         End Get
@@ -144,7 +146,7 @@ Partial Public Class TechnicalSpecificationDefinition
         End Set
     End Property
 
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements ObvaNex.Library.IElementCode.GetLevel
         ' -1 means there is no parent; otherwise the level comes from the code split by the
         ' parent's delimitation.
         If Me.mParent Is Nothing Then Return -1

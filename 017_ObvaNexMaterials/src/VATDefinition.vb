@@ -49,7 +49,7 @@ Public Class VATDefinition
     '' Distrugge l'istanza
     '' </summary>
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
         ' After Dispose, Row is Nothing and members that read it will fail.
         If Row IsNot Nothing Then Row.Dispose() : Row = Nothing
         mParent = Nothing

@@ -70,13 +70,13 @@ Public Class VATsDefinition
     ''' Nothing gives False, so no check is reported until CheckTableBegin runs.
     ''' </summary>
     Dim mInCheckingTable As Boolean = Nothing
-    Public ReadOnly Property InCheckingTable() As Boolean Implements IElements(Of VATDefinition).InCheckingTable
+    Public ReadOnly Property InCheckingTable() As Boolean
         Get
             Return mInCheckingTable
         End Get
     End Property
 
-    Public Sub CheckTableBegin() Implements _VATsDefinition.CheckTableBegin, IElements(Of VATDefinition).CheckTableBegin
+    Public Sub CheckTableBegin() Implements _VATsDefinition.CheckTableBegin
         ' Any check still running is ended first, so only one check thread is tracked at a time.
         If Not thCheck Is Nothing Then CheckTableEnd()
 
@@ -86,7 +86,7 @@ Public Class VATsDefinition
         thCheck = New Thread(AddressOf CheckTable)
         thCheck.Start()
     End Sub
-    Public Sub CheckTableEnd() Implements _VATsDefinition.CheckTableEnd, IElements(Of VATDefinition).CheckTableEnd
+    Public Sub CheckTableEnd() Implements _VATsDefinition.CheckTableEnd
         If Not thCheck Is Nothing Then
             If thCheck.ThreadState = ThreadState.Running Then thCheck.Abort()
             thCheck = Nothing
@@ -141,19 +141,19 @@ Public Class VATsDefinition
 #Region "Propiedades"
     '-------------------------------------------------------------------------------------------------------------
 #Region "Code Propertys"
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements _VATsDefinition.AutoResizeCodeFormat
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements _VATsDefinition.AutoResizeCodeFormat, ObvaNex.Library.IElements(Of VATDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
-    Public ReadOnly Property CodeDelimitation() As String Implements _VATsDefinition.CodeDelimitation
+    Public ReadOnly Property CodeDelimitation() As String Implements _VATsDefinition.CodeDelimitation, ObvaNex.Library.IElements(Of VATDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
-    Public ReadOnly Property CodeFormat() As String Implements _VATsDefinition.CodeFormat
+    Public ReadOnly Property CodeFormat() As String Implements _VATsDefinition.CodeFormat, ObvaNex.Library.IElements(Of VATDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
@@ -195,7 +195,7 @@ Public Class VATsDefinition
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
-    Default Public ReadOnly Property Item(ByVal Code As String) As VATDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As VATDefinition Implements ObvaNex.Library.IElements(Of VATDefinition).Item
         Get
             ' An empty or missing code is looked up as -1 instead of being passed to CInt, which
             ' throws on an empty string.
@@ -235,13 +235,13 @@ Public Class VATsDefinition
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
-    Public ReadOnly Property [ReadOnly]() As Boolean Implements _VATsDefinition.ReadOnly
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements _VATsDefinition.ReadOnly, ObvaNex.Library.IElements(Of VATDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements ObvaNex.Library.IElementsSelections(Of VATDefinition).Selections
         Get
             Return mSelections
         End Get
@@ -282,7 +282,7 @@ Public Class VATsDefinition
         'Lanzamos el hilo.
         tResfreshAsynch.Start()
     End Sub
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of VATDefinition).IsSynch
         Get
             ' True when no refresh thread exists or it is no longer in the Running state.
             Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> ThreadState.Running
@@ -316,7 +316,7 @@ Public Class VATsDefinition
         Add(New VATDefinition(mParent, CInt(Code), Nothing))
     End Sub
     '-------------------------------------------------------------------------------------------------------------
-    Public Sub Add(ByRef NewItem As VATDefinition)
+    Public Sub Add(ByRef NewItem As VATDefinition) Implements ObvaNex.Library.IElements(Of VATDefinition).Add
         ' Adding to a read-only table is refused before the item is checked.
         If sData.ReadOnly Then Throw New ExceptionTranslated(52346)
         If NewItem Is Nothing Then Throw New ExceptionTranslated(52308, "NewItem")
@@ -349,7 +349,7 @@ Public Class VATsDefinition
         Next
     End Sub
     '-------------------------------------------------------------------------------------------------------------
-    Public Sub Remove(ByRef ThisItem As VATDefinition)
+    Public Sub Remove(ByRef ThisItem As VATDefinition) Implements ObvaNex.Library.IElements(Of VATDefinition).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(52308, "ThisItem")
 
         Remove(ThisItem.Code, 0)
@@ -557,7 +557,7 @@ Public Class VATsDefinition
     ''' Replaces the registered views. Each one is rebound to this data and selection and then
     ''' refreshed.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls As ObvaNex.Library.ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As ObvaNex.Library.ControlToView()) Implements ObvaNex.Library.IElements(Of VATDefinition).SetUpdateControlView
         mUpdateControlView.Clear()
         If Not Controls Is Nothing AndAlso Controls.Length > 0 Then mUpdateControlView.AddRange(Controls)
 

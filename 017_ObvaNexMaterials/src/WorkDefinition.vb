@@ -3,6 +3,7 @@ Imports ObvaNex.Library
 <ComClass()> _
 Public Class WorkDefinition
     Implements IElementPriceRate
+    Implements IElementCode
 
     ''' <summary>
     ''' Builds a work bound to its collection. Parent and Materials must be set before CheckRow,
@@ -84,7 +85,7 @@ Public Class WorkDefinition
     ''' Releases the row and links and drops the parent reference. The instance is unusable
     ''' afterwards.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
         If Not Row Is Nothing Then
             Row.Dispose()
             Row = Nothing
@@ -193,19 +194,19 @@ Public Class WorkDefinition
     ''' <summary>
     ''' Nothing for a detached work.
     ''' </summary>
-    Public Function GetCodeProperty() As Code
+    Public Function GetCodeProperty() As Code Implements ObvaNex.Library.IElementCode.GetCodeProperty
         If mParent Is Nothing Then Return Nothing
         Return mParent.GetCodeProperty(Row.Item("Code"))
     End Function
 
-    Public Function GetRow() As Row
+    Public Function GetRow() As Row Implements ObvaNex.Library.IElementCode.GetRow
         Return Row
     End Function
 
     ''' <summary>
     ''' Always False without a parent, so every folder coercion below is skipped for detached works.
     ''' </summary>
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements ObvaNex.Library.IElementCode.IsFolder
         Get
             If mParent Is Nothing Then Return False
             Return Generals.IsFolder(mParent.Keys, Row.Item("Code"), mParent.CodeDelimitation)
@@ -328,7 +329,7 @@ Public Class WorkDefinition
         End Set
     End Property
 
-    Public ReadOnly Property BuildingContract_Code() As String
+    Public ReadOnly Property BuildingContract_Code() As String Implements ObvaNex.Library.IElementPriceRate.BuildingContract_Code
         Get
             If Not Row.ContainsKey("BuildingContract_CodeAffected") Then Return ""
             If Not Row.ContainsKey("BuildingContract_CodeEnd") Then Return ""
@@ -1179,7 +1180,7 @@ Public Class WorkDefinition
     ''' <summary>
     ''' Returns -1 for a detached work.
     ''' </summary>
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements ObvaNex.Library.IElementCode.GetLevel
         If mParent Is Nothing Then Return -1
         Return Generals.GetLevelCode(Code, mParent.CodeDelimitation)
     End Function

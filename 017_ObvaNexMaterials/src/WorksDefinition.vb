@@ -109,17 +109,17 @@ Public Class WorksDefinition
 
 #Region "Properties"
 #Region "Columns"
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements ObvaNex.Library.IElements(Of WorkDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements ObvaNex.Library.IElements(Of WorkDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements ObvaNex.Library.IElements(Of WorkDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
@@ -137,7 +137,7 @@ Public Class WorksDefinition
             Return sData.Count
         End Get
     End Property
-    Public Function GetCodeProperty(Code As String) As ObvaNex.Library.Code
+    Public Function GetCodeProperty(Code As String) As ObvaNex.Library.Code Implements ObvaNex.Library.IElements(Of WorkDefinition).GetCodeProperty
         Dim mKeys() As String = Keys
         Return New ObvaNex.Library.Code(mKeys, Code, Me.CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
     End Function
@@ -148,7 +148,7 @@ Public Class WorksDefinition
     ''' Returns the position of Code in the current key order. Returns -1 both when the table has no
     ''' keys and when Code is not found.
     ''' </summary>
-    Public Function IndexOf(ByVal Code As String) As Integer
+    Public Function IndexOf(ByVal Code As String) As Integer Implements ObvaNex.Library.IElements(Of WorkDefinition).IndexOf
         Dim mKeys() As String = sData.Keys
         If mKeys Is Nothing OrElse mKeys.Length = 0 Then Return -1
         Return Array.IndexOf(mKeys, Code)
@@ -167,13 +167,13 @@ Public Class WorksDefinition
             Return New WorkDefinition(Me, mRow)
         End Get
     End Property
-    Public Function GetStringValue(Code As String, NameOfColumn As String) As String
+    Public Function GetStringValue(Code As String, NameOfColumn As String) As String Implements ObvaNex.Library.IElements(Of WorkDefinition).GetStringValue
         Return sData.Rows(Code, NameOfColumn).ToString
     End Function
-    Public Function GetDoubleValue(Code As String, NameOfColumn As String) As Double
+    Public Function GetDoubleValue(Code As String, NameOfColumn As String) As Double Implements ObvaNex.Library.IElements(Of WorkDefinition).GetDoubleValue
         Return Generals.GetDouble(sData.Rows(Code, NameOfColumn))
     End Function
-    Public Function GetIntegerValue(Code As String, NameOfColumn As String) As Integer
+    Public Function GetIntegerValue(Code As String, NameOfColumn As String) As Integer Implements ObvaNex.Library.IElements(Of WorkDefinition).GetIntegerValue
         Return Generals.GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
     Public ReadOnly Property Keys() As String() Implements ObvaNex.Library.IElements(Of WorkDefinition).Keys
@@ -205,12 +205,12 @@ Public Class WorksDefinition
 #End Region
 
 #Region "Selections"
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements ObvaNex.Library.IElementsSelections(Of WorkDefinition).Selections
         Get
             Return mSelections
         End Get
     End Property
-    Public Function GetSelectionsCOM() As Object
+    Public Function GetSelectionsCOM() As Object Implements ObvaNex.Library.IElementsSelections(Of WorkDefinition).GetSelectionsCOM
         Return mSelections
     End Function
 #End Region
@@ -319,7 +319,7 @@ Public Class WorksDefinition
         mSelections.Remove(Code)
         RefreshControlView()
     End Sub
-    Public Overloads Sub Remove(ByRef Code() As String) Implements ObvaNex.Library.IElements(Of WorkDefinition).Remove
+    Public Overloads Sub Remove(ByRef Code() As String)
         If sData.ReadOnly = True Then Throw New ExceptionTranslated(Translation.Message.ReadOnly_unauthorized)
 
         Dim mKeys() As String = sData.Keys
@@ -369,7 +369,7 @@ Public Class WorksDefinition
     ''' Renames Code to ToCode. cResult maps each old code to its new code, and may hold more than
     ''' one entry.
     ''' </summary>
-    Public Sub ChangeCode(Code As String, ToCode As String)
+    Public Sub ChangeCode(Code As String, ToCode As String) Implements ObvaNex.Library.IElements(Of WorkDefinition).ChangeCode
         If sData.ReadOnly = True Then Throw New ExceptionTranslated(Translation.Message.ReadOnly_unauthorized)
 
         Dim Keys() As String = sData.Keys
@@ -469,7 +469,7 @@ Public Class WorksDefinition
     ''' Same steps as ChangeCode, but GeneralsMat.ShiftCode builds the old-to-new map from Code
     ''' alone.
     ''' </summary>
-    Public Sub ShiftCode(Code As String)
+    Public Sub ShiftCode(Code As String) Implements ObvaNex.Library.IElements(Of WorkDefinition).ShiftCode
         If sData.ReadOnly = True Then Throw New ExceptionTranslated(Translation.Message.ReadOnly_unauthorized)
 
         Dim Keys() As String = sData.Keys
@@ -780,7 +780,7 @@ Public Class WorksDefinition
     ''' Defaults are applied only when the layout defines no grid columns. Otherwise it is returned
     ''' as stored.
     ''' </summary>
-    Public Function GetLayout() As ViewStyle
+    Public Function GetLayout() As ViewStyle Implements ObvaNex.Library.IElements(Of WorkDefinition).GetLayout
         Dim mLayout As ViewStyle = sData.Layout.Clone
         If mLayout Is Nothing Then mLayout = New ViewStyle
         If mLayout.Data.Grid.Columns.Count = 0 Then
@@ -797,7 +797,7 @@ Public Class WorksDefinition
     ''' Returns the table's columns, plus any expected work column the table lacks. Callers can rely
     ''' on these names being present.
     ''' </summary>
-    Public Function GetColumns() As Columns
+    Public Function GetColumns() As Columns Implements ObvaNex.Library.IElements(Of WorkDefinition).GetColumns
         Dim mColumn As Column
 
         Dim mResult As New Columns(sData.Columns.NameOfTable)
@@ -896,13 +896,13 @@ Public Class WorksDefinition
 #End Region
 
 #Region "GetFormatedCode"
-    Public Function GetEndCode(ByVal Code As String) As String
+    Public Function GetEndCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of WorkDefinition).GetEndCode
         Return Generals.GetEndCode(Code, Me.sData.CodeDelimitation)
     End Function
-    Public Function GetFormatedCode(ByVal Code As String) As String
+    Public Function GetFormatedCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of WorkDefinition).GetFormatedCode
         Return Generals.MakeFormatCode(Code, sData)
     End Function
-    Public Function GetParentCode(ByVal Code As String) As String
+    Public Function GetParentCode(ByVal Code As String) As String Implements ObvaNex.Library.IElements(Of WorkDefinition).GetParentCode
         Return Generals.GetParentCode(Code, Me.sData.CodeDelimitation)
     End Function
 #End Region
@@ -921,7 +921,7 @@ Public Class WorksDefinition
     ''' Overload for callers holding an Object. Anything other than a ControlToView or Nothing fails
     ''' the cast.
     ''' </summary>
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements ObvaNex.Library.IElements(Of WorkDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
     Public Sub SetToCollectorView(ByRef CView As CollectorView)
@@ -931,7 +931,7 @@ Public Class WorksDefinition
         ' The collector's tree view is what gets registered and refreshed.
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements ObvaNex.Library.IElements(Of WorkDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
 
@@ -957,14 +957,14 @@ Public Class WorksDefinition
         End If
     End Sub
 
-    Friend Function GetUpdateControlView() As ControlToView()
+    Friend Function GetUpdateControlView() As ControlToView() Implements ObvaNex.Library.IElements(Of WorkDefinition).GetUpdateControlView
         Return mUpdateControlView.ToArray
     End Function
     ''' <summary>
     ''' Replaces the registered views, then initializes and refreshes each one. Unlike
     ''' RefreshControlView, this loop does not skip Nothing entries, so Controls must not hold any.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView) Implements ObvaNex.Library.IElements(Of WorkDefinition).SetUpdateControlView
         mUpdateControlView.Clear()
         If Controls IsNot Nothing AndAlso Controls.Length > 0 Then mUpdateControlView.AddRange(Controls)
 
