@@ -22,6 +22,10 @@ Public Class ValueDefinition
             Return CBool(Value)
         End Get
     End Property
+    ''' <summary>The value as a number (017's articles and works read their prices so).</summary>
+    Public Function ToDouble() As Double
+        Return Generals.GetDouble(Value)
+    End Function
     ''' <summary>The value as text.</summary>
     Public Overrides Function ToString() As String
         Return Value1
@@ -130,11 +134,14 @@ Public Class FilterDefinition
         SubFilter = New FiltersDefinition(Columns)
     End Sub
 
-    Public ReadOnly Property Value1() As String
+    Public Property Value1() As String
         Get
             If Value Is Nothing OrElse Value Is DBNull.Value Then Return ""
             Return CStr(Value)
         End Get
+        Set(ByVal value As String)
+            Me.Value = value
+        End Set
     End Property
 
     ''' <summary>
@@ -216,6 +223,10 @@ Public Class FiltersDefinition
         Dim NewFilter As New FilterDefinition(mColumns, Condition, NameOfColumn, [Operator], Value)
         mList.Add(NewFilter)
         Return NewFilter
+    End Function
+    ''' <summary>A column that must equal Value.</summary>
+    Public Function Add(ByVal NameOfColumn As String, ByVal Value As Object) As FilterDefinition
+        Return Add(FilterCondition.And, NameOfColumn, FilterOperator.Equal, Value)
     End Function
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As FilterDefinition
@@ -349,6 +360,19 @@ Public Class SelectionsDefinition
         mList.Remove(Code)
         For Each Child As String In ChildrenOf(Code)
             mList.Remove(Child)
+        Next
+    End Sub
+    Public Sub Remove(ByVal Codes() As String)
+        For Each Code As String In Codes
+            Remove(Code)
+        Next
+    End Sub
+    ''' <summary>Selects every code of the table.</summary>
+    Public Sub SelectAll()
+        Dim Table As ITable1 = TryCast(mData, ITable1)
+        If Table Is Nothing OrElse Table.Keys Is Nothing Then Return
+        For Each Code As String In Table.Keys
+            mList.Item(Code) = SelectionType.Selected
         Next
     End Sub
     Public Sub DeSelectAll()
