@@ -137,6 +137,16 @@ Public Module Generals
     End Function
 
     ''' <summary>
+    ''' The code in the format of the table (its delimiter, format and resizing).
+    ''' </summary>
+    Public Function MakeFormatCode(ByVal Code As String, ByVal Table As ITable1) As String
+        Return MakeFormatCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
+    End Function
+    Public Function MakeFormatCode(ByVal Parts() As String, ByVal Table As ITable1) As String()
+        Return MakeFormatCode(Parts, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
+    End Function
+
+    ''' <summary>
     ''' The code that follows this one at its level, formatted ("01.002" gives "01.003"; the seed
     ''' "01.0" gives the first child "01.001", "99" gives "100" where the format may grow). With
     ''' Numeric, the end code is read as a number.
@@ -146,6 +156,13 @@ Public Module Generals
         Dim EndCode As String = GetNextValeur(GetEndCode(Code, CodeDelimitation), True, Numeric, True)
         If Parent.Length > 0 Then EndCode = Parent & CodeDelimitation & EndCode
         Return MakeFormatCode(EndCode, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
+    End Function
+
+    ''' <summary>
+    ''' The code that follows this one at its level, in the format of the table.
+    ''' </summary>
+    Public Function GetNextCode(ByVal Code As String, ByVal Table As ITable1) As String
+        Return GetNextCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
     End Function
 
     ''' <summary>

@@ -86,4 +86,11 @@ Public NotInheritable Class SQL
         End Select
     End Function
 
+    ''' <summary>
+    ''' The kind of column that holds values of this .NET type (of a reader's or a DataTable's column).
+    ''' </summary>
+    Public Shared Function DataTypeToColumnTypeDefinition(ByVal DataType As Type) As ColumnTypeDefinition
+        Return Plugin_DB.ColumnType(DataType)
+    End Function
+
 End Class
