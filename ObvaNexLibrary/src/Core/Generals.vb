@@ -115,6 +115,12 @@ Public Module Generals
         Return Join(MakeFormatCode(Split(Code, CodeDelimitation), CodeDelimitation, CodeFormat, AutoResizeCodeFormat), CodeDelimitation)
     End Function
     ''' <summary>
+    ''' The code at the widths of the format of the table it belongs to.
+    ''' </summary>
+    Public Function MakeFormatCode(ByVal Code As String, ByVal Table As ITable) As String
+        Return MakeFormatCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
+    End Function
+    ''' <summary>
     ''' The parts of a code (one a level) each at the width of its level.
     ''' </summary>
     Public Function MakeFormatCode(ByVal Parts() As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean) As String()
@@ -137,12 +143,9 @@ Public Module Generals
     End Function
 
     ''' <summary>
-    ''' The code in the format of the table (its delimiter, format and resizing).
+    ''' The parts of a code at the widths of the format of the table it belongs to.
     ''' </summary>
-    Public Function MakeFormatCode(ByVal Code As String, ByVal Table As ITable1) As String
-        Return MakeFormatCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
-    End Function
-    Public Function MakeFormatCode(ByVal Parts() As String, ByVal Table As ITable1) As String()
+    Public Function MakeFormatCode(ByVal Parts() As String, ByVal Table As ITable) As String()
         Return MakeFormatCode(Parts, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
     End Function
 
@@ -161,7 +164,7 @@ Public Module Generals
     ''' <summary>
     ''' The code that follows this one at its level, in the format of the table.
     ''' </summary>
-    Public Function GetNextCode(ByVal Code As String, ByVal Table As ITable1) As String
+    Public Function GetNextCode(ByVal Code As String, ByVal Table As ITable) As String
         Return GetNextCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
     End Function
 

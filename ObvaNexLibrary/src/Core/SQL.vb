@@ -37,6 +37,13 @@ Public NotInheritable Class SQL
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' The column type of the values of a type a provider reads.
+    ''' </summary>
+    Public Shared Function DataTypeToColumnTypeDefinition(ByVal DataType As Type) As ColumnTypeDefinition
+        Return Plugin_DB.ColumnType(DataType)
+    End Function
+
     Private Shared Function IsNull(ByVal Value As Object) As Boolean
         Return Value Is Nothing OrElse IsDBNull(Value)
     End Function
@@ -84,13 +91,6 @@ Public NotInheritable Class SQL
             Case Else
                 Return "#" & Value1.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"
         End Select
-    End Function
-
-    ''' <summary>
-    ''' The kind of column that holds values of this .NET type (of a reader's or a DataTable's column).
-    ''' </summary>
-    Public Shared Function DataTypeToColumnTypeDefinition(ByVal DataType As Type) As ColumnTypeDefinition
-        Return Plugin_DB.ColumnType(DataType)
     End Function
 
 End Class
