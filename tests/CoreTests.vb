@@ -134,6 +134,10 @@ Public Class CoreTests
         Assert.Contains("disk full", ex.Message)
         Assert.Same(Inner, ex.InnerException)
         Assert.Equal(Translation.Message.ImpossibleToEraseTable, ex.IDMessage)
+        ' The plug-ins' options give the message by its number with the inner error.
+        Dim ByNumber As New ExceptionTranslated(52712, Inner)
+        Assert.Same(Inner, ByNumber.InnerException)
+        Assert.Equal(Translation.Message.omError, ByNumber.IDMessage)
         ' The parts recognise a cancel by the user from Data("IDTranslation"), under any of its names.
         Dim Cancel As New ExceptionTranslated(Translation.Message.OpCanceled)
         Assert.True(Cancel.Data("IDTranslation") = Translation.Message.ExceptionCancel)

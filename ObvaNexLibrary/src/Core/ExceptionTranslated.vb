@@ -1,5 +1,8 @@
 ''' <summary>
 ''' An error whose text is a translated message; the values fill the placeholders of the text.
+''' A first value that is an exception is the inner error, not a value of the text (one
+''' constructor takes both, so that a message given by its number, New ExceptionTranslated(52712,
+''' ex), has one overload to go to).
 ''' </summary>
 Public Class ExceptionTranslated
     Inherits Exception
@@ -7,17 +10,25 @@ Public Class ExceptionTranslated
     Private ReadOnly mIDMessage As Translation.Message
 
     Public Sub New(ByVal IDMessage As Translation.Message)
-        Me.New(IDMessage, CType(Nothing, Exception))
+        Me.New(IDMessage, New Object() {})
     End Sub
     Public Sub New(ByVal IDMessage As Translation.Message, ByVal ParamArray Values() As Object)
-        Me.New(IDMessage, CType(Nothing, Exception), Values)
-    End Sub
-    Public Sub New(ByVal IDMessage As Translation.Message, ByVal InnerException As Exception, ByVal ParamArray Values() As Object)
-        MyBase.New(Generals.Translator.Translate(IDMessage, Values), InnerException)
+        MyBase.New(Generals.Translator.Translate(IDMessage, TextValues(Values)), InnerOf(Values))
         mIDMessage = IDMessage
         ' Callers recognise a message (e.g. a cancel by the user) by this entry.
         Data("IDTranslation") = IDMessage
     End Sub
+
+    Private Shared Function InnerOf(ByVal Values() As Object) As Exception
+        If Values Is Nothing OrElse Values.Length = 0 Then Return Nothing
+        Return TryCast(Values(0), Exception)
+    End Function
+    Private Shared Function TextValues(ByVal Values() As Object) As Object()
+        If InnerOf(Values) Is Nothing Then Return Values
+        Dim Rest(Values.Length - 2) As Object
+        Array.Copy(Values, 1, Rest, 0, Rest.Length)
+        Return Rest
+    End Function
 
     ''' <summary>
     ''' The message this error was raised with.
