@@ -165,4 +165,39 @@ Public Class FormsTests
         End Try
     End Sub
 
+    ''' <summary>A dialog that keeps its place and size under its own registry key.</summary>
+    Private Class PlacedForm
+        Inherits frmIOkCancel
+        Public Sub PressCancel()
+            btCancel.PerformClick()
+        End Sub
+        Public Sub New()
+            Name = "PlacedForm"
+            SavePositionAndDimensions = SavePositionAndDimension.X_Y_WIDTH_HEIGHT
+        End Sub
+        Protected Overrides ReadOnly Property RegKey() As String
+            Get
+                Return "Software\ObvaNex.Tests\FormsTests"
+            End Get
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub DialogOpensWhereAndAsLargeAsItWasClosed()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ObvaNex.Tests\FormsTests", False)
+        Using F As New PlacedForm
+            ShowAndPress(F, Sub()
+                                F.Bounds = New Drawing.Rectangle(40, 30, 420, 260)
+                                F.PressCancel()
+                            End Sub)
+        End Using
+        Using F As New PlacedForm
+            ShowAndPress(F, Sub()
+                                Assert.Equal(New Drawing.Rectangle(40, 30, 420, 260), F.Bounds)
+                                F.PressCancel()
+                            End Sub)
+        End Using
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ObvaNex.Tests\FormsTests", False)
+    End Sub
+
 End Class
