@@ -122,7 +122,7 @@ Public Class Progress
         tlpWorks.Controls.Add(Item.Bar, 1, mItems.Count - 1)
         AddHandler Worker.ProgressChanged, AddressOf Worker_ProgressChanged
         AddHandler Worker.RunWorkerCompleted, AddressOf Worker_RunWorkerCompleted
-        If mItems.Count > 3 Then Height += 26
+        If mItems.Count > 3 AndAlso mItems.Count <= 12 Then Height += 26
     End Sub
 
     Private Sub Progress_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
