@@ -18,8 +18,8 @@ Public Class frmOption
 
     Private Sub frmOption_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' The path is written to the registry before the file is opened again, so the registry
-        ' keeps the new path even if that open fails. The failure is reported, shown and OK is
-        ' disabled.
+        ' keeps the new path even if that open fails. The failure is reported, shown, OK is
+        ' disabled and the dialog stays open.
         If DialogResult = System.Windows.Forms.DialogResult.OK Then
             Try
                 mDefinitionLibrary.SetParameters(txtFile.Text)
@@ -34,6 +34,7 @@ Public Class frmOption
                 mDefinitionLibrary.SendErr(ExTrans)
                 MsgBox(ExTrans.Message)
                 OkEnabled = False
+                e.Cancel = True
             End Try
         End If
     End Sub

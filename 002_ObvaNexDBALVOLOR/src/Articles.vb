@@ -227,10 +227,9 @@ Fin_Importation_CorpsEtat:
                     'Création des articles
                     line = MyStre.ReadLine
                     ' The layout is reference in columns 0-12, title in 13-72, unit in 73-74,
-                    ' price in 75-84, labour flag in 85-86 and family code from 87. A line of
-                    ' 13 to 86 characters makes Substring throw, and that aborts the whole
-                    ' import.
-                    If line.Length < 13 Then
+                    ' price in 75-84, labour flag in 85-86 and family code from 87. A line
+                    ' shorter than 87 characters ends the import, like a blank line.
+                    If line.Length < 87 Then
                         GoTo Fin_Importation_Articles
                     End If
                     My_Row = New Row

@@ -170,9 +170,9 @@ Public Class Works
     Try
      While sr.EndOfStream = False
       Record = sr.ReadLine
-      ' Work line: code in columns 0–12, title in 13–252, unit in 253–254. It needs at least 255
-      ' characters, or Substring throws.
-      If Record.Length < 13 Then Exit While
+      ' Work line: code in columns 0–12, title in 13–252, unit in 253–254. A line shorter
+      ' than 255 characters ends reading, like the headings above.
+      If Record.Length < 255 Then Exit While
       Row = New Library.Row()
       Row.Add1(mNameColumnOfCode, Record.Substring(0, 2) & mCodeDelimitation & Record.Substring(2, 3) & mCodeDelimitation & Record.Substring(5, 3) & mCodeDelimitation & Record.Substring(8, 5))
       Row.Add1("Title", Record.Substring(13, 240).Trim)

@@ -100,7 +100,7 @@ Public Class DefinePlugin
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Public ReadOnly Property PathInRegistry() As String
+    Public ReadOnly Property PathInRegistry() As String Implements IDefinePluginLibrary.PathInRegistry
         Get
             Return RegKey
         End Get
@@ -372,7 +372,7 @@ Public Class DefinePlugin
     ''' <remarks></remarks>
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePluginLibrary.ShowParameters
         Dim tFrm As New frmOption(Me)
-        ' True whenever the dialog closes with OK.
+        ' True only when the dialog closes with OK, which needs the connection to open.
         Return tFrm.ShowDialog = Windows.Forms.DialogResult.OK
     End Function
 

@@ -37,6 +37,7 @@ Public Class frmOption
                 mDefinitionLibrary.SendErr(tEx)
                 MsgBox(tEx.Message)
                 OkEnabled = False
+                e.Cancel = True
             End Try
         End If
     End Sub

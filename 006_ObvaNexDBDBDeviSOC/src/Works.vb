@@ -67,8 +67,9 @@ Public Class Works
             mFile.ReadLine()
             While Not mFile.EndOfStream
                 Dim aLine As String() = Split(mFile.ReadLine, Chr(9))
-                ' A line with fewer than two fields ends the whole load; it is not just skipped.
-                If aLine.Length < 2 Then Exit While
+                ' A line with fewer than the four fields read ends the whole load; it is not just
+                ' skipped.
+                If aLine.Length < 4 Then Exit While
 
                 ' A line with an empty code continues the previous coded line: its third field
                 ' becomes the description of the last row added.

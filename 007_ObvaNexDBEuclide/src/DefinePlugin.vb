@@ -240,7 +240,7 @@ Partial Public Class DefinePlugin
     ''' <summary>
     ''' The value is ignored, and ReadOnly always stays True.
     ''' </summary>
-    Public Sub SetReadOnly(ByVal value As Boolean)
+    Public Sub SetReadOnly(ByVal value As Boolean) Implements ObvaNex.Library.IDefinePlugin.SetReadOnly
         'Do Nothing
     End Sub
 
@@ -415,7 +415,7 @@ Partial Public Class DefinePlugin
     ''' Création d'une nouvelle base à des fins de test.
     ''' </summary>
     ''' <remarks></remarks>
-    Sub CreateNewDatabase()
+    Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePluginLibrary.CreateNewDatabase
     End Sub
 
     ''' <summary>
