@@ -287,10 +287,10 @@ Public Class DefinePlugin
     End Sub
 #End Region
 
-    Public Sub CreateNewDatabase() Implements IDefinePlugin.CreateNewDatabase
+    Public Sub CreateNewDatabase() Implements IDefinePluginLibrary.CreateNewDatabase
     End Sub
 
-    ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements IDefinePlugin.IsCanCreateNewDatabase
+    ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements IDefinePluginLibrary.IsCanCreateNewDatabase
         Get
             Return False
         End Get
@@ -300,7 +300,7 @@ Public Class DefinePlugin
     ''' <summary>
     ''' The project stores the file path, which SetConnexionParameters later takes back.
     ''' </summary>
-    Public Function GetParametersForProject() As String Implements IDefinePlugin.GetParametersForProject
+    Public Function GetParametersForProject() As String Implements IDefinePluginLibrary.GetParametersForProject
         Return mFileName
     End Function
 

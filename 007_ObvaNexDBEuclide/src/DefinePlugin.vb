@@ -182,7 +182,7 @@ Partial Public Class DefinePlugin
     ''' <remarks></remarks>
 
 #Region "Deplacement"
-    ReadOnly Property IsMoved() As Boolean Implements ObvaNex.Library.IDefinePlugin.IsMoved
+    ReadOnly Property IsMoved() As Boolean Implements ObvaNex.Library.IDefinePluginLibrary.IsMoved
         Get
             Return False
         End Get
@@ -195,7 +195,7 @@ Partial Public Class DefinePlugin
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    ReadOnly Property IsMovable() As Boolean Implements ObvaNex.Library.IDefinePlugin.IsMovable
+    ReadOnly Property IsMovable() As Boolean Implements ObvaNex.Library.IDefinePluginLibrary.IsMovable
         Get
             Return False
         End Get
@@ -309,7 +309,7 @@ Partial Public Class DefinePlugin
     ''' <param name="ParametersFromProject"></param>
     ''' <exception cref="Library.Translation._52125">Vous ne pouvez pas utiliser  ce projet, car celui-ci n'est pas <b> compatible </b> avec le nom de votre session !</exception>
     ''' <remarks></remarks>
-    Public Sub SetConnexionParameters(ParametersFromProject As String) Implements ObvaNex.Library.IDefinePlugin.SetConnexionParameters
+    Public Sub SetConnexionParameters(ParametersFromProject As String) Implements ObvaNex.Library.IDefinePluginLibrary.SetConnexionParameters
         'Si le fichier n'a pas le même nom alors ne pas l'utiliser
         If Not File.Exists(ParametersFromProject) Then
             ' The error is raised to the host before throwing, so listeners see it even if the
@@ -424,7 +424,7 @@ Partial Public Class DefinePlugin
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePlugin.IsCanCreateNewDatabase
+    ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePluginLibrary.IsCanCreateNewDatabase
         Get
             Return False
         End Get
@@ -451,7 +451,7 @@ Partial Public Class DefinePlugin
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePlugin.GetParametersForProject
+    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePluginLibrary.GetParametersForProject
         ' A project stores this path. SetConnexionParameters accepts it back and rejects it if the
         ' file no longer exists.
         Return Me.mFileName
