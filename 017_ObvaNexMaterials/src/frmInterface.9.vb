@@ -144,7 +144,7 @@ Partial Friend Class frmInterface
         mnuVATSModify.Enabled = (nCount > 0)
 
         mnuExport.Enabled = (nCount > 0)
-        mnuExportSelection.Enabled = (cvVATS.Selections.Count > 0)
+        mnuExportSelection.Enabled = (cvVATS.Selections IsNot Nothing AndAlso cvVATS.Selections.Count > 0)
 
         ' VAT rows have no selection commands, so the shared selection entries and buttons are
         ' always disabled for this view.

@@ -1,0 +1,338 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+Imports ObvaNex.Library
+Imports ObvaNex.Materials
+
+Namespace MaterialsCatalogue
+
+    ''' <summary>
+    ''' Test data for the import tests: a catalogue kept in memory whose works and dimensions can be
+    ''' written (the suite's own plug-ins read their vendors' files and are read-only).
+    ''' </summary>
+    Public Class DefinePlugin
+        Implements IDefinePluginLibrary
+
+        Public Const PluginName As String = "Tests - catalogue in memory"
+        Public Event SendError(ByVal Name As String, ByVal Message As String) Implements IDefinePlugin.SendError
+        Public Event SendErrorEx(ByVal Name As String, ByRef Ex As Exception) Implements IDefinePlugin.SendErrorEx
+        Public ReadOnly Property Name As String Implements IDefinePlugin.Name
+            Get
+                Return PluginName
+            End Get
+        End Property
+        Public ReadOnly Property Description As String Implements IDefinePlugin.Description
+            Get
+                Return PluginName
+            End Get
+        End Property
+        Public ReadOnly Property Version As Version Implements IDefinePlugin.Version
+            Get
+                Return New Version(1, 0)
+            End Get
+        End Property
+        Public ReadOnly Property VersionLibrary As Integer Implements IDefinePlugin.VersionLibrary
+            Get
+                Return 3
+            End Get
+        End Property
+        Public ReadOnly Property Logo As Drawing.Image Implements IDefinePlugin.Logo
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public ReadOnly Property FileName As String Implements IDefinePlugin.FileName
+            Get
+                Return ""
+            End Get
+        End Property
+        Public ReadOnly Property PathInRegistry As String Implements IDefinePlugin.PathInRegistry
+            Get
+                Return Generals.PathInRegistry & "\Tests"
+            End Get
+        End Property
+        Public ReadOnly Property Connexion(ByVal Index As Integer) As Object Implements IDefinePlugin.Connexion
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public ReadOnly Property ArroundPrice As Integer Implements IDefinePlugin.ArroundPrice
+            Get
+                Return 2
+            End Get
+        End Property
+        Public ReadOnly Property ArroundQuantity As Integer Implements IDefinePlugin.ArroundQuantity
+            Get
+                Return 2
+            End Get
+        End Property
+        Public ReadOnly Property ArroundRate As Integer Implements IDefinePlugin.ArroundRate
+            Get
+                Return 2
+            End Get
+        End Property
+        Public ReadOnly Property SymbolePrice As String Implements IDefinePlugin.SymbolePrice
+            Get
+                Return "€"
+            End Get
+        End Property
+        Public ReadOnly Property IsInitialized As Boolean Implements IDefinePlugin.IsInitialized
+            Get
+                Return True
+            End Get
+        End Property
+        Public ReadOnly Property [ReadOnly] As Boolean Implements IDefinePlugin.ReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property MultiThread As Boolean Implements IDefinePlugin.MultiThread
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property ImportLinkAfterTable As Boolean Implements IDefinePlugin.ImportLinkAfterTable
+            Get
+                Return True
+            End Get
+        End Property
+        Public ReadOnly Property IsMovable As Boolean Implements IDefinePluginLibrary.IsMovable
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property IsMoved As Boolean Implements IDefinePluginLibrary.IsMoved
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property IsParametersSavable As Boolean Implements IDefinePluginLibrary.IsParametersSavable
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property IsParametersSaved As Boolean Implements IDefinePluginLibrary.IsParametersSaved
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property IsCanCreateNewDatabase As Boolean Implements IDefinePluginLibrary.IsCanCreateNewDatabase
+            Get
+                Return False
+            End Get
+        End Property
+        Public ReadOnly Property UseLibraryFormatIntoSaleEstimate As Boolean Implements IDefinePluginLibrary.UseLibraryFormatIntoSaleEstimate
+            Get
+                Return False
+            End Get
+        End Property
+        Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePlugin.SetReadOnly
+        End Sub
+        Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
+            Return False
+        End Function
+        Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
+        End Sub
+        Public Sub Close() Implements IDefinePlugin.Close
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+        Public Sub SetConnexion() Implements IDefinePluginLibrary.SetConnexion
+        End Sub
+        Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePluginLibrary.SetConnexion
+        End Sub
+        Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePluginLibrary.SetConnexionParameters
+        End Sub
+        Public Function GetParametersForProject() As String Implements IDefinePluginLibrary.GetParametersForProject
+            Return ""
+        End Function
+        Public Sub CreateNewDatabase() Implements IDefinePluginLibrary.CreateNewDatabase
+        End Sub
+    End Class
+
+    ''' <summary>The works of the catalogue in memory; it starts empty.</summary>
+    Public Class Works
+        Inherits Plugin_DB_Memory
+        Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
+            MyBase.Initializes(MyDefPlugin)
+            For Each Name As String In New String() {"Title", "Description", "Unit", "Reference"}
+                mColumns.Add(Name, Name, mNameTable)
+            Next
+            mReadOnly = False
+            MakeKeys()
+            Return True
+        End Function
+    End Class
+
+    ''' <summary>The VAT rates of the catalogue in memory; it starts empty.</summary>
+    Public Class VATs
+        Inherits Plugin_DB_Memory
+        Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
+            MyBase.Initializes(MyDefPlugin)
+            mColumns.Add("Rate", "Rate", mNameTable).Type = ColumnTypeDefinition.Dbl
+            mReadOnly = False
+            MakeKeys()
+            Return True
+        End Function
+    End Class
+
+    ''' <summary>The generic dimensions, writable.</summary>
+    Public Class Dimensions
+        Inherits DimensionsGeneric
+        Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
+            If Not MyBase.Initializes(MyDefPlugin) Then Return False
+            mReadOnly = False
+            Return True
+        End Function
+    End Class
+
+End Namespace
+
+''' <summary>
+''' The catalogue (017) as the CAD program drives it: a database plug-in loaded by name, the
+''' exports and imports of its works, and its window.
+''' </summary>
+Public Class MaterialsTests
+
+    ''' <summary>
+    ''' A catalogue past the licence: the test sets the licence field itself, and the version that
+    ''' HardDongle would have recorded.
+    ''' </summary>
+    Private Shared Function NewMaterials() As Materials_Class
+        Dim Materials As New Materials_Class
+        GetType(Materials_Class).GetField("bHaveDongle", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Materials, CShort(6))
+        GetType(Materials_Class).GetField("mVersion", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Materials, New VersionDefinition(New Version(3, 0, 0, 0)))
+        Return Materials
+    End Function
+
+    ''' <summary>Two works of an ARTPRO price file (code, title, unit, price).</summary>
+    Private Shared Function OpenArtpro(ByVal Folder As String) As Materials_Class
+        Dim FileName As String = Path.Combine(Folder, "prices.txt")
+        File.WriteAllLines(FileName, New String() {"""A1"",""Brick wall"",""m2"",""12.50""", """A2"",""Roof"",""m2"",""30"""})
+        Dim Materials As Materials_Class = NewMaterials()
+        Materials.InitializeParameters(FileName, "ARTPRO" & vbTab & FileName)
+        Materials.Open()
+        Return Materials
+    End Function
+
+    Private Shared Function NewFolder() As String
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "MaterialsTests_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Return Folder
+    End Function
+
+    <Fact>
+    Public Sub Plugin_LoadedByName_OpensItsFile_AndUnknownNamesOrNoLicenceAreRefused()
+        Dim Folder As String = NewFolder()
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Assert.Equal("ARTPRO", Materials.Plugin.Name)
+            Assert.Equal(New String() {"A1", "A2"}, Materials.Works.Keys)
+            Using Work As WorkDefinition = Materials.Works("A1")
+                Assert.Equal("Brick wall", Work.Title)
+                Assert.Equal(12.5, Work.Price_Purchase)
+            End Using
+            Assert.NotNull(Materials.Dimensions)
+        End Using
+
+        Using Materials As Materials_Class = NewMaterials()
+            Dim Refused As ExceptionTranslated = Assert.Throws(Of ExceptionTranslated)(Sub() Materials.Initialize("No such plug-in", ""))
+            Assert.Equal(Translation.Message.Bad_plugin, Refused.IDMessage)
+        End Using
+        Using Materials As New Materials_Class
+            Assert.Throws(Of ExceptionTranslated)(Sub() Materials.InitializeParameters("", "ARTPRO" & vbTab & "x"))
+            Assert.Throws(Of ExceptionTranslated)(Sub() Materials.Open())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Works_ExportedToLIS_AreImportedBackIntoAnotherCatalogue()
+        Dim Folder As String = NewFolder()
+        Dim LisFile As String = Path.Combine(Folder, "works.lis")
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Materials.LIS_ExportLibrary(LisFile, False)
+        End Using
+        Assert.Contains("Brick wall", File.ReadAllText(LisFile, Text.Encoding.GetEncoding(1252)))
+
+        Using Target As Materials_Class = NewMaterials()
+            Target.Initialize(MaterialsCatalogue.DefinePlugin.PluginName, "")
+            Target.Open()
+            Assert.Equal(0, Target.Works.Count)
+            Target.LIS_ImportLibrary(LisFile)
+            Dim Titles As New List(Of String)
+            For Each Code As String In Target.Works.Keys
+                Titles.Add(Target.Works.GetStringValue(Code, "Title"))
+            Next
+            Assert.Contains("Brick wall", Titles)
+            Assert.Contains("Roof", Titles)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Works_ExportedToXmlAndText_HoldEveryWork()
+        Dim Folder As String = NewFolder()
+        Dim XmlFile As String = Path.Combine(Folder, "works.materials")
+        Dim TxtFile As String = Path.Combine(Folder, "works.txt")
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Materials.XML_ExportLibrary(XmlFile)
+            Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(XmlFile)
+                Dim Content As New MemoryStream
+                For Each Entry As Ionic.Zip.ZipEntry In Zip
+                    Entry.Extract(Content)
+                Next
+                Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
+                Assert.Contains("A1", Xml)
+                Assert.Contains("Roof", Xml)
+            End Using
+
+            ' The text export asks for its layout first; the test accepts the proposed one.
+            AcceptDialogs()
+            Try
+                Materials.TXT_ExportLibrary(TxtFile, False)
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+            End Try
+            Dim Lines As String() = File.ReadAllLines(TxtFile)
+            Assert.Contains(Lines, Function(Line) Line.Contains("Brick wall"))
+            Assert.Contains(Lines, Function(Line) Line.Contains("Roof"))
+        End Using
+    End Sub
+
+    Private Shared Sub AcceptDialogs()
+        AddHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+    End Sub
+
+    ''' <summary>Presses OK on the first dialog that offers one.</summary>
+    Private Shared Sub AcceptDialog(ByVal sender As Object, ByVal e As EventArgs)
+        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+            If Form.Modal AndAlso Form.AcceptButton IsNot Nothing AndAlso Form.Visible Then
+                Form.AcceptButton.PerformClick()
+                Return
+            End If
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Window_ToolbarButton_ShowsItsTable()
+        Dim Folder As String = NewFolder()
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Materials.Show()
+            Try
+                Dim Window As Windows.Forms.Form = Nothing
+                For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                    If Form.GetType.Name = "frmInterface" Then Window = Form
+                Next
+                Assert.NotNull(Window)
+                Windows.Forms.Application.DoEvents()
+                Dim ToolChecked As PropertyInfo = Window.GetType.GetProperty("ToolChecked")
+                Assert.Equal(TableOfMaterial.Name.Works, ToolChecked.GetValue(Window))
+
+                Dim btDimensions As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btDimensions", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripButton)
+                btDimensions.PerformClick()
+                Assert.Equal(TableOfMaterial.Name.Dimensions, ToolChecked.GetValue(Window))
+            Finally
+                Materials.Hidden()
+            End Try
+        End Using
+    End Sub
+
+End Class
