@@ -21,8 +21,12 @@ Module Program
                 ' The host passes the version of the catalogue it was built against.
                 Dim Version As Version = GetType(Materials_Class).Assembly.GetName.Version
                 Materials.HardDongle(Args(1), Args(2), Version.Major, Version.Minor, Version.Revision)
-                If Args.Length > 3 Then
-                    Materials.Initialize(Args(3), If(Args.Length > 4, Args(4), ""))
+                If Args.Length > 4 Then
+                    ' The file goes to the plug-in as the project's saved parameters: most plug-ins
+                    ' read one file but cannot be moved to another (Initialize(Name, File)).
+                    Materials.InitializeParameters(Args(4), Args(3) & vbTab & Args(4))
+                ElseIf Args.Length > 3 Then
+                    Materials.Initialize(Args(3), "")
                 Else
                     Materials.Initialize()
                 End If
