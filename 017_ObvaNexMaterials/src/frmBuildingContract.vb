@@ -7,16 +7,14 @@ Friend Class frmBuildingContract
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, ByVal IsFolder As Boolean)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Building contract")
         Table = Parent.BuildingContract
-        txtCodeField = txtCode
-        Bind(txtTitle, ckTitle, "Title")
-        Bind(txtDescription, ckDescription, "Description")
-        Bind(chkHidden, ckHidden, "Hidden")
-        Bind(chkHiddenCode, ckHiddenCode, "HiddenCode")
-        Bind(chkHiddenPrice, ckHiddenPrice, "HiddenPrice")
-        Bind(chkHiddenQty, ckHiddenQty, "HiddenQty")
+        AddField("Title", "Title", FieldKind.Text)
+        AddField("Description", "Description", FieldKind.Lines)
+        AddField("Hidden", "Hidden", FieldKind.Check)
+        AddField("HiddenCode", "Hidden code", FieldKind.Check)
+        AddField("HiddenPrice", "Hidden price", FieldKind.Check)
+        AddField("HiddenQty", "Hidden quantity", FieldKind.Check)
     End Sub
 
 End Class

@@ -7,24 +7,22 @@ Friend Class frmContractor
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, ByVal IsFolder As Boolean)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Contractor")
         Table = Parent.Contractors
-        txtCodeField = txtCode
-        Bind(txtReference, ckReference, "Reference")
-        Bind(txtSociety, ckSociety, "Society")
-        Bind(txtAddress, ckAddress, "Address")
-        Bind(txtPostalCode, ckPostalCode, "PostalCode")
-        Bind(txtCity, ckCity, "City")
-        Bind(txtCountry, ckCountry, "Country")
-        Bind(txtPhone, ckPhone, "Phone")
-        Bind(txtMobile, ckMobile, "Mobile")
-        Bind(txtFax, ckFax, "Fax")
-        Bind(txtEmail, ckEmail, "Email")
-        Bind(txtWebSite, ckWebSite, "WebSite")
-        Bind(txtObservation, ckObservation, "Observation")
-        Bind(chkHidden, ckHidden, "Hidden")
-        Bind(chkHiddenCode, ckHiddenCode, "HiddenCode")
+        AddField("Reference", "Reference", FieldKind.Text)
+        AddField("Society", "Society", FieldKind.Text)
+        AddField("Address", "Address", FieldKind.Lines)
+        AddField("PostalCode", "Postal code", FieldKind.Text)
+        AddField("City", "City", FieldKind.Text)
+        AddField("Country", "Country", FieldKind.Text)
+        AddField("Phone", "Phone", FieldKind.Text)
+        AddField("Mobile", "Mobile", FieldKind.Text)
+        AddField("Fax", "Fax", FieldKind.Text)
+        AddField("Email", "Email", FieldKind.Text)
+        AddField("WebSite", "Web site", FieldKind.Text)
+        AddField("Observation", "Observation", FieldKind.Lines)
+        AddField("Hidden", "Hidden", FieldKind.Check)
+        AddField("HiddenCode", "Hidden code", FieldKind.Check)
     End Sub
 
 End Class

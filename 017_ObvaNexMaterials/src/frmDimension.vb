@@ -7,21 +7,19 @@ Friend Class frmDimension
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, Optional ByVal IsFolder As Boolean = False)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Dimension")
         Table = Parent.Dimensions
-        txtCodeField = txtCode
         CodeEditable = False
-        Bind(txtTitle, ckTitle, "Title")
-        Bind(numArround, ckArround, "Arround")
-        Bind(chkHidden, ckHidden, "Hidden")
+        AddField("Title", "Title", FieldKind.Text)
+        AddField("Arround", "Rounding", FieldKind.[Integer])
+        AddField("Hidden", "Hidden", FieldKind.Check)
     End Sub
 
     ''' <summary>
     ''' A new dimension keeps the code and the placeholder unit it was made with.
     ''' </summary>
     Protected Overrides Sub AddElement()
-        Table.sData.Add(mElement.Code, mElement.GetRow)
+        CType(Table, DimensionsDefinition).sData.Add(mElement.Code, mElement.GetRow)
         Table.Refresh()
     End Sub
 

@@ -13,6 +13,15 @@ Imports ObvaNex.Library
 Friend Class frmPropertyMaterials
     Inherits ObvaNex.Library.frmIProperty
 
+    ''' <summary>How a field is shown: a line of text, several lines, a check box or a number.</summary>
+    Protected Enum FieldKind
+        Text
+        Lines
+        Check
+        Number
+        [Integer]
+    End Enum
+
     Private Class Field
         Public Control As Control
         Public Check As CheckBox
@@ -22,12 +31,18 @@ Friend Class frmPropertyMaterials
     Private Fields As New List(Of Field)
     ''' <summary>The catalogue table of the elements shown (Parent.Works, Parent.Articles, …).</summary>
     Protected Table As Object
-    Protected txtCodeField As TextBox
+    ''' <summary>The code of the element; the tables read the code typed here.</summary>
+    Friend WithEvents txtCode As System.Windows.Forms.TextBox
     ''' <summary>False where the table makes its codes itself (dimensions, units, VAT rates).</summary>
     Protected CodeEditable As Boolean = True
+    ''' <summary>Top of the next field.</summary>
+    Private NextTop As Integer = 12
 
-    Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As enMode, ByVal IsFolder As Boolean)
+    Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As enMode, ByVal IsFolder As Boolean, ByVal Title As String)
         MyBase.New(Parent, Mode, IsFolder)
+        FormBorderStyle = FormBorderStyle.FixedDialog
+        Text = Title
+        txtCode = CType(AddControl("Code", "Code", New TextBox, 20), TextBox)
     End Sub
 
     Public Shadows ReadOnly Property ParentClass() As Materials_Class
@@ -37,11 +52,35 @@ Friend Class frmPropertyMaterials
     End Property
 
     ''' <summary>
-    ''' Binds a field control to the property (and column) Name of the element.
+    ''' Adds, under the fields before it, the field of the property (and column) Name of the
+    ''' element, with its label and the check box used for several rows.
     ''' </summary>
-    Protected Sub Bind(ByVal Control As Control, ByVal Check As CheckBox, ByVal Name As String)
+    Protected Sub AddField(ByVal Name As String, ByVal Label As String, ByVal Kind As FieldKind)
+        Dim Control As Control
+        Select Case Kind
+            Case FieldKind.Check : Control = New CheckBox With {.Text = Label}
+            Case FieldKind.Number : Control = New NumericUpDown With {.DecimalPlaces = 2, .Minimum = -999999999, .Maximum = 999999999}
+            Case FieldKind.Integer : Control = New NumericUpDown With {.Minimum = 0, .Maximum = 99999}
+            Case Else : Control = New TextBox With {.Multiline = (Kind = FieldKind.Lines)}
+        End Select
+        Dim Check As New CheckBox With {.Name = "ck" & Name, .AutoSize = True, .Visible = False, .Location = New Point(390, NextTop + 3)}
+        Controls.Add(Check)
+        AddControl(Name, If(Kind = FieldKind.Check, "", Label), Control, If(Kind = FieldKind.Lines, 60, 20))
         Fields.Add(New Field With {.Control = Control, .Check = Check, .Name = Name})
     End Sub
+
+    Private Function AddControl(ByVal Name As String, ByVal Label As String, ByVal Control As Control, ByVal Height As Integer) As Control
+        If Label.Length > 0 Then Controls.Add(New Label With {.Name = "lbl" & Name, .Text = Label, .AutoSize = True, .Location = New Point(8, NextTop + 3)})
+        Control.Name = "fld" & Name
+        Control.Location = New Point(130, NextTop)
+        Control.Size = New Size(250, Height)
+        Controls.Add(Control)
+        NextTop += Height + 6
+        ClientSize = New Size(420, NextTop + 60)
+        ' The choice for several rows goes under the fields, beside the buttons.
+        gbOption.Location = New Point(8, ClientSize.Height - 4 - gbOption.Height)
+        Return Control
+    End Function
 
     ''' <summary>
     ''' Opens the dialog on one element only.
@@ -51,9 +90,9 @@ Friend Class frmPropertyMaterials
     End Sub
 
     Protected Overrides Sub SetValues()
-        txtCodeField.Text = CStr(mElement.Code)
+        txtCode.Text = CStr(mElement.Code)
         ' The code is typed only when one existing element is modified.
-        txtCodeField.ReadOnly = Not (CodeEditable AndAlso Mode = enMode.Modify AndAlso Not mInSelection)
+        txtCode.ReadOnly = Not (CodeEditable AndAlso Mode = enMode.Modify AndAlso Not mInSelection)
         For Each F As Field In Fields
             SetControlValue(F.Control, CallByName(mElement, F.Name, CallType.Get))
         Next
@@ -133,11 +172,11 @@ Friend Class frmPropertyMaterials
                         Next
                     Else
                         WriteFields(mElement, False)
-                        If txtCodeField.Text <> CStr(mElement.Code) Then Table.ChangeCode(CStr(mElement.Code), txtCodeField.Text)
+                        If txtCode.Text <> CStr(mElement.Code) Then Table.ChangeCode(CStr(mElement.Code), txtCode.Text)
                     End If
                 Case enMode.Selection, enMode.Deselection
                     Dim Codes As List(Of String)
-                    Using Filters As New FiltersDefinition(Table.sData.Columns)
+                    Using Filters As New FiltersDefinition(Table.GetColumns())
                         For Each F As Field In Fields
                             If F.Check.Checked Then Filters.Add(FilterCondition.And, F.Name, FilterOperator.Equal, GetControlValue(F.Control))
                         Next

@@ -7,15 +7,13 @@ Friend Class frmTechnicalSpecification
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, ByVal IsFolder As Boolean)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Technical specification")
         Table = Parent.TechnicalSpecifications
-        txtCodeField = txtCode
-        Bind(txtReference, ckReference, "Reference")
-        Bind(txtTitle, ckTitle, "Title")
-        Bind(txtDescription, ckDescription, "Description")
-        Bind(chkHidden, ckHidden, "Hidden")
-        Bind(chkHiddenCode, ckHiddenCode, "HiddenCode")
+        AddField("Reference", "Reference", FieldKind.Text)
+        AddField("Title", "Title", FieldKind.Text)
+        AddField("Description", "Description", FieldKind.Lines)
+        AddField("Hidden", "Hidden", FieldKind.Check)
+        AddField("HiddenCode", "Hidden code", FieldKind.Check)
     End Sub
 
 End Class

@@ -7,20 +7,18 @@ Friend Class frmUnit
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, Optional ByVal IsFolder As Boolean = False)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Unit")
         Table = Parent.Dimensions
-        txtCodeField = txtCode
         CodeEditable = False
-        Bind(txtTitle, ckTitle, "Title")
-        Bind(txtUnit, ckUnit, "Unit")
-        Bind(numFactor, ckFactor, "Factor")
-        Bind(numArround, ckArround, "Arround")
-        Bind(chkHidden, ckHidden, "Hidden")
+        AddField("Title", "Title", FieldKind.Text)
+        AddField("Unit", "Unit", FieldKind.Text)
+        AddField("Factor", "Factor", FieldKind.Number)
+        AddField("Arround", "Rounding", FieldKind.[Integer])
+        AddField("Hidden", "Hidden", FieldKind.Check)
     End Sub
 
     Protected Overrides Sub AddElement()
-        Table.sData.Add(mElement.Code, mElement.GetRow)
+        CType(Table, DimensionsDefinition).sData.Add(mElement.Code, mElement.GetRow)
         Table.Refresh()
     End Sub
 

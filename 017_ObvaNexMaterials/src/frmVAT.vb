@@ -7,12 +7,10 @@ Friend Class frmVAT
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, Optional ByVal IsFolder As Boolean = False)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "VAT")
         Table = Parent.VATs
-        txtCodeField = txtCode
         CodeEditable = False
-        Bind(numRate, ckRate, "Rate")
+        AddField("Rate", "Rate", FieldKind.Number)
     End Sub
 
 End Class

@@ -7,22 +7,20 @@ Friend Class frmWork
     Inherits frmPropertyMaterials
 
     Public Sub New(ByVal Parent As Materials_Class, ByVal Mode As ObvaNex.Library.frmIProperty.enMode, ByVal IsFolder As Boolean)
-        MyBase.New(Parent, Mode, IsFolder)
-        InitializeComponent()
+        MyBase.New(Parent, Mode, IsFolder, "Work")
         Table = Parent.Works
-        txtCodeField = txtCode
-        Bind(txtReference, ckReference, "Reference")
-        Bind(txtTitle, ckTitle, "Title")
-        Bind(txtDescription, ckDescription, "Description")
-        Bind(txtUnit, ckUnit, "Unit")
-        Bind(numPrice_Purchase, ckPrice_Purchase, "Price_Purchase")
-        Bind(numPrice_RateFG, ckPrice_RateFG, "Price_RateFG")
-        Bind(numPrice_RateBen, ckPrice_RateBen, "Price_RateBen")
-        Bind(numPrice_CodeVAT, ckPrice_CodeVAT, "Price_CodeVAT")
-        Bind(chkHidden, ckHidden, "Hidden")
-        Bind(chkHiddenCode, ckHiddenCode, "HiddenCode")
-        Bind(chkHiddenPrice, ckHiddenPrice, "HiddenPrice")
-        Bind(chkHiddenQty, ckHiddenQty, "HiddenQty")
+        AddField("Reference", "Reference", FieldKind.Text)
+        AddField("Title", "Title", FieldKind.Text)
+        AddField("Description", "Description", FieldKind.Lines)
+        AddField("Unit", "Unit", FieldKind.Text)
+        AddField("Price_Purchase", "Purchase price", FieldKind.Number)
+        AddField("Price_RateFG", "Overheads rate", FieldKind.Number)
+        AddField("Price_RateBen", "Profit rate", FieldKind.Number)
+        AddField("Price_CodeVAT", "VAT code", FieldKind.[Integer])
+        AddField("Hidden", "Hidden", FieldKind.Check)
+        AddField("HiddenCode", "Hidden code", FieldKind.Check)
+        AddField("HiddenPrice", "Hidden price", FieldKind.Check)
+        AddField("HiddenQty", "Hidden quantity", FieldKind.Check)
     End Sub
 
 End Class
