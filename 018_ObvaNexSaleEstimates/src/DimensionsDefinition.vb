@@ -2,7 +2,6 @@
 ''' Dimension rows and their unit rows share one table. A dimension code has no delimiter; a unit
 ''' code is the dimension code, the delimiter and a unit part.
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 <ComClass()> _
 Public Class DimensionsDefinition
     Implements Library.IElements(Of DimensionDefinition)

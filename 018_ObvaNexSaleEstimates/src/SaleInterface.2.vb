@@ -15,14 +15,6 @@ Partial Public Class SaleInterface
     Public Event ActiveControlChanged As ActiveControlChangedEventHandler
 
 #Region "Pass Up The Wire"
-    <System.Runtime.InteropServices.DllImport("user32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Auto, ExactSpelling:=True)> _
-    Private Shared Function GetParent(ByVal hWnd As IntPtr) As IntPtr
-    End Function
-
-    <System.Runtime.InteropServices.DllImport("user32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Auto, SetLastError:=True)> _
-    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As Int32, ByVal lParam As IntPtr) As IntPtr
-    End Function
-
     ''' <summary>
     ''' Returns the cached frame handle when set, otherwise the parent window of this control,
     ''' otherwise IntPtr.Zero. Reading Me.Handle creates the control's window if it does not exist

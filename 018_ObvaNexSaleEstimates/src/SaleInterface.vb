@@ -3,7 +3,7 @@ Imports ObvaNex.Library
 Imports ObvaNex.Materials
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-<ComClass()> _
+<ClassInterface(ClassInterfaceType.None)> _
 Partial Public Class SaleInterface
    Inherits System.Windows.Forms.UserControl
 

@@ -1,5 +1,5 @@
 Partial Class frmEstimatedSpecification
-    Inherits ObvaNex.SaleEstimates.frmIProperty
+    Inherits frmIProperty
 
     Protected Overrides Function GetCodeDelimitation() As String
         Return Me.txtCode.CodeDelimitation

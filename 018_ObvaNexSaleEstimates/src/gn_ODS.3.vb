@@ -1,4 +1,4 @@
-<Microsoft.VisualBasic.ComClass()> Partial Public Class gn_ODS
+Partial Public Class gn_ODS
     Implements Library.IGenerate
 
     Private fConfig As frmODS

@@ -1,9 +1,8 @@
 Imports ObvaNex.Library
-<ComClass()>
 Partial Public Class gn_ODS
-    Inherits IGenerate
+    Implements IGenerate
 
-    Public Overrides Sub GetParameters(ByRef Into As System.Windows.Forms.TreeNode)
+    Public Sub GetParameters(ByRef Into As System.Windows.Forms.TreeNode) Implements IGenerate.GetParameters
         Using document As New odsDocument
             Dim DefStrucs As DefStructureHeader
             Dim DefStrucTable As DefStructureTable1Key

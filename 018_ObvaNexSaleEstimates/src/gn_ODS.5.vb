@@ -3,9 +3,8 @@ Imports System.Windows.Forms
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation.Message
 
-<ComClass()>
 Partial Public Class gn_ODS
-    Inherits IGenerate
+    Implements IGenerate
 
     Partial Private Class DefStructureTable1Key
         Inherits DefStructureTableInitial

@@ -1,9 +1,8 @@
 Imports System.ComponentModel
 Imports ObvaNex.Library
 
-<ComClass()>
 Partial Public Class gn_ODS
-    Inherits Library.IGenerate
+    Implements Library.IGenerate
 
 #Region "Def structures"
 

@@ -3,7 +3,6 @@ Imports System.Windows.Forms
 Imports System.Xml
 Imports ObvaNex.Library
 Imports ObvaNex.Materials
-<ComClass()>
 Partial Public Class gn_ODS
     Implements IGenerate
 

@@ -1,4 +1,3 @@
-<ComClass()>
 Partial Public Class gn_ODS
     Implements ObvaNex.Library.IGenerate
 
