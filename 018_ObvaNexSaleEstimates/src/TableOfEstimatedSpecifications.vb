@@ -18,6 +18,26 @@ Public Class TableOfSaleEstimates
     Locations = 9
     BatchAllocation = 10
     UserParameters = 11
+    ' The main table of a source (UndoRow.Source2 left unset) and the project's own tables.
+    None = -1
+    Batch = 12
+    SousTotal05_20 = 13
+    SousTotal14_40 = 14
+    ' Other names the files give to the same tables.
+    EstimatedSpecification = EstimatedSpecifications
+    SaleEstimates = EstimatedSpecifications
+    SpecificationsEstimate = EstimatedSpecifications
+    DIMENSION = Dimensions
+    Units = Dimensions
+    TVA = VAT
+    Project = Generals
+    DataQuantitativeLink = Quantitative
+    Estimated_Contractors_Link = Contractors
+    Project_Batch_Quantitative = Batch
+    ChargesFromCost = SousTotal05_20
+    Project_Charges_From_Total_Cost = SousTotal05_20
+    ChargesFromProduct = SousTotal14_40
+    Project_Charges_From_Total_Product = SousTotal14_40
   End Enum
 
   Public Shared Function ToString() As String()
@@ -71,10 +91,24 @@ Public Class UndoRow : Implements IDisposable
     Remove
     Update
     UpdateCode
+    ' Other names the files give to the same actions.
+    TypeAdd = Add
+    NEWCODE = Add
+    Delete = Remove
+    Edit = Update
+    Edited = Update
+    Modified = Update
+    PreModify = Update
+  End Enum
+  ''' <summary>
+  ''' A second source that no undo action applies to.
+  ''' </summary>
+  Public Enum TypeViewSub As Integer
+    TypeNoApply = -2
   End Enum
 
   ''' <summary>
-  ''' -1 is not a member of either enum and marks a field the constructor did not set.
+  ''' -1 marks a field the constructor did not set; for Source2 it is None, the main table.
   ''' </summary>
   Public Type As TypeUndo = -1
   Public Source As TableOfSaleEstimates.Name = -1

@@ -161,7 +161,7 @@ Partial Public Class gn_ODS
             End Try
         End Sub
 
-        Public Sub GenerateVertical(ByRef Worker As BackgroundWorker, ByRef StartRow As odsRow, ByVal StartWork As Integer, ByVal EndWork As Integer, ByRef WriteIn As odsWorkSheet)
+        Public Overloads Sub GenerateVertical(ByRef Worker As BackgroundWorker, ByRef StartRow As odsRow, ByVal StartWork As Integer, ByVal EndWork As Integer, ByRef WriteIn As odsWorkSheet)
             Try
                 ' inRow is passed by reference through every element and sub table write, so all
                 ' keys share one row position.
@@ -235,7 +235,7 @@ Partial Public Class gn_ODS
             End Try
         End Sub
 
-        Public Sub GenerateHorizontal(ByRef Worker As BackgroundWorker, ByRef StartRow As odsRow, ByVal StartWork As Integer, ByVal EndWork As Integer, ByRef WriteIn As odsWorkSheet)
+        Public Overloads Sub GenerateHorizontal(ByRef Worker As BackgroundWorker, ByRef StartRow As odsRow, ByVal StartWork As Integer, ByVal EndWork As Integer, ByRef WriteIn As odsWorkSheet)
             Try
                 Dim inRow As odsRow = StartRow
                 Dim Total As Integer = EndWork - StartWork

@@ -8,8 +8,8 @@ Partial Public Class gn_ODS
 
     Private Class tWorker : Implements IDisposable
         Public Worker As New BackgroundWorker
-        Public StartRow As Integer? = Nothing
-        Public WriteIn As IWriteTo
+        Public StartRow As odsRow = Nothing
+        Public WriteIn As odsWorkSheet
 
         Public Sub Dispose() Implements IDisposable.Dispose
             ' Fields are cleared after disposal, so a second Dispose does nothing.
