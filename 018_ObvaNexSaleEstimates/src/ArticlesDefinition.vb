@@ -20,8 +20,8 @@ Public Class ArticlesDefinition
     ' ----------------------------------------------------------
     ' Declaration des variables locales
     ' ----------------------------------------------------------
-    Private sData As ITable1 ' Data table1 with plugin
-    Private sDataContractorsLink As ITable2 ' Data table2 with plugin
+    Friend sData As ITable1 ' Data table1 with plugin
+    Friend sDataContractorsLink As ITable2 ' Data table2 with plugin
 
     Private mParent As SaleEstimates_Class ' Parent
     Private mSelections As SelectionsDefinition ' Descendant Selections

@@ -15,7 +15,7 @@ Public Class BuildingContractDefinition
 
 #Region "Variable"
   Private mParent As SaleEstimates_Class
-  Private sData As ITable1
+  Friend sData As ITable1
   Private mSelections As SelectionsDefinition
   Private tResfreshAsynch As Thread
 

@@ -59,7 +59,7 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
 
     Private mParent As SaleEstimates_Class = Nothing                        ' Parent object
-    Private sData As ITable1 = Nothing                                      ' Liste des données
+    Friend sData As ITable1 = Nothing                                      ' Liste des données
     Private mSelections As SelectionsDefinition = Nothing                   ' Select data
     Private mIncludeLinkWork As Boolean
     Private mIncludeLinkArticle As Boolean

@@ -17,16 +17,16 @@ Imports System.Drawing.Printing
     ''' <summary>
     ''' Rows of the estimate, keyed by line code.
     ''' </summary>
-    Private sData As ITable1
+    Friend sData As ITable1
     ''' <summary>
     ''' ITable2 link tables address a row by line code plus one linked code. The ITable3
     ''' quantitative link adds a second linked code, Code and Code2.
     ''' </summary>
-    Private sDataWorksLink As ITable2
-    Private sDataArticlesLink As ITable2
-    Private sDataContractorsLink As ITable2
-    Private sDataTechnicalSpecificationsLink As ITable2
-    Private sDataQuantitativeLink As ITable3
+    Friend sDataWorksLink As ITable2
+    Friend sDataArticlesLink As ITable2
+    Friend sDataContractorsLink As ITable2
+    Friend sDataTechnicalSpecificationsLink As ITable2
+    Friend sDataQuantitativeLink As ITable3
     Private mSelections As SelectionsDefinition
     ''' <summary>
     ''' At most one background refresh thread exists; RefreshAsynch replaces it.

@@ -13,6 +13,10 @@ Public Interface IUserParameter
     ''' <returns></returns>
     ''' <remarks></remarks>
     Property Value() As Object
+    ''' <summary>
+    ''' Type of the value, which picks the parameter's class and dialog.
+    ''' </summary>
+    ReadOnly Property TypeValue() As Library.TreeViewParameters.FIELD_TYPE
 End Interface
 
 ''' <summary>
@@ -35,6 +39,7 @@ Partial Public Class UserParameterText
 
     Friend ReadOnly mSaleEstimates As SaleEstimates_Class
     Private mRow As Library.Row
+    Private mParent As UserParameters
 
 #Region "Constructor"
     ''' <summary>
@@ -205,7 +210,7 @@ Partial Public Class UserParameterText
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property TypeValue() As Library.TreeViewParameters.FIELD_TYPE
+    Public ReadOnly Property TypeValue() As Library.TreeViewParameters.FIELD_TYPE Implements IUserParameter.TypeValue
         Get
             Return Library.TreeViewParameters.FIELD_TYPE.Text
         End Get
@@ -293,6 +298,7 @@ Partial Public Class UserParameterYesNo
 
     Friend ReadOnly mSaleEstimates As SaleEstimates_Class
     Private mRow As Library.Row
+    Private mParent As UserParameters
 
 #Region "Constructor"
     ''' <summary>
@@ -450,7 +456,7 @@ Partial Public Class UserParameterYesNo
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property TypeValue() As Library.TreeViewParameters.FIELD_TYPE
+    Public ReadOnly Property TypeValue() As Library.TreeViewParameters.FIELD_TYPE Implements IUserParameter.TypeValue
         Get
             Return Library.TreeViewParameters.FIELD_TYPE.YesNo
         End Get

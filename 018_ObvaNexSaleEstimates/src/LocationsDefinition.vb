@@ -13,7 +13,7 @@ Public Class LocationsDefinition
     Implements IDisposable
 
     Private mParent As SaleEstimates_Class
-    Private sData As ITable1
+    Friend sData As ITable1
     Private mSelections As SelectionsDefinition
     Private tResfreshAsynch As System.Threading.Thread
 

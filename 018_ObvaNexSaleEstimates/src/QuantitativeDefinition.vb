@@ -12,7 +12,7 @@ Public Class QuantitativeDefinition
 #Region "Declaration"
     Private mParent As SaleEstimates_Class
 
-    Private sData As ObvaNex.Library.ITable1
+    Friend sData As ObvaNex.Library.ITable1
 
     Private mSelections As SelectionsDefinition
 

@@ -16,7 +16,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' Holds the rows keyed by hierarchical code. Every member reads or changes the list
     ''' through it.
     ''' </summary>
-    Private sData As ITable1
+    Friend sData As ITable1
 
     Private mParent As SaleEstimates_Class
     Private mSelections As ObvaNex.Library.SelectionsDefinition

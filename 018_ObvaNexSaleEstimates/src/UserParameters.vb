@@ -11,7 +11,7 @@ Public Class UserParameters
     Implements IElements(Of IUserParameter)
 
     Private mParent As SaleEstimates_Class
-    Private sData As Library.ITable1
+    Friend sData As Library.ITable1
     Private mSelections As SelectionsDefinition
 
     Private tResfreshAsynch As Thread
