@@ -85,6 +85,8 @@ Partial Public Class GeneralitiesDetail
         Me.OnGotFocus(e)
     End Sub
 
+    Private mFocusedControl As Object
+
     ReadOnly Property FocusedControl() As Object
         Get
             Return Me.mFocusedControl

@@ -110,7 +110,7 @@ end0:
             Try
                 Dim DefaultCountry As String = cmbClientCountry.SelectedValue
                 Dim DefaultCountryText As String = cmbClientCountry.SelectedItem.Param.Item("name")
-                Stati.FileName = My.Application.Info.DirectoryPath & "\cities_" & DefaultCountry.ToLower & ".txt"
+                Stati.FileName = My.Application.Info.DirectoryPath & "\states_" & DefaultCountry.ToLower & ".txt"
                 Stati.Text = Stati.Text & " (" & DefaultCountry & " - " & DefaultCountryText & ")"
                 ' The wait cursor is reset before the modal dialog opens and set again only if
                 ' something was saved.

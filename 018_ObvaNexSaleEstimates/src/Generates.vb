@@ -37,7 +37,7 @@ Public Class Generates
 
     End Sub
 
-    Public ReadOnly Property Generates(ByVal Index As Integer) As ObvaNex.Library.IGenerate
+    Public ReadOnly Property Item(ByVal Index As Integer) As ObvaNex.Library.IGenerate
         Get
             ' Without Materials there are no plugins: this returns Nothing and Count returns 0.
             ' Index itself is passed through unchecked.

@@ -504,7 +504,7 @@ Public Class GeneratorSale
         If CalculateQuantitative And mQuantitative.Count > 0 Then
           iLot = 1
           iLotCount = 100
-          If taskQuantitaive.Count > 1000 Then iLotCount = 200
+          If mQuantitative.Count > 1000 Then iLotCount = 200
 
           iLength = iLotCount
           ' Quantitative entries are split into batches of iLotCount, each with its own worker

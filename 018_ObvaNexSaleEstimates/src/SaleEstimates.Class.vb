@@ -244,13 +244,13 @@ Public Class SaleEstimates_Class
           Next
           If mPlugin Is Nothing Then
             RemoveHandler Plugins.SendError, AddressOf SendError
-            RemoveHandler Plugins.SendError, AddressOf SendError
+            RemoveHandler Plugins.SendErrorEx, AddressOf SendError
             Dim ExPlugin As New Library.ExceptionTranslated(Library.Translation.Message.Sys_InterfaceNotModuleValid, "IDefinePluginProject")
             Me.SendError(Reflection.Assembly.GetExecutingAssembly.GetName.Name, ExPlugin)
             Throw ExPlugin
           Else
             RemoveHandler Plugins.SendError, AddressOf SendError
-            RemoveHandler Plugins.SendError, AddressOf SendError
+            RemoveHandler Plugins.SendErrorEx, AddressOf SendError
             memFileName = ProjectFile
             mGenerates = New Generates(Me)
 
@@ -261,7 +261,7 @@ Public Class SaleEstimates_Class
         End If
       Next
       RemoveHandler Plugins.SendError, AddressOf SendError
-      RemoveHandler Plugins.SendError, AddressOf SendError
+      RemoveHandler Plugins.SendErrorEx, AddressOf SendError
 
     End Using
 

@@ -266,9 +266,9 @@ Partial Public Class SaleInterface
     End Sub
 
     ''' <summary>
-    ''' Only quantities, locations, estimated specifications, articles, technical specifications and
-    ''' contractors duplicate. Building contract has an empty case, and general data, dimensions and
-    ''' VAT fall to Case Else, so all four do nothing.
+    ''' Quantities, locations, estimated specifications, articles, building contract, technical
+    ''' specifications and contractors duplicate. General data, dimensions and VAT fall to Case Else,
+    ''' so all three do nothing.
     ''' </summary>
     Private Sub btDuplicate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btDuplicate.Click
         Select Case ToolChecked
@@ -281,6 +281,7 @@ Partial Public Class SaleInterface
             Case TableOfSaleEstimates.Name.Articles
                 mnuArticleDuplicate_Click(sender, e)
             Case TableOfSaleEstimates.Name.BuildingContract
+                mnuBuildingContractDuplicate_Click(sender, e)
             Case TableOfSaleEstimates.Name.TechnicalSpecifications
                 mnuTechnicalSpecificationDuplicate_Click(sender, e)
             Case TableOfSaleEstimates.Name.Contractors

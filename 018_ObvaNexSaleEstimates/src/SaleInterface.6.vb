@@ -31,26 +31,23 @@ Partial Public Class SaleInterface
                 ' frm is typed Object, so the calls below bind late and depend on each form class
                 ' exposing SetValues, SetCheckedBoxShow, ShowOption and ShowDialog.
                 Dim frm As Object = Nothing
+                Dim Mode As ObvaNex.Library.frmIProperty.enMode = If(InSelection, ObvaNex.Library.frmIProperty.enMode.Blank, ObvaNex.Library.frmIProperty.enMode.Unselection)
+                ' Each type of parameter has its own dialog, as in UserParameters.ShowUserParameter.
                 Select Case Parameter.TypeValue
-                    Case TreeViewParameters.FIELD_TYPE.Text
-                        If InSelection Then
-                            frm = New frmPUText(mSaleEstimates, ObvaNex.Library.frmIProperty.enMode.Blank, False)
-                            frm.Text &= " - " & GeneralsMat.Translator.Translate(ObvaNex.Library.Translation.Message.mlngSelectionParParametres)
-                        Else
-                            frm = New frmPUText(mSaleEstimates, ObvaNex.Library.frmIProperty.enMode.Unselection, False)
-                            frm.Text &= " - " & GeneralsMat.Translator.Translate(ObvaNex.Library.Translation.Message.mlngDeselectionParParametres)
-                        End If
-                    Case TreeViewParameters.FIELD_TYPE.Button
-
-                    Case TreeViewParameters.FIELD_TYPE.CodeOfStructureAndComponement
-
-                    Case TreeViewParameters.FIELD_TYPE.List
-
-                    Case TreeViewParameters.FIELD_TYPE.Node
-
+                    Case TreeViewParameters.FIELD_TYPE.Text : frm = New frmPUText(mSaleEstimates, Mode, False)
+                    Case TreeViewParameters.FIELD_TYPE.Bool : frm = New frmPUYesNo(mSaleEstimates, Mode, False)
+                    Case TreeViewParameters.FIELD_TYPE.Integer : frm = New frmPUInteger(mSaleEstimates, Mode, False)
+                    Case TreeViewParameters.FIELD_TYPE.Dbl : frm = New frmPUDouble(mSaleEstimates, Mode, False)
+                    Case TreeViewParameters.FIELD_TYPE.List : frm = New frmPUList(mSaleEstimates, Mode, False)
+                    Case TreeViewParameters.FIELD_TYPE.Dat : frm = New frmPUDate(mSaleEstimates, Mode, False)
                     Case Else
                         Throw New ExceptionTranslated(Translation.Message.mlngTypeInconnu, "TypeValue=" & Parameter.TypeValue)
                 End Select
+                If InSelection Then
+                    frm.Text &= " - " & GeneralsMat.Translator.Translate(ObvaNex.Library.Translation.Message.mlngSelectionParParametres)
+                Else
+                    frm.Text &= " - " & GeneralsMat.Translator.Translate(ObvaNex.Library.Translation.Message.mlngDeselectionParParametres)
+                End If
                 Try
                     frm.SetValues(Parameter, True)
                     frm.SetCheckedBoxShow()

@@ -39,6 +39,7 @@ Partial Friend Class frmEstimatedSpecification
 
 #Region "Fields"
     Dim InReading As Boolean = False
+    Private mEstimatedSpec As EstimatedSpecificationDefinition
 #End Region
 
 #Region "Initialize"

@@ -51,6 +51,9 @@ Public Class frmPDFFrom
         Me.pvPDF.PagePosition = KVP.GetPage
     End Sub
 
+    Private Sub mnuCloseMenu_Click(sender As Object, e As EventArgs) Handles mnuCloseMenu.Click
+
+    End Sub
     Private Sub mnuSelectAll_Click(sender As Object, e As EventArgs) Handles mnuSelectAll.Click
         For i As Integer = 0 To lstParameters.Items.Count - 1
             ' Each call raises ItemCheck, which updates that field; the viewer is redrawn once
