@@ -76,6 +76,8 @@ Friend MustInherit Class frmElementProperty
             If Not mEditors.ContainsKey(Field) Then
                 If TypeOf Value Is Boolean Then
                     AddField(Field, New CheckBox With {.Name = "chkValue" & Field, .AutoSize = True})
+                ElseIf TypeOf Value Is String() Then
+                    AddField(Field, New TextBox With {.Name = "txt" & Field, .Size = New Size(250, 60), .Multiline = True, .ScrollBars = ScrollBars.Vertical, .Tag = GetType(String())})
                 ElseIf Field = "Description" OrElse Field = "Observation" Then
                     AddField(Field, New RichTextBox With {.Name = "rtf" & Field, .Size = New Size(250, 60)})
                 Else
@@ -85,6 +87,8 @@ Friend MustInherit Class frmElementProperty
             Dim Editor As Control = mEditors(Field)
             If TypeOf Editor Is CheckBox Then
                 CType(Editor, CheckBox).Checked = CBool(Value)
+            ElseIf TypeOf Value Is String() Then
+                CType(Editor, TextBox).Lines = CType(Value, String())
             ElseIf TypeOf Editor Is RichTextBox AndAlso CStr(Value).StartsWith("{\rtf") Then
                 CType(Editor, RichTextBox).Rtf = CStr(Value)
             Else
@@ -116,6 +120,7 @@ Friend MustInherit Class frmElementProperty
         Dim Editor As Control = mEditors(Field)
         If TypeOf Editor Is CheckBox Then Return CType(Editor, CheckBox).Checked
         If TypeOf Editor Is RichTextBox Then Return CType(Editor, RichTextBox).Rtf
+        If Editor.Tag IsNot Nothing Then Return CType(Editor, TextBox).Lines
         Return Editor.Text
     End Function
 
@@ -139,6 +144,8 @@ Friend MustInherit Class frmElementProperty
             Dim Value As Object = CallByName(Element, Field, CallType.Get)
             If TypeOf Value Is Boolean Then
                 If CBool(Value) <> CBool(GetValue(Field)) Then Return False
+            ElseIf TypeOf Value Is String() Then
+                If Join(CType(Value, String()), vbCrLf).ToUpper Like mEditors(Field).Text.ToUpper = False Then Return False
             ElseIf Not CStr(Value).ToUpper Like CStr(mEditors(Field).Text).ToUpper Then
                 Return False
             End If
