@@ -100,7 +100,7 @@ Partial Public Class UserParameterText
     ''' Libère la mémoire 
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IUserParameter.Dispose
         ' After Dispose the row is gone, so any later property access on this instance fails.
         If Not mRow Is Nothing Then
             mRow.Dispose()
@@ -129,7 +129,7 @@ Partial Public Class UserParameterText
     ''' <value></value>
     ''' <returns> <c>true</c> si Folder; sinon, <c>false</c>.</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IUserParameter.IsFolder
         Get
             ' Works without a parent collection. The folder test looks at every user parameter
             ' key of the estimate and uses the article code delimiter.
@@ -143,7 +143,7 @@ Partial Public Class UserParameterText
     ''' </summary>
     ''' <returns>Objet Flash UserParameters. Nothing si aucun</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Parent() As Object
+    Public ReadOnly Property Parent() As Object Implements IUserParameter.Parent
         Get
             Return mParent
         End Get
@@ -251,7 +251,7 @@ Partial Public Class UserParameterText
     ''' </summary>
     ''' <returns>Objet Code. Nothing si aucun</returns>
     ''' <remarks></remarks>
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IUserParameter.GetCodeProperty
         ' Code properties are held by the parent collection, so a detached parameter has none.
         If mParent Is Nothing Then Return Nothing
         Return mParent.GetCodeProperty(mRow("Code"))
@@ -262,7 +262,7 @@ Partial Public Class UserParameterText
     ''' </summary>
     ''' <returns>niveau ou -1 si incorrect</returns>
     ''' <remarks></remarks>
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements IUserParameter.GetLevel
         ' The level needs the parent's code delimiter, so a detached parameter reports -1.
         If mParent Is Nothing Then Return -1
         Return Library.Generals.GetLevelCode(Code, mParent.CodeDelimitation)
@@ -273,7 +273,7 @@ Partial Public Class UserParameterText
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetRow() As Library.Row
+    Public Function GetRow() As Library.Row Implements IUserParameter.GetRow
         Return mRow
     End Function
 
@@ -357,7 +357,7 @@ Partial Public Class UserParameterYesNo
     ''' Libère la mémoire 
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IUserParameter.Dispose
         If Not mRow Is Nothing Then
             mRow.Dispose()
             mRow = Nothing
@@ -385,7 +385,7 @@ Partial Public Class UserParameterYesNo
     ''' <value></value>
     ''' <returns> <c>true</c> si Folder; sinon, <c>false</c>.</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IUserParameter.IsFolder
         Get
             If mSaleEstimates Is Nothing Then Return False
             Return Library.Generals.IsFolder(mSaleEstimates.UserParameters.Keys, mRow("Code"), mSaleEstimates.Articles.CodeDelimitation)
@@ -397,7 +397,7 @@ Partial Public Class UserParameterYesNo
     ''' </summary>
     ''' <returns>Objet Flash UserParameters. Nothing si aucun</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Parent() As Object
+    Public ReadOnly Property Parent() As Object Implements IUserParameter.Parent
         Get
             Return mParent
         End Get
@@ -467,7 +467,7 @@ Partial Public Class UserParameterYesNo
     ''' </summary>
     ''' <returns>Objet Code. Nothing si aucun</returns>
     ''' <remarks></remarks>
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IUserParameter.GetCodeProperty
         If mParent Is Nothing Then Return Nothing
         Return mParent.GetCodeProperty(mRow("Code"))
     End Function
@@ -477,7 +477,7 @@ Partial Public Class UserParameterYesNo
     ''' </summary>
     ''' <returns>niveau ou -1 si incorrect</returns>
     ''' <remarks></remarks>
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements IUserParameter.GetLevel
         ' The level needs the parent's code delimiter, so a detached parameter reports -1.
         If mParent Is Nothing Then Return -1
         Return Library.Generals.GetLevelCode(Code, mParent.CodeDelimitation)
@@ -488,7 +488,7 @@ Partial Public Class UserParameterYesNo
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetRow() As Library.Row
+    Public Function GetRow() As Library.Row Implements IUserParameter.GetRow
         Return mRow
     End Function
 

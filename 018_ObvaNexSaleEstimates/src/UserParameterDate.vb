@@ -215,7 +215,7 @@ Partial Public Class UserParameterDate : Implements IDisposable, IUserParameter
         Return mRow
     End Function
 
-    Public Function GetValueFormated() As String Implements IUserParameter.GetValueFormated
+    Public Function GetValueFormated() As String
         Dim Format As String = Me.Format
         If Format.Length > 0 Then Return Strings.Format(Value, Format)
         ' With no format, VB converts the date to text implicitly.

@@ -73,7 +73,7 @@ Partial Public Class UserParameterInteger
 
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IUserParameter.Dispose
         If mRow IsNot Nothing Then
             mRow.Dispose()
             mRow = Nothing
@@ -94,7 +94,7 @@ Partial Public Class UserParameterInteger
 
     End Sub
 
-    Public ReadOnly Property IsFolder As Boolean
+    Public ReadOnly Property IsFolder As Boolean Implements IUserParameter.IsFolder
 
         Get
             If mSaleEstimates Is Nothing Then Return False
@@ -198,17 +198,17 @@ Partial Public Class UserParameterInteger
         End Set
     End Property
 
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IUserParameter.GetCodeProperty
         If mParent Is Nothing Then Return Nothing
         Return mParent.GetCodeProperty(mRow.Item("Code"))
     End Function
 
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements IUserParameter.GetLevel
         If mParent Is Nothing Then Return -1
         Return Library.Generals.GetLevelCode(Code, mParent.CodeDelimitation)
     End Function
 
-    Public Function GetRow() As Library.Row
+    Public Function GetRow() As Library.Row Implements IUserParameter.GetRow
         Return mRow
     End Function
 
