@@ -387,7 +387,7 @@ Public Class ChargesDetail
     Public Sub Initialize(ByVal Charges As ProjectCharges)
         mCharges = Charges
         dgvLines.Rows.Clear()
-        If Charges Is Nothing Then Exit Sub
+        If Charges Is Nothing OrElse Charges.Keys Is Nothing Then Exit Sub
         For Each Code As String In Charges.Keys
             Dim Charge As ProjectCharge = Charges(Code)
             AddLine("C", Code, Charge.Type.ToString, Charge.Pourcentage, Charge.Amount, Charge.Minimum, Charge.Maximum, Charge.Total)

@@ -24,7 +24,7 @@ Friend MustInherit Class frmNames
         ResumeLayout(False)
         Dim Keys As String() = List.Keys
         If Keys IsNot Nothing Then txtNames.Lines = Keys
-        OkEnabled = Not CBool(List.ReadOnly)
+        OkEnabled = Not CBool(List.[ReadOnly])
     End Sub
 
     Public ReadOnly Property IsSaved() As Boolean
