@@ -7,6 +7,7 @@ Imports ObvaNex.Library.Translation
 ''' </summary>
 <Microsoft.VisualBasic.ComClass()> Public Class ArticleDefinition
     Implements IElementPrice
+    Implements IElementCode
 
     Private mParent As ArticlesDefinition
     Private mSaleEstimates As SaleEstimates_Class
@@ -68,7 +69,7 @@ Imports ObvaNex.Library.Translation
     ''' After Dispose, Row is Nothing and every property that reads it will fail. mSaleEstimates is
     ''' not cleared.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Me.Row Is Nothing = False Then
             Me.Row.Dispose()
             Me.Row = Nothing
@@ -118,16 +119,16 @@ Imports ObvaNex.Library.Translation
         Return Me
     End Function
 
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IElementCode.GetCodeProperty
         If Me.mParent Is Nothing Then Return Nothing
         Return Me.mParent.GetCodeProperty(Me.Row("Code"))
     End Function
 
-    Public Function GetRow() As Library.Row
+    Public Function GetRow() As Library.Row Implements IElementCode.GetRow
         Return Me.Row
     End Function
 
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IElementCode.IsFolder
         Get
             If Me.mSaleEstimates Is Nothing Then Return False
 
@@ -150,19 +151,19 @@ Imports ObvaNex.Library.Translation
         End Get
     End Property
 
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements IElementCode.Code
         Get
             Return Me.Row("Code")
         End Get
     End Property
 
-    Public ReadOnly Property CodeLibrary() As String
+    Public ReadOnly Property CodeLibrary() As String Implements IElementPrice.CodeLibrary
         Get
             Return Me.Row("CodeLibrary")
         End Get
     End Property
 
-    Public Property Reference() As String
+    Public Property Reference() As String Implements IElementPrice.Reference
         Get
             Return Me.Row("Reference")
         End Get
@@ -175,7 +176,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property Title() As String
+    Public Property Title() As String Implements IElementPrice.Title
         Get
             Return Me.Row("Title")
         End Get
@@ -187,7 +188,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property Description() As String
+    Public Property Description() As String Implements IElementPrice.Description
         Get
             Return Me.Row("Description")
         End Get
@@ -199,7 +200,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property Hidden() As Boolean
+    Public Property Hidden() As Boolean Implements IElementPrice.Hidden
         Get
             Return Me.Row.Item4("Hidden")
         End Get
@@ -211,7 +212,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property HiddenCode() As Boolean
+    Public Property HiddenCode() As Boolean Implements IElementPrice.HiddenCode
         Get
             Return Me.Row.Item4("HiddenCode")
         End Get
@@ -223,7 +224,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property HiddenQty() As Boolean
+    Public Property HiddenQty() As Boolean Implements IElementPrice.HiddenQty
         Get
             Return Me.Row.Item4("HiddenQty")
         End Get
@@ -237,7 +238,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property HiddenPrice() As Boolean
+    Public Property HiddenPrice() As Boolean Implements IElementPrice.HiddenPrice
         Get
             Return Me.Row.Item4("HiddenPrice")
         End Get
@@ -318,7 +319,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property Price_Purchase() As Double
+    Public Property Price_Purchase() As Double Implements IElementPrice.Price_Purchase
         Get
             Return Me.Row.Item3("Price_Purchase")
         End Get
@@ -380,7 +381,7 @@ Imports ObvaNex.Library.Translation
     End Property
 
 
-    Public Property Quantity() As Double
+    Public Property Quantity() As Double Implements IElementPrice.Quantity
         Get
             Return Me.Row.Item3("Quantity")
         End Get
@@ -413,7 +414,7 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public Property Quantity_Multiple() As Double
+    Public Property Quantity_Multiple() As Double Implements IElementPrice.Quantity_Multiple
         Get
             Return Me.Row.Item3("Quantity_Multiple")
         End Get
@@ -443,13 +444,13 @@ Imports ObvaNex.Library.Translation
         End Set
     End Property
 
-    Public ReadOnly Property Quantity_Total() As Double
+    Public ReadOnly Property Quantity_Total() As Double Implements IElementPrice.Quantity_Total
         Get
             Return Me.Row.Item3("Quantity_Total")
         End Get
     End Property
 
-    Public ReadOnly Property Price_Total() As Double
+    Public ReadOnly Property Price_Total() As Double Implements IElementPrice.Price_Total
         Get
             Return Me.Row.Item3("Price_Total")
         End Get
@@ -484,7 +485,7 @@ Imports ObvaNex.Library.Translation
         Me.Parent.UpdateParentPrice(Me.Row.Item("Code"), Diff_Total)
     End Sub
 
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements IElementCode.GetLevel
         ' Returns -1 when detached, because there is no code delimiter to count levels with.
         If Me.mParent Is Nothing Then Return -1
         Return Generals.GetLevelCode(Me.Code, Me.mParent.CodeDelimitation)

@@ -111,7 +111,7 @@ Public Class ArticlesDefinition
     ''' <value>[Boolean]</value>
     ''' <returns>[Boolean]</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements IElements(Of ArticleDefinition).AutoResizeCodeFormat
         ' ----------------------------------------------------------
         ' Lire le style d'affichage de la c direction
         ' ----------------------------------------------------------
@@ -126,7 +126,7 @@ Public Class ArticlesDefinition
     ''' <value>[String]</value>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements IElements(Of ArticleDefinition).CodeDelimitation
         ' ----------------------------------------------------------
         ' Lire le code dans la table
         ' ----------------------------------------------------------
@@ -140,7 +140,7 @@ Public Class ArticlesDefinition
     ''' <value>[String]</value>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements IElements(Of ArticleDefinition).CodeFormat
         ' ----------------------------------------------------------
         ' Lire le code dans la table
         ' ----------------------------------------------------------
@@ -155,7 +155,7 @@ Public Class ArticlesDefinition
     '''<value>[Integer]</value>
     '''<returns>[Integer]</returns>
     '''<remarks></remarks>
-    Public ReadOnly Property Count() As Integer
+    Public ReadOnly Property Count() As Integer Implements IElements(Of ArticleDefinition).Count
         ' ----------------------------------------------------------
         ' Lire la quantit√© d'objet dans la liste
         ' ----------------------------------------------------------
@@ -171,7 +171,7 @@ Public Class ArticlesDefinition
     ''' <value>[String, String]</value>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public Function GetCodeProperty(ByVal Code As String) As Code
+    Public Function GetCodeProperty(ByVal Code As String) As Code Implements IElements(Of ArticleDefinition).GetCodeProperty
         ' ----------------------------------------------------------
         ' Retourne le code format√©
         ' ----------------------------------------------------------
@@ -184,7 +184,7 @@ Public Class ArticlesDefinition
     ''' <param name="Filters">Filter in [FiltersDefinition]</param>
     ''' <returns>[Array String]</returns>
     ''' <remarks></remarks>
-    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String()
+    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String() Implements IElements(Of ArticleDefinition).GetKeys
         ' ----------------------------------------------------------
         ' Recherche toutes les cl√© qui concorde au filtre
         ' ----------------------------------------------------------
@@ -195,7 +195,7 @@ Public Class ArticlesDefinition
     ''' Returns -1 on an empty table. The match is an exact string comparison against the stored
     ''' codes, so Code must already be formatted.
     ''' </summary>
-    Public Function IndexOf(ByVal Code As String) As Integer
+    Public Function IndexOf(ByVal Code As String) As Integer Implements IElements(Of ArticleDefinition).IndexOf
         Dim tKeys As String() = sData.Keys
         If tKeys Is Nothing OrElse tKeys.Length = 0 Then Return -1
         Return Array.IndexOf(tKeys, Code)
@@ -220,7 +220,7 @@ Public Class ArticlesDefinition
         End Using
     End Function
 
-    Default Public ReadOnly Property Item(ByVal Code As String) As ArticleDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As ArticleDefinition Implements IElements(Of ArticleDefinition).Item
         Get
             ' Returns Nothing for an unknown code. Each call wraps the row in a new
             ' ArticleDefinition, which callers here dispose.
@@ -239,7 +239,7 @@ Public Class ArticlesDefinition
     ''' <value>[String, String]</value>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String
+    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String Implements IElements(Of ArticleDefinition).GetStringValue
         ' ----------------------------------------------------------
         ' Retourne la valeur de la colonne demand√©e d'un stock.
         ' ----------------------------------------------------------
@@ -254,7 +254,7 @@ Public Class ArticlesDefinition
     ''' <value>[String, String]</value>
     ''' <returns>[Double]</returns>
     ''' <remarks></remarks>
-    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double
+    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double Implements IElements(Of ArticleDefinition).GetDoubleValue
         ' ----------------------------------------------------------
         ' Retourne la valeur de la colonne demand√©e d'un stock.
         ' ----------------------------------------------------------
@@ -269,7 +269,7 @@ Public Class ArticlesDefinition
     ''' <value>[String, String]</value>
     ''' <returns>[Integer]</returns>
     ''' <remarks></remarks>
-    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer
+    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer Implements IElements(Of ArticleDefinition).GetIntegerValue
         ' ----------------------------------------------------------
         ' Retourne la valeur de la colonne demand√©e d'un stock.
         ' ----------------------------------------------------------
@@ -282,7 +282,7 @@ Public Class ArticlesDefinition
     ''' <value>[String()]</value>
     ''' <returns>[String()]</returns>
     ''' <remarks>Changes key</remarks>
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements IElements(Of ArticleDefinition).Keys
         Get
             ' ----------------------------------------------------------
             ' Retourne le code de l'item demand√©e
@@ -317,7 +317,7 @@ Public Class ArticlesDefinition
     ''' </summary>
     '''<value>[False](Boolean)</value>
     '''<returns>[Boolean]</returns>
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements IElements(Of ArticleDefinition).[ReadOnly]
         ' ----------------------------------------------------------
         ' Autorise ou interdis l'√©criture.
         ' ----------------------------------------------------------
@@ -330,7 +330,7 @@ Public Class ArticlesDefinition
     ''' Refreshes the collection of articles
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub Refresh()
+    Public Sub Refresh() Implements IElements(Of ArticleDefinition).Refresh
         ' ----------------------------------------------------------
         ' Reactualise les s√©lections
         ' ----------------------------------------------------------
@@ -354,7 +354,7 @@ Public Class ArticlesDefinition
     ''' Update a collection of items and clearing the active selection
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub RefreshAsynch()
+    Public Sub RefreshAsynch() Implements IElements(Of ArticleDefinition).RefreshAsynch
         ' -- Attend la fin de la t√¢che toujours en cours
         If tResfreshAsynch IsNot Nothing Then
             ' -- Interrompt le thread toujours en cours
@@ -371,13 +371,13 @@ Public Class ArticlesDefinition
         ' The thread runs Refresh, whose own Try block catches its errors.
         tResfreshAsynch.Start()
     End Sub
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of ArticleDefinition).IsSynch
         Get
             ' True when no refresh was started or when the last one is not in the Running state.
             Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
         End Get
     End Property
-    Public Sub WaitSynch()
+    Public Sub WaitSynch() Implements IElements(Of ArticleDefinition).WaitSynch
         If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
             ' Blocks the caller until the background refresh ends. Returns at once when none is
             ' running.
@@ -785,7 +785,7 @@ Public Class ArticlesDefinition
     ''' <param name="Code">Source code in [String]</param>
     ''' <param name="ToCode">Destination code in [String]</param>
     ''' <remarks>Replace the destination if it exists and change keys</remarks>
-    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of ArticleDefinition).DuplicateCode
         ' ----------------------------------------------------------
         ' Duplique les s√©lections
         ' ----------------------------------------------------------
@@ -898,7 +898,7 @@ Public Class ArticlesDefinition
     ''' </summary>
     ''' <param name="Code">Code in [String]</param>
     ''' <remarks>Changes the codes of an article and the conditions where the sub-file OBJ code</remarks>
-    Public Sub ShiftCode(ByVal Code As String)
+    Public Sub ShiftCode(ByVal Code As String) Implements IElements(Of ArticleDefinition).ShiftCode
         ' ----------------------------------------------------------
         ' D√©place les codes avant la suppression [Code] ce qui change l'ordre dans le tableau
         ' ----------------------------------------------------------
@@ -1094,7 +1094,7 @@ Public Class ArticlesDefinition
     ''' <param name="Code">Source code in [String]</param>
     ''' <param name="ToCode">Destination code in [String]</param>
     ''' <remarks>Changes keys and replaces the target code to the source code </remarks>
-    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of ArticleDefinition).ChangeCode
         ' ----------------------------------------------------------
         ' Deplace les items de [Code] √† [ToCode](√âcrase ToCode s'il existe)
         ' ----------------------------------------------------------
@@ -1408,7 +1408,7 @@ Public Class ArticlesDefinition
     ''' </summary>
     ''' <returns>[ViewStyle]</returns>
     ''' <remarks></remarks>
-    Public Function GetLayout() As TableViewStyle.ViewStyle
+    Public Function GetLayout() As TableViewStyle.ViewStyle Implements IElements(Of ArticleDefinition).GetLayout
         ' ----------------------------------------------------------
         ' Retourne la configuration du graphique
         ' ----------------------------------------------------------
@@ -1445,7 +1445,7 @@ Public Class ArticlesDefinition
     ''' <summary>
     ''' Late-bound overload. The cast fails for an object that is not a ControlToView.
     ''' </summary>
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of ArticleDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
 
@@ -1467,7 +1467,7 @@ Public Class ArticlesDefinition
             mUpdateControlView.Add(CType(CView.GetTreeView(), ControlToView))
         End If
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of ArticleDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
 
@@ -1509,7 +1509,7 @@ Public Class ArticlesDefinition
     ''' </summary>
     ''' <returns>[Array ControlToView]</returns>
     ''' <remarks></remarks>
-    Friend Function GetUpdateControlView() As ControlToView()
+    Friend Function GetUpdateControlView() As ControlToView() Implements IElements(Of ArticleDefinition).GetUpdateControlView
         ' ToArray gives the caller a separate array, so changes to it do not touch the registered
         ' list.
         Return mUpdateControlView.ToArray
@@ -1520,7 +1520,7 @@ Public Class ArticlesDefinition
     ''' </summary>
     ''' <param name="Controls">Controls in [Array ControlToView]</param>
     ''' <remarks></remarks>
-    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView()) Implements IElements(Of ArticleDefinition).SetUpdateControlView
         ' ----------------------------------------------------------
         ' D√©finit les graphiques de mise √† jour
         ' ----------------------------------------------------------
@@ -1547,7 +1547,7 @@ Public Class ArticlesDefinition
     ''' Returns a copy of the list of the columns of the table articles
     '''</summary>
     '''<returns>[Columns]</returns>
-    Public Function GetColumns() As Columns
+    Public Function GetColumns() As Columns Implements IElements(Of ArticleDefinition).GetColumns
         ' ----------------------------------------------------------
         ' Retourne les colonnes + les colonnes du plugins
         ' ----------------------------------------------------------
@@ -1696,7 +1696,7 @@ Public Class ArticlesDefinition
     ''' <param name="Code">Code in [String]</param>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public Function GetEndCode(ByVal Code As String) As String
+    Public Function GetEndCode(ByVal Code As String) As String Implements IElements(Of ArticleDefinition).GetEndCode
         Return Library.Generals.GetEndCode(Code, sData.CodeDelimitation)
     End Function
 
@@ -1706,7 +1706,7 @@ Public Class ArticlesDefinition
     ''' <param name="Code">Code in [String]</param>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public Function GetFormatedCode(ByVal Code As String) As String
+    Public Function GetFormatedCode(ByVal Code As String) As String Implements IElements(Of ArticleDefinition).GetFormatedCode
         ' ----------------------------------------------------------
         ' Retourne le code format√© √† partir d'un code sans format
         ' ----------------------------------------------------------
@@ -1719,7 +1719,7 @@ Public Class ArticlesDefinition
     ''' <param name="Code">Code in [String]</param>
     ''' <returns>[String]</returns>
     ''' <remarks></remarks>
-    Public Function GetParentCode(ByVal Code As String) As String
+    Public Function GetParentCode(ByVal Code As String) As String Implements IElements(Of ArticleDefinition).GetParentCode
         ' ----------------------------------------------------------
         ' Retourne le code du niveau parent
         ' ----------------------------------------------------------

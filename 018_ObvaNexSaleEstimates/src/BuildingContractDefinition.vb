@@ -139,7 +139,7 @@ Public Class BuildingContractDefinition
     Return Generals.GetInteger(sData.Rows(Code, NameOfColumn))
   End Function
 
-  Public ReadOnly Property Keys() As String()
+  Public ReadOnly Property Keys() As String() Implements IElements(Of BuildingContract_Line).Keys
     Get
       Return sData.Keys
     End Get
@@ -291,7 +291,7 @@ Public Class BuildingContractDefinition
     Add(NewItem)
   End Sub
 
-  Public Sub Add(ByRef NewItem As BuildingContract_Line)
+  Public Sub Add(ByRef NewItem As BuildingContract_Line) Implements IElements(Of BuildingContract_Line).Add
     If sData.ReadOnly Then Throw New ExceptionTranslated(ObvaNex.Library.Translation.Message.M52346_ReadOnly)
     If NewItem Is Nothing Then Throw New ExceptionTranslated(ObvaNex.Library.Translation.Message.M52308_ArgumentNul, "NewItem")
     Dim Code As String = NewItem.Code
@@ -342,7 +342,7 @@ Public Class BuildingContractDefinition
 
   End Function
 
-  Public Sub Add(ByVal Code As String, ByRef MaterialBCLineItem As Object) Implements ObvaNex.Library.IElements(Of BuildingContract_Line).Add
+  Public Sub Add(ByVal Code As String, ByRef MaterialBCLineItem As Object)
     ' Entry point for untyped callers: only Materials.BuildingContract_Line is accepted; any
     ' other type raises M52330.
     If TypeOf (MaterialBCLineItem) Is ObvaNex.Materials.BuildingContract_Line Then
@@ -394,7 +394,7 @@ Public Class BuildingContractDefinition
     RefreshControlView()
   End Sub
 
-  Public Sub Remove(ByRef ThisItem As BuildingContract_Line)
+  Public Sub Remove(ByRef ThisItem As BuildingContract_Line) Implements IElements(Of BuildingContract_Line).Remove
     If ThisItem Is Nothing Then Throw New ExceptionTranslated(ObvaNex.Library.Translation.Message.M52308_ArgumentNul, "ThisItem")
     Remove(KeysComplet, sData.Keys, ThisItem.Code)
 
@@ -916,7 +916,7 @@ Public Class BuildingContractDefinition
     If mUpdateControlView.IndexOf(CView) < 0 Then mUpdateControlView.Add(CView)
 
   End Sub
-  Public Sub SetToControlView(ByRef CView As Object)
+  Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of BuildingContract_Line).SetToControlView
     SetToControlView(CType(CView, ObvaNex.Library.ControlToView))
   End Sub
 
@@ -941,7 +941,7 @@ Public Class BuildingContractDefinition
     If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
 
   End Sub
-  Public Sub SetToCollectorView(ByRef CView As Object)
+  Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of BuildingContract_Line).SetToCollectorView
     SetToCollectorView(CType(CView, ObvaNex.Library.CollectorView))
   End Sub
 

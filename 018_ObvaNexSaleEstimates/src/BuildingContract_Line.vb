@@ -1,6 +1,7 @@
 <ComClass()>
 Public Class BuildingContract_Line
 Implements Library.IElementDescription
+Implements Library.IElementCode
 
     Private mParent As BuildingContractDefinition
     Private Row As Library.Row
@@ -122,7 +123,7 @@ Implements Library.IElementDescription
     ''' After Dispose the row is gone, so properties fail and GetRow returns Nothing. The instance
     ''' must not be used again.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
 
         If Row IsNot Nothing Then
             Row.Dispose()
@@ -171,21 +172,21 @@ Implements Library.IElementDescription
     Public Function ToObject() As Object
         Return Me
     End Function
-    Function GetCodeProperty() As Library.Code
+    Function GetCodeProperty() As Library.Code Implements IElementCode.GetCodeProperty
         If mParent Is Nothing Then
             Return Nothing
         Else
             Return mParent.GetCodeProperty(Row("Code"))
         End If
     End Function
-    Function GetRow() As Library.Row
+    Function GetRow() As Library.Row Implements IElementCode.GetRow
         Return Row
     End Function
 #End Region
 
 #Region "Propriétés"
 #Region "Read-Only"
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements IElementCode.Code
         Get
             Return Row("Code")
         End Get
@@ -193,7 +194,7 @@ Implements Library.IElementDescription
     ''' <summary>
     ''' True only for a line attached to a contract and not linked to a quotation line.
     ''' </summary>
-    ReadOnly Property IsFolder() As Boolean
+    ReadOnly Property IsFolder() As Boolean Implements IElementCode.IsFolder
         Get
             If mParent Is Nothing Then
                 Return False
@@ -222,7 +223,7 @@ Implements Library.IElementDescription
 
 #End Region
 
-    Public Property Description() As String
+    Public Property Description() As String Implements IElementDescription.Description
         Get
             Return Row("Description")
         End Get
@@ -279,7 +280,7 @@ Implements Library.IElementDescription
         End Set
     End Property
 
-    Public Property Title() As String
+    Public Property Title() As String Implements IElementDescription.Title
         Get
             Return Row("Title")
         End Get
@@ -513,7 +514,7 @@ Implements Library.IElementDescription
 #End Region
 
 #Region "Propriétés Mutualisées"
-    Function GetLevel() As Integer
+    Function GetLevel() As Integer Implements IElementCode.GetLevel
         ' A detached line has no delimiter to count levels with, so -1 marks it.
         If mParent Is Nothing Then
             Return -1

@@ -72,7 +72,7 @@ Partial Public Class ContractorDefinition
     ''' After Dispose the row is Nothing, so any property or method that reads the row will
     ''' fail.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Not Row Is Nothing Then
             Row.Dispose()
             Row = Nothing

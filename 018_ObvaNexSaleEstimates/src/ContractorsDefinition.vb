@@ -70,19 +70,19 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
 
 
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements IElements(Of ContractorDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
 
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements IElements(Of ContractorDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
 
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements IElements(Of ContractorDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
@@ -92,7 +92,7 @@ Public Class ContractorsDefinition
         Return New Code(Keys, Code, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
     End Function
 
-    Public ReadOnly Property Count() As Integer
+    Public ReadOnly Property Count() As Integer Implements IElements(Of ContractorDefinition).Count
         Get
             Return sData.Count
         End Get
@@ -115,7 +115,7 @@ Public Class ContractorsDefinition
     ''' Returns Nothing for an unknown code. Each call wraps the row in a new disposable
     ''' ContractorDefinition.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal Code As String) As ContractorDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As ContractorDefinition Implements IElements(Of ContractorDefinition).Item
         Get
             Dim aRow As Row = sData.Rows(Code)
             If aRow Is Nothing Then
@@ -138,7 +138,7 @@ Public Class ContractorsDefinition
         Return GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
 
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements IElements(Of ContractorDefinition).Keys
         Get
             Return sData.Keys
         End Get
@@ -156,13 +156,13 @@ Public Class ContractorsDefinition
         End Get
     End Property
 
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements IElements(Of ContractorDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
     End Property
 
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements IElementsSelections(Of ContractorDefinition).Selections
         Get
             Return mSelections
         End Get
@@ -204,7 +204,7 @@ Public Class ContractorsDefinition
     ''' <summary>
     ''' True when no background refresh was started or the last one has ended.
     ''' </summary>
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of ContractorDefinition).IsSynch
         Get
             Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
         End Get
@@ -230,7 +230,7 @@ Public Class ContractorsDefinition
         Exit Sub
     End Sub
 
-    Public Sub Add(ByRef NewItem As ContractorDefinition)
+    Public Sub Add(ByRef NewItem As ContractorDefinition) Implements IElements(Of ContractorDefinition).Add
         Dim mCode As String
         Dim aRow As Row
 
@@ -388,7 +388,7 @@ Public Class ContractorsDefinition
         Me.RefreshControlView()
     End Sub
 
-    Public Sub Remove(ByRef ThisItem As ContractorDefinition)
+    Public Sub Remove(ByRef ThisItem As ContractorDefinition) Implements IElements(Of ContractorDefinition).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Message.eKey_MissingParameter, "ThisItem")
         Dim mCode As String = ThisItem.Code
         Remove(mCode)
@@ -834,7 +834,7 @@ Public Class ContractorsDefinition
         End If
     End Sub
 
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of ContractorDefinition).SetToControlView
         Me.SetToControlView(CType(CView, ControlToView))
     End Sub
 
@@ -851,7 +851,7 @@ Public Class ContractorsDefinition
         End If
     End Sub
 
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of ContractorDefinition).SetToCollectorView
         Me.SetToCollectorView(CType(CView, CollectorView))
     End Sub
 
@@ -876,7 +876,7 @@ Public Class ContractorsDefinition
         Return mUpdateControlView.ToArray
     End Function
 
-    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView) Implements IElements(Of ContractorDefinition).SetUpdateControlView
         ' Replaces the registered views and binds each one again to this table and selections.
         mUpdateControlView.Clear()
         If Not Controls Is Nothing AndAlso Controls.Length > 0 Then

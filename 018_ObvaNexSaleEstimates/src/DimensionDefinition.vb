@@ -31,7 +31,7 @@ Public Class DimensionDefinition
     ''' <summary>
     ''' After Dispose, Row is Nothing, so the code and field properties fail.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Not Row Is Nothing Then
             Row.Dispose()
             Row = Nothing
@@ -68,7 +68,7 @@ Public Class DimensionDefinition
     End Function
 
 
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements IElementCode.Code
         Get
             Code = Row.Item("Code")
         End Get
@@ -81,7 +81,7 @@ Public Class DimensionDefinition
         Return Me.Row
     End Function
 
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IElementCode.IsFolder
         Get
             If mParent Is Nothing Then Return False
             ' Folder status depends on the parent's keys and code delimiter, not on this row

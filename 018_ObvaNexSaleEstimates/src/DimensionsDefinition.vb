@@ -18,7 +18,7 @@ Public Class DimensionsDefinition
         Me.mSelections = New Library.SelectionsDefinition(Me.sData)
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If (Not IsNothing(Me.tResfreshAsynch)) Then
             ' Worker threads are stopped before sData and mParent are cleared, because both
             ' threads read them. Only a thread in the exact Running state is aborted.
@@ -306,22 +306,22 @@ Public Class DimensionsDefinition
         End Get
     End Property
 
-    Public ReadOnly Property AutoResizeCodeFormat As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat As Boolean Implements IElements(Of DimensionDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements IElements(Of DimensionDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements IElements(Of DimensionDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
     End Property
-    Public ReadOnly Property Count() As Integer
+    Public ReadOnly Property Count() As Integer Implements IElements(Of DimensionDefinition).Count
         Get
             Return sData.Count
         End Get
@@ -338,7 +338,7 @@ Public Class DimensionsDefinition
         If (IsNothing(keys)) OrElse (keys.Length = 0) Then Return -1
         Return Array.IndexOf(keys, Code)
     End Function
-    Default Public ReadOnly Property Item(ByVal Code As String) As DimensionDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As DimensionDefinition Implements IElements(Of DimensionDefinition).Item
         Get
             ' Unit codes return Nothing here; use Units for them. Unknown codes also return
             ' Nothing.
@@ -357,7 +357,7 @@ Public Class DimensionsDefinition
     Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer Implements Library.IElements(Of DimensionDefinition).GetIntegerValue
         Return Library.Generals.GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements IElements(Of DimensionDefinition).Keys
         Get
             Return Me.sData.Keys
         End Get
@@ -372,7 +372,7 @@ Public Class DimensionsDefinition
             Return mParent
         End Get
     End Property
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements Library.IElements(Of DimensionDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
@@ -381,7 +381,7 @@ Public Class DimensionsDefinition
 
 #Region "Selections"
     Private mSelections As Library.SelectionsDefinition
-    Public ReadOnly Property Selections As Library.SelectionsDefinition
+    Public ReadOnly Property Selections As Library.SelectionsDefinition Implements IElementsSelections(Of DimensionDefinition).Selections
         Get
             Return Me.mSelections
         End Get
@@ -415,7 +415,7 @@ Public Class DimensionsDefinition
         Me.tResfreshAsynch = New Threading.Thread(New Threading.ThreadStart(AddressOf Refresh))
         Me.tResfreshAsynch.Start()
     End Sub
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of DimensionDefinition).IsSynch
         Get
             ' True when no refresh thread exists or its state is not exactly Running.
             Return Me.tResfreshAsynch Is Nothing OrElse Me.tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
@@ -569,7 +569,7 @@ Public Class DimensionsDefinition
             Me.Remove(Code(i), GeneralsMat.Translator.GetDefaultUnit)
         Next
     End Sub
-    Public Sub Remove(ByRef ThisItem As DimensionDefinition)
+    Public Sub Remove(ByRef ThisItem As DimensionDefinition) Implements IElements(Of DimensionDefinition).Remove
         Me.Remove(ThisItem, GeneralsMat.Translator.GetDefaultUnit)
     End Sub
 
@@ -855,7 +855,7 @@ Public Class DimensionsDefinition
         ' Each view is registered once. RefreshControlView refreshes every registered view.
         If mUpdateControlView.IndexOf(CView) < 0 Then mUpdateControlView.Add(CView)
     End Sub
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of DimensionDefinition).SetToControlView
         Me.SetToControlView(DirectCast(CView, Library.ControlToView))
     End Sub
     Public Sub SetToCollectorView(ByRef CView As Library.CollectorView)
@@ -866,7 +866,7 @@ Public Class DimensionsDefinition
         ' The collector is tracked through its tree view.
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of DimensionDefinition).SetToCollectorView
         Me.SetToCollectorView(DirectCast(CView, Library.CollectorView))
     End Sub
     Friend Sub RefreshControlView()
@@ -884,7 +884,7 @@ Public Class DimensionsDefinition
     Friend Function GetUpdateControlView() As Library.ControlToView() Implements Library.IElements(Of DimensionDefinition).GetUpdateControlView
         Return mUpdateControlView.ToArray
     End Function
-    Friend Sub SetUpdateControlView(ByRef Controls As Library.ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As Library.ControlToView()) Implements IElements(Of DimensionDefinition).SetUpdateControlView
         ' Replaces the registered views and re-initialises each one against this table.
         mUpdateControlView.Clear()
         If (Not IsNothing(Controls)) AndAlso (Controls.Length > 0) Then mUpdateControlView.AddRange(Controls)

@@ -7,6 +7,7 @@ Imports ObvaNex.Library
 ''' </summary>
 <ComClass()> Public Class EstimatedSpecificationDefinition
     Implements ObvaNex.Library.IElementPriceRate
+    Implements ObvaNex.Library.IElementCode
 
 #Region "Constructor & Destructor"
     ''' <summary>
@@ -91,7 +92,7 @@ Imports ObvaNex.Library
     ''' <summary>
     ''' Releases Row and the link collections. mSaleEstimates is kept.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Row IsNot Nothing Then
             Row.Dispose()
             Row = Nothing
@@ -203,7 +204,7 @@ Imports ObvaNex.Library
         If Not Row.ContainsKey("BuildingContract_Price_TotalVAT_Reserved") Then Row.Add("BuildingContract_Price_TotalVAT_Reserved", CDbl(0))
         If Not Row.ContainsKey("BuildingContract_Price_TotalTTC_Reserved") Then Row.Add("BuildingContract_Price_TotalTTC_Reserved", CDbl(0))
     End Sub
-    Public Function ToObject() As Object Implements IElementCode.ToObject
+    Public Function ToObject() As Object
         Return Me
     End Function
 
@@ -251,11 +252,11 @@ Imports ObvaNex.Library
         Return If(mParent Is Nothing, Nothing, mParent.GetCodeProperty(CStr(Row("Code"))))
     End Function
 
-    Public Function GetRow() As Row
+    Public Function GetRow() As Row Implements IElementCode.GetRow
         Return Row
     End Function
 
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IElementCode.IsFolder
         Get
             If mSaleEstimates Is Nothing Then Return False
             ' Whether a line is a folder depends on the other codes in the collection. The answer
@@ -1156,7 +1157,7 @@ Imports ObvaNex.Library
             UpdateTotalPrice()
         End Set
     End Property
-    Public Function GetRate() As Double
+    Public Function GetRate() As Double Implements IElementPriceRate.GetRate
         Return GetRate(Price_CodeVAT)
     End Function
     ''' <summary>

@@ -120,36 +120,36 @@ Imports System.Drawing.Printing
 #End Region
 
 #Region "IDataStruct"
-    Public ReadOnly Property AutoResizeCodeFormat As Boolean Implements _EstimatedSpecificationsDefinition.AutoResizeCodeFormat
+    Public ReadOnly Property AutoResizeCodeFormat As Boolean Implements _EstimatedSpecificationsDefinition.AutoResizeCodeFormat, IElements(Of EstimatedSpecificationDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
-    Public ReadOnly Property CodeDelimitation As String Implements _EstimatedSpecificationsDefinition.CodeDelimitation
+    Public ReadOnly Property CodeDelimitation As String Implements _EstimatedSpecificationsDefinition.CodeDelimitation, IElements(Of EstimatedSpecificationDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
-    Public ReadOnly Property CodeFormat As String Implements _EstimatedSpecificationsDefinition.CodeFormat
+    Public ReadOnly Property CodeFormat As String Implements _EstimatedSpecificationsDefinition.CodeFormat, IElements(Of EstimatedSpecificationDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
     End Property
-    Public ReadOnly Property Count As Integer Implements _EstimatedSpecificationsDefinition.Count
+    Public ReadOnly Property Count As Integer Implements _EstimatedSpecificationsDefinition.Count, IElements(Of EstimatedSpecificationDefinition).Count
         Get
             Return sData.Count
         End Get
     End Property
-    Public Function GetCodeProperty(ByVal Code As String) As Code Implements _EstimatedSpecificationsDefinition.GetCodeProperty
+    Public Function GetCodeProperty(ByVal Code As String) As Code Implements _EstimatedSpecificationsDefinition.GetCodeProperty, IElements(Of EstimatedSpecificationDefinition).GetCodeProperty
         Return New Library.Code(Me.Keys, Code, Me.CodeDelimitation, Me.CodeFormat, Me.AutoResizeCodeFormat)
     End Function
-    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String() Implements _EstimatedSpecificationsDefinition.GetKeys
+    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String() Implements _EstimatedSpecificationsDefinition.GetKeys, IElements(Of EstimatedSpecificationDefinition).GetKeys
         Return sData.GetKeys(Filters)
     End Function
     ''' <summary>
     ''' Returns -1 for an empty table, the same as for a code that is not found.
     ''' </summary>
-    Public Function IndexOf(ByVal Code As String) As Integer Implements _EstimatedSpecificationsDefinition.IndexOf
+    Public Function IndexOf(ByVal Code As String) As Integer Implements _EstimatedSpecificationsDefinition.IndexOf, IElements(Of EstimatedSpecificationDefinition).IndexOf
         Dim mKeys() As String = sData.Keys
         If mKeys Is Nothing OrElse mKeys.Length = 0 Then Return -1
         Return Array.IndexOf(mKeys, Code)
@@ -183,13 +183,13 @@ Imports System.Drawing.Printing
             Return New EstimatedSpecificationDefinition(Me, mRow)
         End Get
     End Property
-    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String
+    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String Implements IElements(Of EstimatedSpecificationDefinition).GetStringValue
         Return sData.Rows(Code, NameOfColumn).ToString
     End Function
-    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double
+    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double Implements IElements(Of EstimatedSpecificationDefinition).GetDoubleValue
         Return GetDouble(sData.Rows(Code, NameOfColumn))
     End Function
-    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer
+    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer Implements IElements(Of EstimatedSpecificationDefinition).GetIntegerValue
         Return GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
     Public Overloads ReadOnly Property SubWork(ByVal Code As String) As SubWorkDefinition
@@ -210,7 +210,7 @@ Imports System.Drawing.Printing
             Return False
         End Try
     End Function
-    Public ReadOnly Property Keys As String() Implements _EstimatedSpecificationsDefinition.Keys
+    Public ReadOnly Property Keys As String() Implements _EstimatedSpecificationsDefinition.Keys, IElements(Of EstimatedSpecificationDefinition).Keys
         Get
             Return sData.Keys
         End Get
@@ -225,7 +225,7 @@ Imports System.Drawing.Printing
             Return mParent
         End Get
     End Property
-    Public ReadOnly Property [ReadOnly] As Boolean Implements _EstimatedSpecificationsDefinition.ReadOnly
+    Public ReadOnly Property [ReadOnly] As Boolean Implements _EstimatedSpecificationsDefinition.ReadOnly, IElements(Of EstimatedSpecificationDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
@@ -287,7 +287,7 @@ Imports System.Drawing.Printing
 #End Region
 
 #Region "IDataWriteStruct"
-    Public Sub Add(ByVal Code As String) Implements _EstimatedSpecificationsDefinition.Add
+    Public Sub Add(ByVal Code As String) Implements _EstimatedSpecificationsDefinition.Add, IElements(Of EstimatedSpecificationDefinition).Add
         Add(New EstimatedSpecificationDefinition(Me.mParent, Code, Nothing))
     End Sub
     ''' <summary>
@@ -295,7 +295,7 @@ Imports System.Drawing.Printing
     ''' line gets one batch row per VAT code and one allocation row, and existing rows are left as
     ''' they are.
     ''' </summary>
-    Public Sub Add(ByRef NewItem As EstimatedSpecificationDefinition) Implements _EstimatedSpecificationsDefinition.Add
+    Public Sub Add(ByRef NewItem As EstimatedSpecificationDefinition) Implements _EstimatedSpecificationsDefinition.Add, IElements(Of EstimatedSpecificationDefinition).Add
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         If NewItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MandatoryParameter, "NewItem")
         Dim mCode As String = NewItem.Code
@@ -785,7 +785,7 @@ Imports System.Drawing.Printing
     ''' Removes Code and every line RemoveCode collects with it, drops their link and lot rows, and
     ''' takes their totals out of the parents before the rows go.
     ''' </summary>
-    Public Sub Remove(ByVal Code As String) Implements _EstimatedSpecificationsDefinition.Remove
+    Public Sub Remove(ByVal Code As String) Implements _EstimatedSpecificationsDefinition.Remove, IElements(Of EstimatedSpecificationDefinition).Remove
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         Dim mCodeDestroy As New List(Of String)
         Using mFilters As New FiltersDefinition(Me.sData.Columns)
@@ -868,7 +868,7 @@ Imports System.Drawing.Printing
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MandatoryParameter, "ThisItem")
         Me.Remove(ThisItem.Code)
     End Sub
-    Public Sub Remove(ByRef ThisItem As EstimatedSpecificationDefinition) Implements _EstimatedSpecificationsDefinition.Remove
+    Public Sub Remove(ByRef ThisItem As EstimatedSpecificationDefinition) Implements _EstimatedSpecificationsDefinition.Remove, IElements(Of EstimatedSpecificationDefinition).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MandatoryParameter, "ThisItem")
         Me.Remove(ThisItem.Code)
     End Sub
@@ -904,7 +904,7 @@ Imports System.Drawing.Printing
     ''' Renames Code to ToCode. GeneralsMat.ChangeCode fills mValue1 with an old-to-new pair for
     ''' every row that has to move; an empty map means Code was not found.
     ''' </summary>
-    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements _EstimatedSpecificationsDefinition.ChangeCode
+    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements _EstimatedSpecificationsDefinition.ChangeCode, IElements(Of EstimatedSpecificationDefinition).ChangeCode
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         Dim mKeys() As String = Me.sData.Keys, mValue1 As Library.CopyDefinition
         If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.CopyWithoutItem)
@@ -928,7 +928,7 @@ Imports System.Drawing.Printing
         UpdateLink(mKeys, mValue1)
         RefreshControlView()
     End Sub
-    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of EstimatedSpecificationDefinition).DuplicateCode
         DuplicateCode(Code, ToCode, True, True, True, True, True)
     End Sub
     Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String, ByVal IncludeContractor As Boolean)
@@ -1053,7 +1053,7 @@ Imports System.Drawing.Printing
     ''' Same steps as ChangeCode, except that GeneralsMat.ShiftCode decides the new codes from Code
     ''' alone.
     ''' </summary>
-    Public Sub ShiftCode(ByVal Code As String)
+    Public Sub ShiftCode(ByVal Code As String) Implements IElements(Of EstimatedSpecificationDefinition).ShiftCode
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         Dim mKeys() As String = Me.sData.Keys
         If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.CopyWithoutItem)
@@ -1698,7 +1698,7 @@ Imports System.Drawing.Printing
 #End Region
 
 #Region "Layout"
-    Public Function GetLayout() As TableViewStyle.ViewStyle
+    Public Function GetLayout() As TableViewStyle.ViewStyle Implements IElements(Of EstimatedSpecificationDefinition).GetLayout
         Dim mViewStyle As TableViewStyle.ViewStyle
         ' The layout is cloned so callers can change it without touching the table's own layout. A
         ' layout without grid columns gets default grid settings.
@@ -1724,7 +1724,7 @@ Imports System.Drawing.Printing
         If mUpdateControlView.IndexOf(CView) < 0 Then mUpdateControlView.Add(CView)
 
     End Sub
-    Public Sub SetToControlView(ByRef CView As Object) Implements _EstimatedSpecificationsDefinition.SetToControlView
+    Public Sub SetToControlView(ByRef CView As Object) Implements _EstimatedSpecificationsDefinition.SetToControlView, IElements(Of EstimatedSpecificationDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
     ''' <summary>
@@ -1737,7 +1737,7 @@ Imports System.Drawing.Printing
         CView.Initialize(Me.sData, mParent.Plugin.ArroundPrice, mParent.Plugin.ArroundQuantity, mParent.Plugin.ArroundRate, mSelections, mParent.Printer.Document)
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object) Implements _EstimatedSpecificationsDefinition.SetToCollectorView
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements _EstimatedSpecificationsDefinition.SetToCollectorView, IElements(Of EstimatedSpecificationDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
     Protected Friend Sub RefreshControlView()
@@ -1759,14 +1759,14 @@ Imports System.Drawing.Printing
             If Not sDataWorksLink Is Nothing Then sDataWorksLink.Refresh()
         End If
     End Sub
-    Friend Function GetUpdateControlView() As ControlToView()
+    Friend Function GetUpdateControlView() As ControlToView() Implements IElements(Of EstimatedSpecificationDefinition).GetUpdateControlView
         Return mUpdateControlView.ToArray
     End Function
     ''' <summary>
     ''' Replaces the whole view list; Nothing or an empty array leaves it empty. Entries must not be
     ''' Nothing, since each is initialized without a check.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView) Implements IElements(Of EstimatedSpecificationDefinition).SetUpdateControlView
         Dim mCViews As ControlToView
         mUpdateControlView.Clear()
         If Not Controls Is Nothing AndAlso Controls.Length > 0 Then mUpdateControlView.AddRange(Controls)
@@ -1782,7 +1782,7 @@ Imports System.Drawing.Printing
     ''' Returns a copy of the table's columns, adding every column this class reads when the table
     ''' lacks it.
     ''' </summary>
-    Public Function GetColumns() As Columns
+    Public Function GetColumns() As Columns Implements IElements(Of EstimatedSpecificationDefinition).GetColumns
         Dim mColumns As Library.Columns, mTmp As Column
         mColumns = New Library.Columns(Me.sData.Columns.NameOfTable)
         For mCompteur As Integer = 0 To Me.sData.Columns.Count - 1
@@ -2407,13 +2407,13 @@ Imports System.Drawing.Printing
 #End Region
 
 #Region "Alloc form code"
-    Public Function GetEndCode(ByVal Code As String) As String
+    Public Function GetEndCode(ByVal Code As String) As String Implements IElements(Of EstimatedSpecificationDefinition).GetEndCode
         Return Library.Generals.GetEndCode(Code, Me.sData.CodeDelimitation)
     End Function
-    Public Function GetFormatedCode(ByVal Code As String) As String
+    Public Function GetFormatedCode(ByVal Code As String) As String Implements IElements(Of EstimatedSpecificationDefinition).GetFormatedCode
         Return Library.Generals.MakeFormatCode(Code, Me.sData)
     End Function
-    Public Function GetParentCode(ByVal Code As String) As String
+    Public Function GetParentCode(ByVal Code As String) As String Implements IElements(Of EstimatedSpecificationDefinition).GetParentCode
         Return Library.Generals.GetParentCode(Code, Me.sData.CodeDelimitation)
     End Function
 #End Region

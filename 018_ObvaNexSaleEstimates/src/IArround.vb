@@ -120,7 +120,7 @@ Partial Public Class ArroundDefinition
     ''' </summary>
     ''' <value>arrondie.</value>
     ''' <remarks></remarks>
-    Private ReadOnly Property Item(ByVal Unit As String) As Integer Implements ObvaNex.Library.IArround.Item
+    Private ReadOnly Property Item(ByVal Unit As String) As Integer Implements ObvaNex.Library.IArround.Arround
         Get
             ' Unit is ignored, so every unit gets the same number of decimals.
             Return mArround
@@ -132,7 +132,7 @@ Partial Public Class ArroundDefinition
     ''' </summary>
     ''' <value>Format.</value>
     ''' <remarks></remarks>
-    Private ReadOnly Property ItemFormat(ByVal Unit As String) As String Implements ObvaNex.Library.IArround.ItemFormat
+    Private ReadOnly Property ItemFormat(ByVal Unit As String) As String Implements ObvaNex.Library.IArround.Format
         Get
             Return sFormat
         End Get
@@ -253,7 +253,7 @@ Partial Public Class ArroundQuantityDefinition
     ''' </summary>
     ''' <value>arrondie.</value>
     ''' <remarks></remarks>
-    Public ReadOnly Property Arround(ByVal Unit As String) As Integer Implements ObvaNex.Library.IArround.Item
+    Public ReadOnly Property Arround(ByVal Unit As String) As Integer Implements ObvaNex.Library.IArround.Arround
         Get
             ' Unit must not be Nothing. An empty unit, a unit with no dimension code, or a
             ' failure to read its Arround value all fall back to the default.
@@ -277,7 +277,7 @@ Partial Public Class ArroundQuantityDefinition
     ''' </summary>
     ''' <value>Format.</value>
     ''' <remarks></remarks>
-    Public ReadOnly Property Format(ByVal Unit As String) As String Implements ObvaNex.Library.IArround.ItemFormat
+    Public ReadOnly Property Format(ByVal Unit As String) As String Implements ObvaNex.Library.IArround.Format
         Get
             ' The decimals of the unit are looked up again on every call, so a changed
             ' dimension takes effect at once.

@@ -46,7 +46,7 @@ Public Class LocationDefinition
         CheckRow()
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Me.Row IsNot Nothing Then
             Row.Dispose()
             Row = Nothing
@@ -90,14 +90,14 @@ Public Class LocationDefinition
         Return Me.Row
     End Function
 
-    Public ReadOnly Property IsFolder() As Boolean
+    Public ReadOnly Property IsFolder() As Boolean Implements IElementCode.IsFolder
         Get
             If mParent Is Nothing Then Return False
             Return Library.Generals.IsFolder(mParent.Keys, Me.Row.Item("Code"), mParent.CodeDelimitation)
         End Get
     End Property
 
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements IElementCode.Code
         Get
             Return Me.Row.Item("Code")
         End Get

@@ -217,7 +217,7 @@ Public Class LocationsDefinition
     ''' Adds an element to the end of the collection.
     ''' </summary>
     ''' <param name="NewItem">Element to add to the collection.</param>
-    Public Sub Add(ByRef NewItem As LocationDefinition)
+    Public Sub Add(ByRef NewItem As LocationDefinition) Implements IElements(Of LocationDefinition).Add
         ' The read-only check runs before the null check, so a read-only table reports that error
         ' even for a Nothing item.
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Database_is_in_read_only_mode)
@@ -292,7 +292,7 @@ Public Class LocationsDefinition
     ''' Removes the specified element from the collection.
     ''' </summary>
     ''' <param name="ThisItem">Element to be removed from the collection.</param>
-    Public Sub Remove(ByRef ThisItem As LocationDefinition)
+    Public Sub Remove(ByRef ThisItem As LocationDefinition) Implements IElements(Of LocationDefinition).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.argument_cannot_be_null, "Work")
 
         Dim mCode As String = CStr(CObj(ThisItem).Code)
@@ -572,7 +572,7 @@ Public Class LocationsDefinition
     ''' <summary>
     ''' Late-bound overload. CType raises an exception if CView is not a ControlToView.
     ''' </summary>
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of LocationDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
     Public Sub SetToCollectorView(ByRef CView As CollectorView)
@@ -584,7 +584,7 @@ Public Class LocationsDefinition
         ' For a collector only its tree view is registered and refreshed.
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of LocationDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
     ''' <summary>
@@ -613,7 +613,7 @@ Public Class LocationsDefinition
     ''' Replaces the registered views. Each one is re-initialised against this table and refreshed.
     ''' A Nothing or empty array leaves no view registered.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ControlToView) Implements IElements(Of LocationDefinition).SetUpdateControlView
         mUpdateControlView.Clear()
         If Controls IsNot Nothing AndAlso Controls.Length > 0 Then
             mUpdateControlView.AddRange(Controls)

@@ -38,7 +38,7 @@ Public Class QuantitativeDefinition
     ''' A running background refresh is aborted first, then views and selections are released. After
     ''' this, sData and mParent are Nothing, so any further member call fails.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
@@ -206,7 +206,7 @@ Public Class QuantitativeDefinition
     ''' The row is stored under the Code local as it stands after GeneralsMat.AddCode, which also
     ''' receives the current keys and coding rules, not read again from NewItem.
     ''' </summary>
-    Overloads Sub Add(ByRef NewItem As QuantityDefinition)
+    Overloads Sub Add(ByRef NewItem As QuantityDefinition) Implements IElements(Of QuantityDefinition).Add
         If sData.ReadOnly Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.UpdateProhibited)
         If NewItem Is Nothing Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.MissingArgument, "NewItem")
         Dim Code As String = NewItem.Code
@@ -263,7 +263,7 @@ Public Class QuantitativeDefinition
     ''' <summary>
     ''' Same checks and exceptions as the single-code overload.
     ''' </summary>
-    Overloads Sub Remove(ByRef ThisItem As QuantityDefinition)
+    Overloads Sub Remove(ByRef ThisItem As QuantityDefinition) Implements IElements(Of QuantityDefinition).Remove
         If ThisItem Is Nothing Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.MissingArgument, "ThisItem")
         Remove(ThisItem.Code)
     End Sub
@@ -560,7 +560,7 @@ Public Class QuantitativeDefinition
     ''' <summary>
     ''' Entry point for COM callers; anything that is not a ControlToView fails the cast.
     ''' </summary>
-    Sub SetToControlView(ByRef CView As Object)
+    Sub SetToControlView(ByRef CView As Object) Implements IElements(Of QuantityDefinition).SetToControlView
         SetToControlView(CType(CView, Library.ControlToView))
     End Sub
 
@@ -574,7 +574,7 @@ Public Class QuantitativeDefinition
         CView.ShowTitle = False
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
-    Sub SetToCollectorView(ByRef CView As Object)
+    Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of QuantityDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, Library.CollectorView))
     End Sub
 
@@ -616,7 +616,7 @@ Public Class QuantitativeDefinition
     ''' Replaces the whole list. Each control is re-initialised against this table and refreshed, so
     ''' entries must not be Nothing.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView()) Implements IElements(Of QuantityDefinition).SetUpdateControlView
         mUpdateControlView.Clear()
         If Not Controls Is Nothing AndAlso Controls.Length > 0 Then mUpdateControlView.AddRange(Controls)
         For Each mControl In mUpdateControlView

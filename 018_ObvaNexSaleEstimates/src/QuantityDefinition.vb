@@ -72,7 +72,7 @@ Public Class QuantityDefinition
     ''' Releases the row and the parent link but keeps mSaleEstimates. The instance must not be used
     ''' after this call.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Row Is Nothing = False Then
             Row.Dispose()
             Row = Nothing

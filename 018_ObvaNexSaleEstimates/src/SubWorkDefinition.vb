@@ -11,6 +11,8 @@ Imports ObvaNex.Library.Translation
 <ComClass()> _
 Public Class SubWorkDefinition
     Implements Library.IElementPrice
+    Implements Library.IElementCode
+    Implements Library.IElementUnit
 
     ' Classes and variables
     Private mSaleEstimates As SaleEstimates_Class
@@ -32,6 +34,17 @@ Public Class SubWorkDefinition
     Private default_Unit As String = GeneralsMat.Translator.GetDefaultUnit
 
 #Region " Default definitions"
+    ''' <summary>
+    ''' Drops the references to the estimate, its row and its links.
+    ''' </summary>
+    Public Sub Dispose() Implements Library.IElementCode.Dispose
+        mParent = Nothing
+        Row = Nothing
+        mWorksLink = Nothing
+        mArticlesLink = Nothing
+        GC.SuppressFinalize(Me)
+    End Sub
+
     ''' <summary>
     ''' Parent and Row must not be Nothing, and Row must already hold a non-empty Code. Code is
     ''' checked before CheckRow, because CheckRow never supplies it.
@@ -193,7 +206,7 @@ Public Class SubWorkDefinition
         End Get
     End Property
 
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IElementCode.GetCodeProperty
         ' Without a parent there is no code table to ask, so this returns Nothing.
         If mParent Is Nothing Then Return Nothing
         Return mParent.GetCodeProperty(Row.Item("Code"))

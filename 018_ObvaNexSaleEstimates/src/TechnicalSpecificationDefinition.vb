@@ -4,6 +4,8 @@ Imports ObvaNex.Library.Translation
 <ComClass()>
 Partial Public Class TechnicalSpecificationDefinition
     Implements ObvaNex.Library.IElementDescription
+    Implements ObvaNex.Library.IElementCode
+    Implements ObvaNex.Library.IElementHidden
     '_______________________________________________ [LOCAL VARIABLES]
     Private mParent As TechnicalSpecificationsDefinition
 
@@ -36,7 +38,7 @@ Partial Public Class TechnicalSpecificationDefinition
         CheckRow()
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Me.Row Is Nothing = False Then
             ' The entry disposes the row it holds, including a row handed in by the parent, so
             ' that row must not be used after Dispose.
@@ -66,14 +68,14 @@ Partial Public Class TechnicalSpecificationDefinition
             Return Me.Row("Code")
         End Get
     End Property
-    Public Function GetCodeProperty() As Library.Code
+    Public Function GetCodeProperty() As Library.Code Implements IElementCode.GetCodeProperty
         If Me.mParent Is Nothing Then Return Nothing
         Return Me.mParent.GetCodeProperty(Me.Row("Code"))
     End Function
-    Public Function GetRow() As Row
+    Public Function GetRow() As Row Implements IElementCode.GetRow
         Return Me.Row
     End Function
-    Public ReadOnly Property IsFolder As Boolean
+    Public ReadOnly Property IsFolder As Boolean Implements IElementCode.IsFolder
         Get
             ' Without a parent there are no sibling codes to compare, so this returns Nothing,
             ' which converts to False for a Boolean.
@@ -123,7 +125,7 @@ Partial Public Class TechnicalSpecificationDefinition
         End Set
     End Property
 
-    Public Property Reference As String Implements ObvaNex.Library.IElementCode.Reference
+    Public Property Reference As String Implements IElementDescription.Reference
         Get
             Return Me.Row("Reference")
         End Get
@@ -143,7 +145,7 @@ Partial Public Class TechnicalSpecificationDefinition
         End Set
     End Property
 
-    Public Function GetLevel() As Integer
+    Public Function GetLevel() As Integer Implements IElementCode.GetLevel
         ' -1 means there is no parent; otherwise the level comes from the code split by the
         ' parent's delimitation.
         If Me.mParent Is Nothing Then Return -1

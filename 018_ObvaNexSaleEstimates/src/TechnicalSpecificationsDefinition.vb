@@ -36,7 +36,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' Stops a running refresh, drops the views and disposes the selections. Every member that
     ''' reads sData fails after this call.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If tResfreshAsynch IsNot Nothing Then
             If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
                 tResfreshAsynch.Abort()
@@ -56,19 +56,19 @@ Public Class TechnicalSpecificationsDefinition
         GC.SuppressFinalize(Me)
     End Sub
 
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements IElements(Of TechnicalSpecificationDefinition).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
 
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements IElements(Of TechnicalSpecificationDefinition).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
 
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements IElements(Of TechnicalSpecificationDefinition).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
@@ -95,7 +95,7 @@ Public Class TechnicalSpecificationsDefinition
         Return Array.IndexOf(mKeys, Code)
     End Function
 
-    Default Public ReadOnly Property Item(ByVal Code As String) As TechnicalSpecificationDefinition
+    Default Public ReadOnly Property Item(ByVal Code As String) As TechnicalSpecificationDefinition Implements IElements(Of TechnicalSpecificationDefinition).Item
         Get
             ' Returns Nothing for an unknown code. Each call wraps the row in a new object,
             ' and callers in this file dispose it.
@@ -117,7 +117,7 @@ Public Class TechnicalSpecificationsDefinition
         Return Generals.GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
 
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements IElements(Of TechnicalSpecificationDefinition).Keys
         Get
             Return sData.Keys
         End Get
@@ -135,7 +135,7 @@ Public Class TechnicalSpecificationsDefinition
         End Get
     End Property
 
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements IElements(Of TechnicalSpecificationDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
@@ -165,7 +165,7 @@ Public Class TechnicalSpecificationsDefinition
         tResfreshAsynch.Start()
     End Sub
 
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of TechnicalSpecificationDefinition).IsSynch
         Get
             ' True when no refresh thread exists or its state is not Running.
             Return tResfreshAsynch Is Nothing OrElse Not (tResfreshAsynch.ThreadState = Threading.ThreadState.Running)
@@ -178,7 +178,7 @@ Public Class TechnicalSpecificationsDefinition
         End If
     End Sub
 
-    Public ReadOnly Property Selections() As ObvaNex.Library.SelectionsDefinition
+    Public ReadOnly Property Selections() As ObvaNex.Library.SelectionsDefinition Implements IElementsSelections(Of TechnicalSpecificationDefinition).Selections
         Get
             Return mSelections
         End Get
@@ -192,7 +192,7 @@ Public Class TechnicalSpecificationsDefinition
         Add(New TechnicalSpecificationDefinition(mParent, Code, Nothing))
     End Sub
 
-    Public Overloads Sub Add(ByRef NewItem As TechnicalSpecificationDefinition)
+    Public Overloads Sub Add(ByRef NewItem As TechnicalSpecificationDefinition) Implements IElements(Of TechnicalSpecificationDefinition).Add
         If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
         If NewItem Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "NewItem")
         Dim NewCode As String = NewItem.Code
@@ -309,7 +309,7 @@ Public Class TechnicalSpecificationsDefinition
         RefreshControlView()
     End Sub
 
-    Public Overloads Sub Remove(ByRef ThisItem As TechnicalSpecificationDefinition)
+    Public Overloads Sub Remove(ByRef ThisItem As TechnicalSpecificationDefinition) Implements IElements(Of TechnicalSpecificationDefinition).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "ThisItem")
         Remove(ThisItem.Code)
     End Sub
@@ -579,7 +579,7 @@ Public Class TechnicalSpecificationsDefinition
         If mUpdateControlView.IndexOf(CView) < 0 Then mUpdateControlView.Add(CView)
     End Sub
 
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of TechnicalSpecificationDefinition).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
 
@@ -591,7 +591,7 @@ Public Class TechnicalSpecificationsDefinition
         If mUpdateControlView.IndexOf(CView.GetTreeView) < 0 Then mUpdateControlView.Add(CView.GetTreeView)
     End Sub
 
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of TechnicalSpecificationDefinition).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
 
@@ -625,7 +625,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' Replaces every registered view. Each one is re-initialised on this list's data and
     ''' selections, then refreshed.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView()) Implements IElements(Of TechnicalSpecificationDefinition).SetUpdateControlView
         mUpdateControlView.Clear()
         If Controls IsNot Nothing AndAlso Controls.Length > 0 Then
             mUpdateControlView.AddRange(Controls)

@@ -36,7 +36,7 @@ Public Class UserParameters
     ''' Stops a running refresh, then drops the views, selections, table and parent. The object is
     ''' unusable afterwards.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
                 tResfreshAsynch.Abort()
@@ -64,25 +64,25 @@ Public Class UserParameters
 
 #Region "PUBLIC READ-ONLY"
 
-    Public ReadOnly Property AutoResizeCodeFormat() As Boolean
+    Public ReadOnly Property AutoResizeCodeFormat() As Boolean Implements IElements(Of IUserParameter).AutoResizeCodeFormat
         Get
             Return sData.AutoResizeCodeFormat
         End Get
     End Property
 
-    Public ReadOnly Property CodeDelimitation() As String
+    Public ReadOnly Property CodeDelimitation() As String Implements IElements(Of IUserParameter).CodeDelimitation
         Get
             Return sData.CodeDelimitation
         End Get
     End Property
 
-    Public ReadOnly Property CodeFormat() As String
+    Public ReadOnly Property CodeFormat() As String Implements IElements(Of IUserParameter).CodeFormat
         Get
             Return sData.CodeFormat
         End Get
     End Property
 
-    Public ReadOnly Property Count() As Integer
+    Public ReadOnly Property Count() As Integer Implements IElements(Of IUserParameter).Count
         Get
             Return sData.Count
         End Get
@@ -129,19 +129,19 @@ Public Class UserParameters
         End Get
     End Property
 
-    Public ReadOnly Property Keys() As String()
+    Public ReadOnly Property Keys() As String() Implements IElements(Of IUserParameter).Keys
         Get
             Return sData.Keys
         End Get
     End Property
 
-    Public ReadOnly Property [ReadOnly]() As Boolean
+    Public ReadOnly Property [ReadOnly]() As Boolean Implements IElements(Of IUserParameter).[ReadOnly]
         Get
             Return sData.ReadOnly
         End Get
     End Property
 
-    Public ReadOnly Property Selections() As SelectionsDefinition
+    Public ReadOnly Property Selections() As SelectionsDefinition Implements IElementsSelections(Of IUserParameter).Selections
         Get
             Return mSelections
         End Get
@@ -151,11 +151,11 @@ Public Class UserParameters
     ''' The Code object is built from the keys as they are at call time, so later additions are not
     ''' reflected in it.
     ''' </summary>
-    Public Function GetCodeProperty(ByVal Code As String) As Code
+    Public Function GetCodeProperty(ByVal Code As String) As Code Implements IElements(Of IUserParameter).GetCodeProperty
         Return New Code(Keys, Code, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
     End Function
 
-    Public ReadOnly Property IsSynch() As Boolean
+    Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of IUserParameter).IsSynch
         Get
             ' True when no background refresh was started or its thread is no longer in the
             ' Running state.
@@ -167,7 +167,7 @@ Public Class UserParameters
         End Get
     End Property
 
-    Public Function IndexOf(ByVal Code As String) As Integer
+    Public Function IndexOf(ByVal Code As String) As Integer Implements IElements(Of IUserParameter).IndexOf
         Dim mKeys() As String
         mKeys = sData.Keys
         ' Returns -1 for an empty table as well as for an absent code. Otherwise the result is the
@@ -179,23 +179,23 @@ Public Class UserParameters
     ''' <summary>
     ''' A cell is read through ToString, so the column must hold a value for this call to succeed.
     ''' </summary>
-    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String
+    Public Function GetStringValue(ByVal Code As String, ByVal NameOfColumn As String) As String Implements IElements(Of IUserParameter).GetStringValue
         Return sData.Rows(Code, NameOfColumn).ToString
     End Function
 
-    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double
+    Public Function GetDoubleValue(ByVal Code As String, ByVal NameOfColumn As String) As Double Implements IElements(Of IUserParameter).GetDoubleValue
         Return Generals.GetDouble(sData.Rows(Code, NameOfColumn))
     End Function
 
-    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer
+    Public Function GetIntegerValue(ByVal Code As String, ByVal NameOfColumn As String) As Integer Implements IElements(Of IUserParameter).GetIntegerValue
         Return Generals.GetInteger(sData.Rows(Code, NameOfColumn))
     End Function
 
-    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String()
+    Public Function GetKeys(ByVal Filters As FiltersDefinition) As String() Implements IElements(Of IUserParameter).GetKeys
         Return sData.GetKeys(Filters)
     End Function
 
-    Public Function GetLayout() As TableViewStyle.ViewStyle
+    Public Function GetLayout() As TableViewStyle.ViewStyle Implements IElements(Of IUserParameter).GetLayout
         Dim M As TableViewStyle.ViewStyle = sData.Layout.Clone
         If M Is Nothing Then M = New TableViewStyle.ViewStyle
         ' Defaults are applied only to a layout with no grid columns. A configured layout is
@@ -208,7 +208,7 @@ Public Class UserParameters
         Return M
     End Function
 
-    Public Function GetSelectionsCOM() As Object
+    Public Function GetSelectionsCOM() As Object Implements IElementsSelections(Of IUserParameter).GetSelectionsCOM
         Return mSelections
     End Function
 
@@ -216,7 +216,7 @@ Public Class UserParameters
     ''' Errors from the table refresh are swallowed. This is also the body of the RefreshAsynch
     ''' thread, where an unhandled exception would end the process.
     ''' </summary>
-    Public Sub Refresh()
+    Public Sub Refresh() Implements IElements(Of IUserParameter).Refresh
         Try
             sData.Refresh()
         Catch ex As Exception
@@ -227,7 +227,7 @@ Public Class UserParameters
     ''' Any refresh still in the Running state is stopped before a new one starts, so only one
     ''' refresh thread is ever tracked.
     ''' </summary>
-    Public Sub RefreshAsynch()
+    Public Sub RefreshAsynch() Implements IElements(Of IUserParameter).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
                 tResfreshAsynch.Abort()
@@ -241,7 +241,7 @@ Public Class UserParameters
     ''' <summary>
     ''' Blocks until the background refresh ends. It returns at once when none is running.
     ''' </summary>
-    Public Sub WaitSynch()
+    Public Sub WaitSynch() Implements IElements(Of IUserParameter).WaitSynch
         If Not tResfreshAsynch Is Nothing Then
             If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
                 tResfreshAsynch.Join()
@@ -261,7 +261,7 @@ Public Class UserParameters
         Throw New Exception("Don't use this function directly 'Add'.")
     End Sub
 
-    Public Sub Add(ByRef NewItem As IUserParameter)
+    Public Sub Add(ByRef NewItem As IUserParameter) Implements IElements(Of IUserParameter).Add
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Do_Not_Change_ReadOnly)
         If NewItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Argument_Is_Null, "NewItem")
 
@@ -274,7 +274,7 @@ Public Class UserParameters
         RefreshControlView()
     End Sub
 
-    Public Sub Remove(ByVal Code As String)
+    Public Sub Remove(ByVal Code As String) Implements IElements(Of IUserParameter).Remove
         'voir la version 3.0
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Do_Not_Change_ReadOnly)
         Dim mKeys() As String = sData.Keys
@@ -310,7 +310,7 @@ Public Class UserParameters
         RefreshControlView()
     End Sub
 
-    Public Sub Remove(ByRef ThisItem As IUserParameter)
+    Public Sub Remove(ByRef ThisItem As IUserParameter) Implements IElements(Of IUserParameter).Remove
         If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Argument_Is_Null, "ThisItem")
         Remove(ThisItem.Code)
     End Sub
@@ -338,7 +338,7 @@ Public Class UserParameters
         sData.Updates(Filtre, Values)
     End Sub
 
-    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of IUserParameter).ChangeCode
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Do_Not_Change_ReadOnly)
         Dim mKeys() As String = sData.Keys
         If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.There_Is_Not_Item)
@@ -374,11 +374,11 @@ Public Class UserParameters
         RefreshControlView()
     End Sub
 
-    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String)
+    Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of IUserParameter).DuplicateCode
         Throw New Exception("Don't use this function directly 'DuplicateCode'.")
     End Sub
 
-    Public Sub ShiftCode(ByVal Code As String)
+    Public Sub ShiftCode(ByVal Code As String) Implements IElements(Of IUserParameter).ShiftCode
         Throw New Exception("Don't use this function directly 'ShiftCode'.")
     End Sub
 
@@ -568,7 +568,7 @@ Public Class UserParameters
     ''' For callers holding the view as Object. Nothing falls through to the check above, and any
     ''' other type makes CType throw.
     ''' </summary>
-    Public Sub SetToControlView(ByRef CView As Object)
+    Public Sub SetToControlView(ByRef CView As Object) Implements IElements(Of IUserParameter).SetToControlView
         SetToControlView(CType(CView, ControlToView))
     End Sub
 
@@ -582,7 +582,7 @@ Public Class UserParameters
         If mUpdateControlView.IndexOf(CType(CView.GetTreeView, ControlToView)) < 0 Then mUpdateControlView.Add(CType(CView.GetTreeView, ControlToView))
     End Sub
 
-    Public Sub SetToCollectorView(ByRef CView As Object)
+    Public Sub SetToCollectorView(ByRef CView As Object) Implements IElements(Of IUserParameter).SetToCollectorView
         SetToCollectorView(CType(CView, CollectorView))
     End Sub
 
@@ -612,7 +612,7 @@ Public Class UserParameters
     ''' Replaces every registered view. Entries must not be Nothing, because each one is initialized
     ''' and refreshed here without a check.
     ''' </summary>
-    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView())
+    Friend Sub SetUpdateControlView(ByRef Controls As ControlToView()) Implements IElements(Of IUserParameter).SetUpdateControlView
         mUpdateControlView.Clear()
         If Not Controls Is Nothing AndAlso Controls.Length > 0 Then
             mUpdateControlView.AddRange(Controls)
@@ -635,7 +635,7 @@ Public Class UserParameters
     ''' Returns the table's columns plus Id, Value, Type, Minimum, Maximum and Format. Each of these
     ''' is added only when missing, so an existing column keeps its own definition.
     ''' </summary>
-    Public Function GetColumns() As Library.Columns
+    Public Function GetColumns() As Library.Columns Implements IElements(Of IUserParameter).GetColumns
         Dim cols As New Library.Columns(sData.Columns.NameOfTable)
         Dim elCol As Column
         For I As Integer = 0 To sData.Columns.Count - 1
@@ -689,15 +689,15 @@ Public Class UserParameters
         Return cols
     End Function
 
-    Public Function GetEndCode(ByVal Code As String) As String
+    Public Function GetEndCode(ByVal Code As String) As String Implements IElements(Of IUserParameter).GetEndCode
         Return Generals.GetEndCode(Code, sData.CodeDelimitation)
     End Function
 
-    Public Function GetFormatedCode(ByVal Code As String) As String
+    Public Function GetFormatedCode(ByVal Code As String) As String Implements IElements(Of IUserParameter).GetFormatedCode
         Return Generals.MakeFormatCode(Code, sData)
     End Function
 
-    Public Function GetParentCode(ByVal Code As String) As String
+    Public Function GetParentCode(ByVal Code As String) As String Implements IElements(Of IUserParameter).GetParentCode
         Return Generals.GetParentCode(Code, sData.CodeDelimitation)
     End Function
 

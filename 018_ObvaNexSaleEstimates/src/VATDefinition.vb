@@ -50,7 +50,7 @@ Public Class VATDefinition
 
 		CheckRow()
 	End Sub
-	Public Sub Dispose()
+	Public Sub Dispose() Implements IDisposable.Dispose
 		If Not Row Is Nothing Then
 			Row.Dispose()
 			Row = Nothing
@@ -96,7 +96,7 @@ Public Class VATDefinition
 	Public Function GetRow() As Library.Row Implements Library.IElementCode.GetRow
 		Return Row
 	End Function
-	Public ReadOnly Property IsFolder As Boolean
+	Public ReadOnly Property IsFolder As Boolean Implements IElementCode.IsFolder
 		Get
 			If mParent Is Nothing Then Return False
 			Return Library.Generals.IsFolder(mParent.Keys, Row.Item("Code"), mParent.CodeDelimitation)

@@ -28,7 +28,7 @@ Public Class VATsDefinition
 
     End Sub
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IDisposable.Dispose
 
         ' Stops the background refresh and check threads before the table and parent they use are
         ' released.
@@ -254,7 +254,7 @@ Public Class VATsDefinition
     End Property
 
     Private mSelections As Library.SelectionsDefinition
-    Public ReadOnly Property Selections() As Library.SelectionsDefinition
+    Public ReadOnly Property Selections() As Library.SelectionsDefinition Implements IElementsSelections(Of VATDefinition).Selections
         Get
             Return Me.mSelections
         End Get
@@ -325,7 +325,7 @@ Public Class VATsDefinition
     ''' <summary>
     ''' Unlike the catalogue overload, this one records no undo steps.
     ''' </summary>
-    Public Sub Add(ByRef NewItem As VATDefinition)
+    Public Sub Add(ByRef NewItem As VATDefinition) Implements IElements(Of VATDefinition).Add
         If Me.sData.ReadOnly Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52346_ReadOnly)
 
         If NewItem Is Nothing Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52308_Nothing, "NewItem")
@@ -393,7 +393,7 @@ Public Class VATsDefinition
             Me.Remove(CInt(Code(Cnt)), 0)
         Next
     End Sub
-    Public Sub Remove(ByRef ThisItem As VATDefinition)
+    Public Sub Remove(ByRef ThisItem As VATDefinition) Implements IElements(Of VATDefinition).Remove
         If ThisItem Is Nothing Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52308_Nothing, "ThisItem")
         Me.Remove(ThisItem.Code, 0)
     End Sub
@@ -565,7 +565,7 @@ Public Class VATsDefinition
         Return Me.mUpdateControlView.ToArray
     End Function
 
-    Friend Sub SetUpdateControlView(ByRef Controls() As ObvaNex.Library.ControlToView)
+    Friend Sub SetUpdateControlView(ByRef Controls() As ObvaNex.Library.ControlToView) Implements ObvaNex.Library.IElements(Of VATDefinition).SetUpdateControlView
 
         ' Replaces the whole list. Nothing or an empty array unregisters every view.
         Me.mUpdateControlView.Clear()

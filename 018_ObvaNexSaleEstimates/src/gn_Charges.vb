@@ -203,14 +203,14 @@ Public Class gn_Charges
 
     End Sub
 
-    Public ReadOnly Property Rows(ByVal Code As String) As ObvaNex.Library.Row
+    Public ReadOnly Property Rows(ByVal Code As String) As ObvaNex.Library.Row Implements ITable1.Rows
         Get
             ' Throws KeyNotFoundException when Code is not one of Keys.
             Return mRows(Code)
         End Get
     End Property
 
-    Public ReadOnly Property Rows(ByVal Code As String, ByVal NameOfColumn As String) As Object
+    Public ReadOnly Property Rows(ByVal Code As String, ByVal NameOfColumn As String) As Object Implements ITable1.Rows
         Get
             ' Only "Code" is ever stored in a row. Other column names depend on how Row handles a
             ' missing entry.

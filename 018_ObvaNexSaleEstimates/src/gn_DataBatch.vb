@@ -205,7 +205,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
         End Get
     End Property
 
-    Public ReadOnly Property Keys() As KeyDefinition2() Implements ITable.Keys
+    Public ReadOnly Property Keys() As KeyDefinition2() Implements ITable2.Keys
         Get
             Return sData.Keys
         End Get
@@ -227,13 +227,19 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
     ''' Always True. The mutating members below have empty bodies, so writes through the interface
     ''' change nothing.
     ''' </summary>
+    Private ReadOnly Property Layout() As TableViewStyle.ViewStyle Implements ITable.Layout
+        Get
+            Return Nothing
+        End Get
+    End Property
+
     Public ReadOnly Property [ReadOnly]() As Boolean Implements ITable.ReadOnly
         Get
             Return True
         End Get
     End Property
 
-    Default Public ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String) As Library.Row Implements ITable.Rows
+    Default Public ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String) As Library.Row Implements ITable2.Rows
         Get
             ' GetKeyDefinition scans sData.Keys linearly, so each lookup costs time proportional
             ' to the number of keys.
@@ -245,7 +251,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
         End Get
     End Property
 
-    Default Public ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String, ByVal NameOfColumn As String) As Object Implements ITable.Rows
+    Default Public ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String, ByVal NameOfColumn As String) As Object Implements ITable2.Rows
         Get
             Dim R As Row = Me.Rows(Code, Code2)
             ' A missing row yields an empty string here, while the two-argument overload returns
@@ -255,7 +261,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
         End Get
     End Property
 
-    Public ReadOnly Property RowsAllForCode(ByVal Code As String) As Library.Row() Implements ITable.RowsAllForCode
+    Public ReadOnly Property RowsAllForCode(ByVal Code As String) As Library.Row() Implements ITable2.RowsAllForCode
         Get
             ' Result order follows sData.Keys. When nothing matches, the result is an empty array,
             ' never Nothing.
@@ -271,7 +277,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
         End Get
     End Property
 
-    Public ReadOnly Property RowsAllForCode2(ByVal Code2 As String) As Library.Row() Implements ITable.RowsAllForCode2
+    Public ReadOnly Property RowsAllForCode2(ByVal Code2 As String) As Library.Row() Implements ITable2.RowsAllForCode2
         Get
             Dim mKeys() As KeyDefinition2 = sData.Keys
             Dim R As New Generic.List(Of Library.Row)
@@ -289,25 +295,25 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
     ''' This counts the rows built by Initializes, while the per-code counts below ask sData. The
     ''' two can disagree if sData changed afterwards.
     ''' </summary>
-    Public ReadOnly Property Count() As Integer Implements ITable.RowsCount
+    Public ReadOnly Property Count() As Integer Implements ITable.Count
         Get
             Return mRows.Count
         End Get
     End Property
 
-    Public ReadOnly Property RowsCountForCode(ByVal Code As String) As Integer Implements ITable.RowsCountForCode
+    Public ReadOnly Property RowsCountForCode(ByVal Code As String) As Integer Implements ITable2.RowsCountForCode
         Get
             Return sData.RowsCountForCode(Code)
         End Get
     End Property
 
-    Public ReadOnly Property RowsCountForCode2(ByVal Code2 As String) As Integer Implements ITable.RowsCountForCode2
+    Public ReadOnly Property RowsCountForCode2(ByVal Code2 As String) As Integer Implements ITable2.RowsCountForCode2
         Get
             Return sData.RowsCountForCode2(Code2)
         End Get
     End Property
 
-    Public Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition2() Implements ITable.GetKeys
+    Public Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition2() Implements ITable2.GetKeys
         Return sData.GetKeys(Filter)
     End Function
 

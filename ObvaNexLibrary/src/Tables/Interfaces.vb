@@ -187,7 +187,7 @@ Public Interface IElementPrice
     Property Title() As String
     Property Description() As String
     Property Reference() As String
-    Property CodeLibrary() As String
+    ReadOnly Property CodeLibrary() As String
     Property Hidden() As Boolean
     Property HiddenCode() As Boolean
     Property HiddenPrice() As Boolean
