@@ -121,15 +121,15 @@ Public Class Works
                 End If
 
                 If arr.Length > 3 AndAlso arr(3).Length > 0 Then
-                    r.Add3("Price_Pruchase", Generals.GetDouble(arr(3)))
+                    r.Add3("Price_Purchase", Generals.GetDouble(arr(3)))
                 Else
-                    r.Add3("Price_Pruchase", 0)
+                    r.Add3("Price_Purchase", 0)
                 End If
                 ' Production, unit and TTC prices all start equal to the purchase price, which
                 ' is 0 when the field is missing or empty.
-                r.Add3("Price_Production", CDbl(r.Item("Price_Pruchase")))
-                r.Add3("Price_Unit", CDbl(r.Item("Price_Pruchase")))
-                r.Add3("Price_UnitTTC", CDbl(r.Item("Price_Pruchase")))
+                r.Add3("Price_Production", CDbl(r.Item("Price_Purchase")))
+                r.Add3("Price_Unit", CDbl(r.Item("Price_Purchase")))
+                r.Add3("Price_UnitTTC", CDbl(r.Item("Price_Purchase")))
                 r.Add4("Hidden", False)
                 r.Add4("HiddenCode", False)
                 r.Add4("HiddenPrice", False)

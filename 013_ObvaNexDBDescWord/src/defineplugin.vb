@@ -110,16 +110,16 @@ Public Class DefinePlugin
                 ' The icon is saved to a stream and loaded back as an image. If that fails, the
                 ' plain bitmap conversion is used instead.
                 Using img As New System.IO.MemoryStream
-                    My.Resources.ajsoft.Save(img)
+                    My.Resources.solrirex.Save(img)
                     Return Drawing.Image.FromStream(img, True, True)
                 End Using
             Catch ex As Exception
-                Return My.Resources.ajsoft.ToBitmap
+                Return My.Resources.solrirex.ToBitmap
             End Try
         End Get
     End Property
 
-    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements IDefinePlugin.UseLibraryFormatIntoSaleEstimate
+    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements IDefinePluginLibrary.UseLibraryFormatIntoSaleEstimate
         Get
             Return True
         End Get
@@ -155,25 +155,25 @@ Public Class DefinePlugin
         End Get
     End Property
 
-    Public ReadOnly Property IsMoved() As Boolean Implements IDefinePlugin.IsMoved
+    Public ReadOnly Property IsMoved() As Boolean Implements IDefinePluginLibrary.IsMoved
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property IsMovable() As Boolean Implements IDefinePlugin.IsMovable
+    Public ReadOnly Property IsMovable() As Boolean Implements IDefinePluginLibrary.IsMovable
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property IsParametersSavable() As Boolean Implements IDefinePlugin.IsParametersSavable
+    Public ReadOnly Property IsParametersSavable() As Boolean Implements IDefinePluginLibrary.IsParametersSavable
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property IsParametersSaved() As Boolean Implements IDefinePlugin.IsParametersSaved
+    Public ReadOnly Property IsParametersSaved() As Boolean Implements IDefinePluginLibrary.IsParametersSaved
         Get
             Return mIsParametred
         End Get
@@ -225,7 +225,7 @@ Public Class DefinePlugin
         mIsInitialized = True
     End Sub
 
-    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePlugin.SetConnexion
+    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePluginLibrary.SetConnexion
         ' This overload always reports an error and throws. Only SetConnexionParameters is
         ' accepted as a way to choose the file.
         Dim ex As New ExceptionTranslated(Translation.Message.ErrorArgument_0)
@@ -233,7 +233,7 @@ Public Class DefinePlugin
         Throw ex
     End Sub
 
-    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePlugin.SetConnexionParameters
+    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePluginLibrary.SetConnexionParameters
         ' Checked before any field changes, so a missing file leaves the previous file name and
         ' state untouched.
         If IO.File.Exists(ParametersFromProject) = False Then
@@ -254,7 +254,7 @@ Public Class DefinePlugin
     ''' <summary>
     ''' Connexion a la base de donnée.
     ''' </summary>
-    Public Sub SetConnexion() Implements IDefinePlugin.SetConnexion
+    Public Sub SetConnexion() Implements IDefinePluginLibrary.SetConnexion
         ' Cleared first so that a failed open always leaves IsOpened False.
         IsOpened = False
         Try
@@ -301,10 +301,10 @@ Public Class DefinePlugin
     End Sub
 
 
-    Public Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePlugin.CreateNewDatabase
+    Public Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePluginLibrary.CreateNewDatabase
     End Sub
 
-    Public ReadOnly Property IsCanCreateNewDatabase As Boolean Implements IDefinePlugin.IsCanCreateNewDatabase
+    Public ReadOnly Property IsCanCreateNewDatabase As Boolean Implements IDefinePluginLibrary.IsCanCreateNewDatabase
         Get
             Return False
         End Get
@@ -312,7 +312,7 @@ Public Class DefinePlugin
 
 #End Region
 
-    Public Function GetParametersForProject() As String Implements IDefinePlugin.GetParametersForProject
+    Public Function GetParametersForProject() As String Implements IDefinePluginLibrary.GetParametersForProject
         Return mFileName
     End Function
 
