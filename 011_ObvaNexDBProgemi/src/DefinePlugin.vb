@@ -141,7 +141,7 @@ Public Class DefinePlugin
         End Get
     End Property
 
-    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements Library.IDefinePlugin.UseLibraryFormatIntoSaleEstimate
+    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements Library.IDefinePluginLibrary.UseLibraryFormatIntoSaleEstimate
         Get
             Return True
         End Get
@@ -162,25 +162,25 @@ Public Class DefinePlugin
     ''' <summary>
     ''' The rounding values and the symbol stay 0 and "" until SetConnexion succeeds.
     ''' </summary>
-    Public ReadOnly Property ArroundPrice() As Integer
+    Public ReadOnly Property ArroundPrice() As Integer Implements Library.IDefinePlugin.ArroundPrice
         Get
             Return mArroundPrice
         End Get
     End Property
 
-    Public ReadOnly Property ArroundQuantity() As Integer
+    Public ReadOnly Property ArroundQuantity() As Integer Implements Library.IDefinePlugin.ArroundQuantity
         Get
             Return mArroundQuantity
         End Get
     End Property
 
-    Public ReadOnly Property ArroundRate() As Integer
+    Public ReadOnly Property ArroundRate() As Integer Implements Library.IDefinePlugin.ArroundRate
         Get
             Return mArroundRate
         End Get
     End Property
 
-    Public ReadOnly Property SymbolePrice() As String
+    Public ReadOnly Property SymbolePrice() As String Implements Library.IDefinePlugin.SymbolePrice
         Get
             Return mSymbolePrice
         End Get
@@ -265,14 +265,14 @@ Public Class DefinePlugin
     ''' <summary>
     ''' Connexion via projet
     ''' </summary>
-    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements Library.IDefinePlugin.SetConnexion
+    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements Library.IDefinePluginLibrary.SetConnexion
         ' This overload is never supported; the host is notified before the throw.
         Dim Ex As New ExceptionTranslated(Translation.Message.NonDisponible_Dans_Plugin)
         SendErr(Ex)
         Throw Ex
     End Sub
 
-    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements Library.IDefinePlugin.SetConnexionParameters
+    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements Library.IDefinePluginLibrary.SetConnexionParameters
         ' Checked first so a missing file leaves the current file and flags unchanged.
         If Not System.IO.File.Exists(ParametersFromProject) Then
             Dim Ex As New ExceptionTranslated(Translation.Message.File_Not_Found, ParametersFromProject)
@@ -290,7 +290,7 @@ Public Class DefinePlugin
     ''' <summary>
     ''' Connexion à l'ouverture
     ''' </summary>
-    Public Sub SetConnexion() Implements Library.IDefinePlugin.SetConnexion
+    Public Sub SetConnexion() Implements Library.IDefinePluginLibrary.SetConnexion
         ' Reset first so a failed open leaves IsOpened False.
         IsOpened = False
         Try
@@ -348,20 +348,20 @@ Public Class DefinePlugin
         RaiseEvent SendErrorEx(NameOfAssembly, Ex)
     End Sub
 
-    Public Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePlugin.CreateNewDatabase
+    Public Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePluginLibrary.CreateNewDatabase
 
     End Sub
 
     ''' <summary>
     ''' La base n'est pas une création de base
     ''' </summary>
-    Public ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePlugin.IsCanCreateNewDatabase
+    Public ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePluginLibrary.IsCanCreateNewDatabase
         Get
             Return False
         End Get
     End Property
 
-    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePlugin.GetParametersForProject
+    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePluginLibrary.GetParametersForProject
         ' Returns the file path, the same value SetConnexionParameters expects back from a
         ' project.
         Return mFileName

@@ -75,7 +75,7 @@ Public Class Works
     'Import arficles
     Public Overrides Function Initializes(ByRef MyDefPlugin As ObvaNex.Library.IDefinePlugin) As Boolean
         ' The function stays False unless every step succeeds.
-        Me.Initializes = False
+        Initializes = False
 
         MyBase.Initializes(MyDefPlugin)
 

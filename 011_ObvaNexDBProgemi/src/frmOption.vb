@@ -69,8 +69,9 @@ Public Class frmOption
                 Me.mDefinitionLibrary.SetConnexion()
                 ' The empty message only routes control into the handler below, which reports a
                 ' database connection error, cancels the close and disables OK, so the form stays
-                ' open until a working file is chosen.
-                If Me.mDefinitionLibrary.Connexion(0) Is Nothing OrElse Me.mDefinitionLibrary.Connexion(0).State <> Data.ConnectionState.Open Then
+                ' open until a working file is chosen. The plug-in keeps no connection, only
+                ' whether its file opened.
+                If Not Me.mDefinitionLibrary.IsOpened Then
                     Throw New Exception("")
                 End If
             Catch ex As Exception
@@ -110,6 +111,10 @@ Public Class frmOption
                 MsgBox(ex.Message)
             End Try
         End If
+    End Sub
+    Private Sub chkUseBordereaux_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseBordereaux.CheckedChanged
+        ' The list can be edited only while the option is ticked.
+        Me.chkBordereaux.Enabled = Me.chkUseBordereaux.Checked
     End Sub
     Private Sub CreeListBordereaux()
         ' lecture du fichier profou pour cree la liste des bordereaux
