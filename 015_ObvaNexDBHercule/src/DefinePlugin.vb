@@ -114,13 +114,13 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
         End Get
     End Property
 
-    Public ReadOnly Property Name() As String Implements IDefinePluginLibrary.nameLib
+    Public ReadOnly Property Name() As String Implements IDefinePluginLibrary.Name
         Get
             Return "Hercule"
         End Get
     End Property
 
-    Public ReadOnly Property Version() As System.Version Implements IDefinePluginLibrary.VersionLib
+    Public ReadOnly Property Version() As System.Version Implements IDefinePluginLibrary.Version
         Get
             Return System.Reflection.Assembly.GetExecutingAssembly.GetName.Version
         End Get
@@ -133,7 +133,7 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
     End Property
 
 
-    Public ReadOnly Property Logo() As System.Drawing.Image Implements IDefinePluginLibrary.LogoLib
+    Public ReadOnly Property Logo() As System.Drawing.Image Implements IDefinePluginLibrary.Logo
         Get
             Try
                 Using ImageMemory As New System.IO.MemoryStream
@@ -188,14 +188,14 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
     End Property
 
 
-    Public ReadOnly Property IsMoved() As Boolean Implements IDefinePlugin.IsMoved
+    Public ReadOnly Property IsMoved() As Boolean Implements IDefinePluginLibrary.IsMoved
         Get
             Return False
         End Get
     End Property
 
 
-    Public ReadOnly Property IsMovable() As Boolean Implements IDefinePlugin.IsMovable
+    Public ReadOnly Property IsMovable() As Boolean Implements IDefinePluginLibrary.IsMovable
         Get
             Return False
         End Get
@@ -205,13 +205,13 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
 #End Region
 
 
-    Public ReadOnly Property IsParametersSavable() As Boolean Implements IDefinePlugin.IsParametersSavable
+    Public ReadOnly Property IsParametersSavable() As Boolean Implements IDefinePluginLibrary.IsParametersSavable
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property IsParametersSaved() As Boolean Implements IDefinePlugin.IsParametersSaved
+    Public ReadOnly Property IsParametersSaved() As Boolean Implements IDefinePluginLibrary.IsParametersSaved
         Get
             Return mIsParametred
         End Get
@@ -258,14 +258,14 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
         mIsInitialized = True
     End Sub
 
-    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePlugin.SetConnexion
+    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePluginLibrary.SetConnexion
         Dim Ex As New ExceptionTranslated(Translation.Message.Hercule_ImpossibleToLoadFile)
         Me.SendErr(Ex)
         Throw Ex
     End Sub
 
 
-    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePlugin.SetConnexionParameters
+    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePluginLibrary.SetConnexionParameters
         Dim Temp As String() = Split(ParametersFromProject, vbTab)
         mFileName = Temp(0)
         mDataSource = Temp(1)
@@ -278,7 +278,7 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
 
     End Sub
 
-    Public Sub SetConnexion() Implements IDefinePlugin.SetConnexion
+    Public Sub SetConnexion() Implements IDefinePluginLibrary.SetConnexion
         If Not Me.mConnexion Is Nothing Then Me.Close()
         mConnexion = CreateConnexion(mFileName, mDataSource, mPort, mUID, mPWD)
         mArroundPrice = 2
@@ -293,7 +293,7 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
 
             Dim ThisConnexion As FbConnection
 
-            If mUID.Length > 0 Then
+            If tUID.Length > 0 Then
                 ThisConnexion = New FbConnection(BuildConnexionString(tUID, UnCryptePWD(tPWD), ThisFile, tDataSource, tPort))
 
             Else
@@ -355,7 +355,7 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
 
 #Region "Gestion des Mots de Passes"
 
-    Private Function CryptePWD(ByVal Texte As String) As String
+    Friend Function CryptePWD(ByVal Texte As String) As String
         Dim ms As New MemoryStream()
         Try
             Dim aes As New RijndaelManaged()
@@ -373,7 +373,7 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
             CryptePWD = ""
         End Try
     End Function
-    Private Function UnCryptePWD(ByVal Texte As String) As String
+    Friend Function UnCryptePWD(ByVal Texte As String) As String
         Try
             Dim buffer As Byte() = Convert.FromBase64String(Texte)
 
@@ -432,16 +432,16 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
 
 #Region "Gestion des Projets"
 
-    Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePlugin.CreateNewDatabase
+    Sub CreateNewDatabase() Implements ObvaNex.Library.IDefinePluginLibrary.CreateNewDatabase
     End Sub
 
-    Public ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePlugin.IsCanCreateNewDatabase
+    Public ReadOnly Property IsCanCreateNewDatabase() As Boolean Implements ObvaNex.Library.IDefinePluginLibrary.IsCanCreateNewDatabase
         Get
             Return False
         End Get
     End Property
 
-    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePlugin.GetParametersForProject
+    Public Function GetParametersForProject() As String Implements ObvaNex.Library.IDefinePluginLibrary.GetParametersForProject
         Dim Infos As New List(Of String)
         Infos.Add(mFileName)
         Infos.Add(mDataSource)

@@ -24,7 +24,8 @@ Public Class frmOption
         txtDataSource.Text = mDefinitionLibrary.DataSource
         numPort.Value = mDefinitionLibrary.Port
         txtUID.Text = mDefinitionLibrary.UID
-        txtPWD.Text = mDefinitionLibrary.PWD
+        ' The password is stored encrypted; the box takes it decrypted.
+        txtPWD.Text = mDefinitionLibrary.UnCryptePWD(mDefinitionLibrary.PWD)
     End Sub
 
     Private Sub frmOption_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
@@ -33,7 +34,7 @@ Public Class frmOption
             Try
                 ' The new values are applied before the test and are not rolled back when it
                 ' fails.
-                mDefinitionLibrary.SetParameters(txtFile.Text, txtDataSource.Text, numPort.Value, txtUID.Text, txtPWD.Text)
+                mDefinitionLibrary.SetParameters(txtFile.Text, txtDataSource.Text, numPort.Value, txtUID.Text, mDefinitionLibrary.CryptePWD(txtPWD.Text))
                 mDefinitionLibrary.SetConnexion()
                 ' A missing connection or one that is not open counts as a failure and takes the
                 ' same catch path as any exception raised by the two calls above.
@@ -42,7 +43,7 @@ Public Class frmOption
                 End If
 
             Catch ex As Exception
-                mDefinitionLibrary.SendErr(New ExceptionTranslated(Messages.ErrMaybeDisconnected, ex))
+                mDefinitionLibrary.SendErr(New ExceptionTranslated(Translation.Message.ErrMaybeDisconnected, ex))
                 MsgBox(ex.Message)
                 ' Cancelling the close keeps the dialog open so the user can correct the values.
                 e.Cancel = True
