@@ -133,7 +133,7 @@ Public Class DefinePlugin
     ''' <summary>
     ''' Retourn le répertoire du programme (du connecteur)
     ''' </summary>
-    Public ReadOnly Property ProgramPath() As String Implements Library.IDefinePluginLibrary.ProgramPath
+    Public ReadOnly Property ProgramPath() As String
         Get
             Return mFolderProgram
         End Get

@@ -55,7 +55,7 @@ Public Class Works : Inherits Library.Plugin_DB
 			If Table.Columns(i).ColumnName <> "NOMPHASE" Then
 				Dim Idx As Integer = MyBase.mColumns.IndexOf(Table.Columns(i).ColumnName)
 				If Idx >= 0 Then
-					MyBase.mColumns(Idx).NameTableInDB = "LIGNEPH"
+					MyBase.mColumns(Idx).NameOfTable = "LIGNEPH"
 				End If
 			End If
 		Next
