@@ -127,7 +127,7 @@ Public Class DefinePlugin
             End Try
         End Get
     End Property
-    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements IDefinePlugin.UseLibraryFormatIntoSaleEstimate
+    Public ReadOnly Property UseLibraryFormatIntoSaleEstimate() As Boolean Implements IDefinePluginLibrary.UseLibraryFormatIntoSaleEstimate
         Get
             Return True
         End Get
@@ -161,24 +161,24 @@ Public Class DefinePlugin
             Return mSymbolePrice
         End Get
     End Property
-    Public ReadOnly Property IsMoved As Boolean Implements IDefinePlugin.IsMoved
+    Public ReadOnly Property IsMoved As Boolean Implements IDefinePluginLibrary.IsMoved
         Get
             Return False
         End Get
     End Property
-    Public ReadOnly Property IsMovable As Boolean Implements IDefinePlugin.IsMovable
+    Public ReadOnly Property IsMovable As Boolean Implements IDefinePluginLibrary.IsMovable
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property IsParametersSavable As Boolean Implements IDefinePlugin.IsParametersSavable
+    Public ReadOnly Property IsParametersSavable As Boolean Implements IDefinePluginLibrary.IsParametersSavable
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property IsParametersSaved As Boolean Implements IDefinePlugin.IsParametersSaved
+    Public ReadOnly Property IsParametersSaved As Boolean Implements IDefinePluginLibrary.IsParametersSaved
         Get
             Return mIsParametred
         End Get
@@ -190,7 +190,7 @@ Public Class DefinePlugin
         End Get
     End Property
 
-    Public Sub SetReadOnly(ByVal value As Boolean)
+    Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePlugin.SetReadOnly
     End Sub
 
     Public ReadOnly Property MultiThread As Boolean Implements IDefinePlugin.MultiThread
