@@ -366,7 +366,7 @@ Public Class DefinePlugin
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public ReadOnly Property IsParametersSavable() As Boolean _
-    Implements IDefinePlugin.IsParametersSavable
+    Implements IDefinePluginLibrary.IsParametersSavable
         Get
             Return True
         End Get
@@ -380,7 +380,7 @@ Public Class DefinePlugin
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public ReadOnly Property IsParametersSaved() As Boolean _
-    Implements IDefinePlugin.IsParametersSaved
+    Implements IDefinePluginLibrary.IsParametersSaved
         Get
             Return mIsParametred
         End Get
@@ -406,7 +406,7 @@ Public Class DefinePlugin
     ''' <param name="value"></param>
     ''' <remarks></remarks>
     Public Sub SetReadOnly(ByVal value As Boolean) _
-    Implements IDefinePluginLibrary.Read_Only
+    Implements IDefinePluginLibrary.SetReadOnly
 
     End Sub
 
@@ -490,7 +490,7 @@ Public Class DefinePlugin
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub SetConnexion() _
-    Implements IDefinePlugin.SetConnexion
+    Implements IDefinePluginLibrary.SetConnexion
 
         'Close
         If mConnexion IsNot Nothing Then _
