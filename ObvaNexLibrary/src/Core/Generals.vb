@@ -115,6 +115,12 @@ Public Module Generals
         Return Join(MakeFormatCode(Split(Code, CodeDelimitation), CodeDelimitation, CodeFormat, AutoResizeCodeFormat), CodeDelimitation)
     End Function
     ''' <summary>
+    ''' The code at the widths of the format of the table it belongs to.
+    ''' </summary>
+    Public Function MakeFormatCode(ByVal Code As String, ByVal Table As ITable) As String
+        Return MakeFormatCode(Code, Table.CodeDelimitation, Table.CodeFormat, Table.AutoResizeCodeFormat)
+    End Function
+    ''' <summary>
     ''' The parts of a code (one a level) each at the width of its level.
     ''' </summary>
     Public Function MakeFormatCode(ByVal Parts() As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean) As String()
