@@ -1,0 +1,173 @@
+Imports System.IO
+Imports ObvaNex.Materials
+
+''' <summary>
+''' The catalogue plug-ins 004 CODIAL (through the ODBC DSN codial), 011 Progemi, 013 DescWord,
+''' 014 ArchiTECH.PC LIS and 015 Hercule (Firebird on localhost), each loaded by its name through
+''' Materials_Class on small data written by the test, the way a project reopens them
+''' (InitializeParameters, then Open). tests/hosts.sh sets up the DSN and the Firebird server.
+''' </summary>
+Public Class PluginsBTests
+    Implements IDisposable
+
+    Private ReadOnly mFolder As String = Path.Combine(Path.GetTempPath, "PluginsBTests_" & Guid.NewGuid.ToString("N"))
+    Private mMaterials As Materials_Class
+
+    Public Sub New()
+        Directory.CreateDirectory(mFolder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mMaterials IsNot Nothing Then mMaterials.Dispose()
+        Directory.Delete(mFolder, True)
+    End Sub
+
+    ''' <summary>
+    ''' The catalogue behind the licence (set here, in the test, as the dongle would), with the
+    ''' plug-in named PluginName opened on Parameters.
+    ''' </summary>
+    Private Function OpenCatalogue(ByVal PluginName As String, ByVal Parameters As String) As Materials_Class
+        mMaterials = New Materials_Class
+        GetType(Materials_Class).GetField("bHaveDongle", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(mMaterials, CShort(6))
+        mMaterials.InitializeParameters("", PluginName & vbTab & Parameters)
+        mMaterials.Open()
+        Return mMaterials
+    End Function
+
+    Private Function WriteFile(ByVal Name As String, ByVal Text As String, ByVal Encoding As Text.Encoding) As String
+        Dim FileName As String = Path.Combine(mFolder, Name)
+        File.WriteAllText(FileName, Text, Encoding)
+        Return FileName
+    End Function
+
+    <Xunit.Fact>
+    Public Sub DescWordFileGivesWorksUnderTheCodesTheyExtend()
+        Dim FileName As String = WriteFile("descword.txt", Join(New String() {
+            "1" & vbTab & "Masonry",
+            "11" & vbTab & "Wall" & vbTab & "m2" & vbTab & "12.5",
+            "12" & vbTab & "Slab"}, vbCrLf), Text.Encoding.ASCII)
+
+        With OpenCatalogue("DescWord", FileName).Works
+            Xunit.Assert.Equal(New String() {"1", "1.1", "1.2"}, .Keys)
+            Xunit.Assert.Equal("Wall", .GetStringValue("1.1", "Title"))
+            Xunit.Assert.Equal("11", .GetStringValue("1.1", "Reference"))
+            Xunit.Assert.Equal("m²", .GetStringValue("1.1", "Unit"))
+            Xunit.Assert.Equal(12.5, .GetDoubleValue("1.1", "Price_Purchase"))
+            Xunit.Assert.Equal(12.5, .GetDoubleValue("1.1", "Price_Unit"))
+            ' A line without unit or price takes the unit of a quantity without unit and costs 0.
+            Xunit.Assert.Equal(0.0, .GetDoubleValue("1.2", "Price_Unit"))
+            Xunit.Assert.Equal("True", .GetStringValue("1", "HiddenPrice"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' A group record (36 characters) and an article record (407 characters) of Progemi's
+    ''' fixed-width files.
+    ''' </summary>
+    Private Shared Function ProgemiGroup(ByVal Id As String, ByVal Title As String) As String
+        Return Id & " " & Title.PadRight(30) & "  "
+    End Function
+    Private Shared Function ProgemiArticle(ByVal Id As String, ByVal Unit As String, ByVal Title As String) As String
+        Return Id & " " & Unit.PadRight(5) & Title.PadRight(40) & "".PadRight(320) & "001250" & "010124" & "".PadRight(23) & " "
+    End Function
+
+    <Xunit.Fact>
+    Public Sub ProgemiFilesGiveArticlesUnderTheirGroupsAndDropEmptyGroups()
+        Dim Cp850 As Text.Encoding = Text.Encoding.GetEncoding(850)
+        WriteFile("procde01.d", ProgemiGroup("10", "Maçonnerie") & ProgemiGroup("11", "Empty"), Cp850)
+        Dim FileName As String = WriteFile("proart01.d", ProgemiArticle("10233", "M2", "Mur") & ProgemiArticle("10234", "", "Porte"), Cp850)
+
+        With OpenCatalogue("Progemi", FileName).Works
+            Xunit.Assert.Equal(New String() {"10", "10.233", "10.234"}, .Keys)
+            Xunit.Assert.Equal("Maçonnerie", .GetStringValue("10", "Title"))
+            Xunit.Assert.Equal("Mur", .GetStringValue("10.233", "Title"))
+            Xunit.Assert.Equal("10233", .GetStringValue("10.233", "Reference"))
+            Xunit.Assert.Equal("m²", .GetStringValue("10.233", "Unit"))
+            Xunit.Assert.Equal("U", .GetStringValue("10.234", "Unit"))
+        End With
+    End Sub
+
+    Private Const LisHeader As String = ChrW(3) & "This file is exported by ArchiTECH.PC"
+
+    <Xunit.Fact>
+    Public Sub LisFileGivesItsUnitsAndWorksAtItsCodeFormat()
+        Dim FileName As String = WriteFile("catalogue.lis", Join(New String() {
+            LisHeader, ".",
+            "dim:Angle;deg;Degree",
+            "+unit:grad;Grad;0.9",
+            "market:FFT", "market: QP",
+            "long text names:Description|Titre1|Titre2|Reference",
+            "code format:%.2i.%.3i",
+            "",
+            "1|Masonry||0.0|u|1.00|;;|||",
+            "1.1|Brick wall||45.5|deg|1.00|;;A wall of",
+            "bricks|||BW1"}, vbCrLf), Text.Encoding.GetEncoding(1252))
+
+        With OpenCatalogue("ArchiTECH.PC LIS", FileName)
+            Xunit.Assert.Equal(New String() {"01", "01.001"}, .Works.Keys)
+            Xunit.Assert.Equal("Brick wall", .Works.GetStringValue("01.001", "Title"))
+            Xunit.Assert.Equal("BW1", .Works.GetStringValue("01.001", "Reference"))
+            Xunit.Assert.Equal(45.5, .Works.GetDoubleValue("01.001", "Price_Unit"))
+            Xunit.Assert.Equal("deg", .Works.GetStringValue("01.001", "Unit"))
+            Xunit.Assert.Equal("True", .Works.GetStringValue("01", "HiddenPrice"))
+        End With
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub HerculeDatabaseGivesWorks()
+        ' The server writes the database itself, in a folder every user may write to.
+        Dim FileName As String = Path.Combine(Path.GetTempPath, "PluginsBTests_" & Guid.NewGuid.ToString("N") & ".fdb")
+        Dim Connexion As String = "User=SYSDBA;Password=masterkey;DataSource=localhost;Port=3050;Database=" & FileName
+        FirebirdSql.Data.FirebirdClient.FbConnection.CreateDatabase(Connexion)
+        Try
+            Using Db As New FirebirdSql.Data.FirebirdClient.FbConnection(Connexion)
+                Db.Open()
+                For Each Sql As String In New String() {
+                    "CREATE TABLE WORKS (CODE VARCHAR(40) NOT NULL PRIMARY KEY, TITLE VARCHAR(255), DESCRIPTION BLOB SUB_TYPE TEXT, UNIT VARCHAR(10), PRICE_PURCHASE DOUBLE PRECISION)",
+                    "INSERT INTO WORKS VALUES ('1', 'Masonry', NULL, NULL, NULL)",
+                    "INSERT INTO WORKS VALUES ('1.1', 'Wall', 'A wall', 'm2', 12.5)"}
+                    Using Command As New FirebirdSql.Data.FirebirdClient.FbCommand(Sql, Db)
+                        Command.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            ' No user given: the plug-in logs in as SYSDBA.
+            With OpenCatalogue("Hercule", Join(New String() {FileName, "localhost", "3050", "", ""}, vbTab)).Works
+                Xunit.Assert.Equal(New String() {"1", "1.1"}, .Keys)
+                Xunit.Assert.Equal("Wall", .GetStringValue("1.1", "Title"))
+                Xunit.Assert.Equal("A wall", .GetStringValue("1.1", "Description"))
+                Xunit.Assert.Equal("m²", .GetStringValue("1.1", "Unit"))
+                Xunit.Assert.Equal(12.5, .GetDoubleValue("1.1", "Price_Unit"))
+            End With
+        Finally
+            mMaterials.Close()
+            FirebirdSql.Data.FirebirdClient.FbConnection.ClearAllPools()
+            FirebirdSql.Data.FirebirdClient.FbConnection.DropDatabase(Connexion)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The rates of CODIAL's VAT table, read through the DSN codial (a local SQLite database). Its
+    ''' works are read with SQL of CODIAL's own driver (string "+", Len, TOP), which SQLite does not
+    ''' speak: they are not read here.
+    ''' </summary>
+    <Xunit.Fact>
+    Public Sub CodialVatRatesAreReadThroughTheDsn()
+        Using Db As New Data.Odbc.OdbcConnection("DSN=codial")
+            Db.Open()
+            Using Command As New Data.Odbc.OdbcCommand("INSERT INTO FA4_TVA (CODE_TVA, TAUX_TVA) VALUES (7, 19.6);", Db)
+                Command.ExecuteNonQuery()
+            End Using
+            Try
+                With OpenCatalogue("CODIAL", mFolder & vbTab & mFolder).VATs
+                    Xunit.Assert.Contains("7", .Keys)
+                    Xunit.Assert.Equal(19.6, .GetDoubleValue("7", "Rate"))
+                End With
+            Finally
+                Using Command As New Data.Odbc.OdbcCommand("DELETE FROM FA4_TVA WHERE CODE_TVA=7;", Db)
+                    Command.ExecuteNonQuery()
+                End Using
+            End Try
+        End Using
+    End Sub
+End Class
