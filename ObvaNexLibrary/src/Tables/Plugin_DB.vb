@@ -37,6 +37,25 @@ Public Class Plugin_DB
     ''' <summary>A condition every row of the table meets (SQL), added to every query.</summary>
     Public AddWhere As String = ""
 
+    ''' <summary>The table read, for a table set up by its caller before Initializes.</summary>
+    Public Property BaseName() As String
+        Get
+            Return mNameTable
+        End Get
+        Set(ByVal value As String)
+            mNameTable = value
+        End Set
+    End Property
+    ''' <summary>The column of the codes of that table.</summary>
+    Public Property FieldKey() As String
+        Get
+            Return mNameColumnOfCode
+        End Get
+        Set(ByVal value As String)
+            mNameColumnOfCode = value
+        End Set
+    End Property
+
     Public Sub New()
     End Sub
     ''' <summary>
