@@ -37,6 +37,13 @@ Public NotInheritable Class SQL
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' The column type of the values of a type a provider reads.
+    ''' </summary>
+    Public Shared Function DataTypeToColumnTypeDefinition(ByVal DataType As Type) As ColumnTypeDefinition
+        Return Plugin_DB.ColumnType(DataType)
+    End Function
+
     Private Shared Function IsNull(ByVal Value As Object) As Boolean
         Return Value Is Nothing OrElse IsDBNull(Value)
     End Function
