@@ -24,8 +24,9 @@ Public Class frmOption
         txtDataSource.Text = mDefinitionLibrary.DataSource
         numPort.Value = mDefinitionLibrary.Port
         txtUID.Text = mDefinitionLibrary.UID
-        ' The password is stored encrypted; the box takes it decrypted.
-        txtPWD.Text = mDefinitionLibrary.UnCryptePWD(mDefinitionLibrary.PWD)
+        ' The password is stored encrypted (none while only the window's place is stored); the box
+        ' takes it decrypted.
+        txtPWD.Text = If(Len(mDefinitionLibrary.PWD) > 0, mDefinitionLibrary.UnCryptePWD(mDefinitionLibrary.PWD), "")
     End Sub
 
     Private Sub frmOption_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
