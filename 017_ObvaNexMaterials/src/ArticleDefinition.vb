@@ -647,14 +647,12 @@ Partial Public Class ArticleDefinition
 #Region "IElementPrice"
   ''' <summary>
   ''' A catalogue article is its own library element and is priced by one unit, so these members
-  ''' of IElementPrice answer for a quantity of one; their setters change nothing.
+  ''' of IElementPrice answer for a quantity of one; setting the quantity changes nothing.
   ''' </summary>
-  Private Property IElementPrice_CodeLibrary() As String Implements Library.IElementPrice.CodeLibrary
+  Private ReadOnly Property IElementPrice_CodeLibrary() As String Implements Library.IElementPrice.CodeLibrary
     Get
       Return Code
     End Get
-    Set(ByVal value As String)
-    End Set
   End Property
   Private Property IElementPrice_Quantity() As Double Implements Library.IElementPrice.Quantity
     Get
