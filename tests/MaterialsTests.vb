@@ -335,4 +335,21 @@ Public Class MaterialsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PropertyDialog_InSelectionMode_SelectsTheRowsHoldingTheCheckedValues()
+        Dim Folder As String = NewFolder()
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Dim DialogType As Type = GetType(Materials_Class).Assembly.GetType("ObvaNex.Materials.frmWork")
+            Using Dialog As frmIProperty = CType(Activator.CreateInstance(DialogType, New Object() {Materials, frmIProperty.enMode.Selection, False}), frmIProperty)
+                Using Work As WorkDefinition = Materials.Works("A2")
+                    Dialog.SetValues(Work, True)
+                End Using
+                Dialog.Show()
+                CType(Dialog.Controls.Find("ckTitle", False)(0), Windows.Forms.CheckBox).Checked = True
+                Dialog.AcceptButton.PerformClick()
+            End Using
+            Assert.Equal(New String() {"A2"}, Materials.Works.Selections.Keys)
+        End Using
+    End Sub
+
 End Class
