@@ -268,7 +268,7 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
-    Public Sub Works_ExportedToXmlAndText_HoldEveryWork()
+    Public Sub Works_ExportedToXmlOdsAndText_HoldEveryWork()
         Dim Folder As String = NewFolder()
         Dim XmlFile As String = Path.Combine(Folder, "works.materials")
         Dim TxtFile As String = Path.Combine(Folder, "works.txt")
@@ -281,6 +281,16 @@ Public Class MaterialsTests
                 Next
                 Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
                 Assert.Contains("A1", Xml)
+                Assert.Contains("Roof", Xml)
+            End Using
+
+            Dim OdsFile As String = Path.Combine(Folder, "works.ods")
+            Materials.ODS_ExportLibrary(OdsFile, False)
+            Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(OdsFile)
+                Dim Content As New MemoryStream
+                Zip("content.xml").Extract(Content)
+                Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
+                Assert.Contains("Brick wall", Xml)
                 Assert.Contains("Roof", Xml)
             End Using
 

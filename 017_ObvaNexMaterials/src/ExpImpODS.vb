@@ -220,8 +220,8 @@ Friend Class ExpImpODS
 
                             End If
 
-                            Row.Dispose()
                         Next
+                        Row.Dispose()
 
                         ' Percentage of keys processed so far. For example, i = 5 of 20 keys
                         ' reports 25.
@@ -274,8 +274,8 @@ Friend Class ExpImpODS
 
                                 End Select
 
-                                Row.Dispose()
                             Next
+                            Row.Dispose()
 
                             i2 = i2 + 1
                         End If

@@ -1180,7 +1180,7 @@ Friend Class ExpImpXML
                 ' Every row element needs an Id attribute. Without one, Attributes.Item
                 ' returns Nothing, reading Value throws, and the Catch below aborts the
                 ' running batches.
-                Code = UpdateCode(xNode.Attributes.Item("Id").Value, CodeDelimitationImporting, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
+                Code = UpdateCode(xNode.Attributes.ItemOf("Id").Value, CodeDelimitationImporting, CodeDelimitation, CodeFormat, AutoResizeCodeFormat)
 
                 If RowsKeys.IndexOf(Code) < 0 AndAlso (ImportXmlOption <> frmImportXML.XmlImportOption.UpdateOnly) Then
                     'Add datas if datas don't exists and if option "Update only" is'nt set
@@ -1390,7 +1390,7 @@ Friend Class ExpImpXML
             Dim Code As String
             ' The table's own delimitation is removed, not the file's. ToXMLWithCodeInInteger
             ' writes no CodeDelimitation attribute for VATs. With ".", "1.2" becomes "12".
-            Code = Replace(xNode.Attributes.Item("Id").Value, CodeDelimitation, "")
+            Code = Replace(xNode.Attributes.ItemOf("Id").Value, CodeDelimitation, "")
 
             If RowsKeys.IndexOf(Code) < 0 AndAlso (ImportXmlOption <> frmImportXML.XmlImportOption.UpdateOnly) Then
                 'Add datas if datas don't exists and if option "Update only" is'nt set
@@ -1546,9 +1546,9 @@ Friend Class ExpImpXML
             iLoop += 1
 
             ' Id is converted with the first table's delimitation and format.
-            Dim Code As String = UpdateCode(xNode.Attributes.Item("Id").Value, CodeDelimitationImporting, CodeDelimitationOfTable, CodeFormatOfTable, CodeAutoResizeOfTable)
+            Dim Code As String = UpdateCode(xNode.Attributes.ItemOf("Id").Value, CodeDelimitationImporting, CodeDelimitationOfTable, CodeFormatOfTable, CodeAutoResizeOfTable)
             ' Id2 is converted with the second table's delimitation and format.
-            Dim Code2 As String = UpdateCode(xNode.Attributes.Item("Id2").Value, CodeDelimitationImporting2, CodeDelimitationOfTable2, CodeFormatOfTable2, CodeAutoResizeOfTable2)
+            Dim Code2 As String = UpdateCode(xNode.Attributes.ItemOf("Id2").Value, CodeDelimitationImporting2, CodeDelimitationOfTable2, CodeFormatOfTable2, CodeAutoResizeOfTable2)
 
             If TabKey.IndexOf(Code & "|¤|" & Code2) < 0 AndAlso (ImportXmlOption <> frmImportXML.XmlImportOption.UpdateOnly) Then
                 'Add datas if datas don't exists and if option "Update only" is'nt set

@@ -43,6 +43,7 @@ Friend Class frmImportTXT
         Separator = SeparatorColumn.Tabulation
         Delimitation = DelimitationTXT.DoubleQuotes
         cmbCodePage.SelectedIndex = 0
+        FirstColumnIsHeader = True
     End Sub
 
     Private Sub InitializeComponent()
@@ -96,14 +97,14 @@ Friend Class frmImportTXT
     End Sub
 
     ''' <summary>
-    ''' Shows FileName; the code page, the first row and the header choice are only asked for an
-    ''' import.
+    ''' Shows FileName; the code page and the first row are only asked for an import. Whether the
+    ''' first row holds the column names is asked both ways: an export that writes them is read
+    ''' back as one of this library's own files.
     ''' </summary>
     Public Sub Initialize(ByVal FileName As String, ByVal ForImport As Boolean)
         lblFile.Text = FileName
         lblCodePage.Visible = ForImport : cmbCodePage.Visible = ForImport
         lblStartAt.Visible = ForImport : numStartAt.Visible = ForImport
-        chkFirstColumnIsHeader.Visible = ForImport
     End Sub
 
     Public Property Separator() As SeparatorColumn
