@@ -56,21 +56,18 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
-    Public Sub CollectorView_CodeModes_And_Refresh_KeepCurrentNode()
+    Public Sub CollectorView_CodeModes_ShowAtOnce_AndKeepCurrentNode()
         Dim Form As Form = Nothing, Table As WorksInMemory = Nothing
         Dim View As CollectorView = NewView(Form, Table)
         Try
             Dim Tree As TreeView = View.GetTreeView
             View.SelectedNode = "01.01"
             View.ShowCode = ControlToView.eCodeView.LongCode
-            View.Refresh()
             Assert.Equal("01.01 Brick", Tree.Nodes(0).Nodes(0).Text)
             View.ShowCode = ControlToView.eCodeView.ShortCode
             View.ShowTitle = False
-            View.Refresh()
             Assert.Equal("01", Tree.Nodes(0).Nodes(0).Text)
             View.ShowCode = ControlToView.eCodeView.Title
-            View.Refresh()
             Assert.Equal("Brick", Tree.Nodes(0).Nodes(0).Text)
             Assert.Equal("01.01", View.SelectedNode)
 

@@ -341,6 +341,7 @@ Public Class TreeView
 #End Region
 
 #Region "Display properties"
+    ' A view shown again in another code or title mode (018 switches them without a Refresh).
 
     <DefaultValue(GetType(ControlToView.eCodeView), "Court")>
     Public Property ShowCode() As ControlToView.eCodeView Implements ControlToView.ShowCode
@@ -348,7 +349,9 @@ Public Class TreeView
             Return mShowCode
         End Get
         Set(ByVal value As ControlToView.eCodeView)
+            If mShowCode = value Then Exit Property
             mShowCode = value
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue(True)>
@@ -357,7 +360,9 @@ Public Class TreeView
             Return mShowTitle
         End Get
         Set(ByVal value As Boolean)
+            If mShowTitle = value Then Exit Property
             mShowTitle = value
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue("Title")>
