@@ -341,7 +341,8 @@ Public Class TreeView
 #End Region
 
 #Region "Display properties"
-    ' A view shown again in another code or title mode (018 switches them without a Refresh).
+    ' A view is shown again in another code or title mode, or title column (018 changes them after
+    ' Initialize, without a Refresh).
 
     <DefaultValue(GetType(ControlToView.eCodeView), "Court")>
     Public Property ShowCode() As ControlToView.eCodeView Implements ControlToView.ShowCode
@@ -371,7 +372,9 @@ Public Class TreeView
             Return mTitleColumn
         End Get
         Set(ByVal value As String)
+            If mTitleColumn = If(value, "") Then Exit Property
             mTitleColumn = If(value, "")
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue("")>
