@@ -2,8 +2,7 @@ Option Explicit On
 Option Infer Off
 
 'Definizione dei codici di aliquote IVA
-<ComClass(), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<ComClass()> _
 Public Class VATDefinition
     Implements Library.IElementCode
 
@@ -50,7 +49,7 @@ Public Class VATDefinition
     '' Distrugge l'istanza
     '' </summary>
 
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
         ' After Dispose, Row is Nothing and members that read it will fail.
         If Row IsNot Nothing Then Row.Dispose() : Row = Nothing
         mParent = Nothing

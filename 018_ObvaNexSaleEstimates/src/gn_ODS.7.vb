@@ -3,14 +3,13 @@ Imports System.Windows.Forms
 Imports System.Xml
 Imports ObvaNex.Library
 Imports ObvaNex.Materials
-<ComClass()>
 Partial Public Class gn_ODS
     Implements IGenerate
 
     Private Class tWorker : Implements IDisposable
         Public Worker As New BackgroundWorker
-        Public StartRow As Integer? = Nothing
-        Public WriteIn As IWriteTo
+        Public StartRow As odsRow = Nothing
+        Public WriteIn As odsWorkSheet
 
         Public Sub Dispose() Implements IDisposable.Dispose
             ' Fields are cleared after disposal, so a second Dispose does nothing.
