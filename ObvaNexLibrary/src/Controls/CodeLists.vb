@@ -147,10 +147,23 @@ Public Class PricesFromContractors
         AddColumn("Society", "Society", True)
         AddColumn("Title", "Title", False)
         AddColumn("Reference", "Reference", False)
-        AddColumn("Price", "Price", False)
-        AddColumn("Discount1", "Discount 1 %", False)
-        AddColumn("Discount2", "Discount 2 %", False)
-        AddColumn("Purchase", "Purchase", True)
+        For Each Name As String In New String() {"Price", "Discount1", "Discount2", "Purchase"}
+            Dim Column As DataGridViewColumn = AddColumn(Name, If(Name.StartsWith("Discount"), "Discount " & Name.Substring(8) & " %", Name), Name = "Purchase")
+            Column.ValueType = GetType(Double)
+            Column.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+        Next
+    End Sub
+
+    ''' <summary>The prices are shown as the rounding of prices asks, the discounts as that of rates.</summary>
+    Public Sub Initialize(ByVal ArroundPrice As IArround, ByVal ArroundRate As IArround)
+        If ArroundPrice IsNot Nothing Then
+            mGrid.Columns("Price").DefaultCellStyle.Format = ArroundPrice.DefaultFormat
+            mGrid.Columns("Purchase").DefaultCellStyle.Format = ArroundPrice.DefaultFormat
+        End If
+        If ArroundRate IsNot Nothing Then
+            mGrid.Columns("Discount1").DefaultCellStyle.Format = ArroundRate.DefaultFormat
+            mGrid.Columns("Discount2").DefaultCellStyle.Format = ArroundRate.DefaultFormat
+        End If
     End Sub
 
     Public Sub Add(ByVal Code As String, ByVal Society As String, ByVal Title As String, ByVal Price As Double, ByVal Discount1 As Double, ByVal Discount2 As Double, ByVal Purchase As Double, ByVal Reference As String, ByVal Selected As Boolean)
