@@ -1,9 +1,6 @@
 Imports Xunit
 Imports ObvaNex.Library
 
-' Mono's WinForms is not safe across threads: the windows of the tests are made one test at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>The library's controls as the windows of 017, 018 and 019 place and drive them.</summary>
 Public Class ControlsTests
 
