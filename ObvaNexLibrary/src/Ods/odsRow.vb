@@ -52,6 +52,11 @@ Public Class odsRow
         End Set
     End Property
 
+    ''' <summary> Removes this row from its sheet. </summary>
+    Public Sub Remove()
+        Sheet.Rows.Remove(Me)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         GC.SuppressFinalize(Me)
     End Sub
