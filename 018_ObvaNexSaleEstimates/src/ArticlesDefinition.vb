@@ -1,10 +1,8 @@
-Imports System.Windows.Forms
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Generals
 Imports ObvaNex.Library.Translation
 Imports ObvaNex.Library.TableViewStyle
 Imports MatCode = ObvaNex.Materials
-Imports ObvaNex.Library.ExceptionTranslated
 Imports ObvaNex.Materials
 
 ''' <summary>

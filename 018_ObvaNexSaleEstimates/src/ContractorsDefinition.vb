@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation
 Imports ObvaNex.Library.TableViewStyle

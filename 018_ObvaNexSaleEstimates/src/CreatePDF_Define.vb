@@ -1,6 +1,5 @@
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation
-Imports System.Windows.Forms
 Imports System.Xml.Serialization
 Imports VB = Microsoft.VisualBasic
 

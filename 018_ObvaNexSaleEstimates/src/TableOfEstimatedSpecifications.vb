@@ -1,7 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports ObvaNex.Library
 Imports ObvaNex.Library.Translation
-Imports ObvaNex.Materials.GeneralsMat
 
 
 Public Class TableOfSaleEstimates
