@@ -10,7 +10,7 @@ Imports ObvaNex.Library.Translation
     Implements IElementCode
 
     Private mParent As ArticlesDefinition
-    Private mSaleEstimates As SaleEstimates_Class
+    Friend mSaleEstimates As SaleEstimates_Class
     Private mContractorsLink As Article_Contractors_Links
     Friend Row As Row
     Private ReadOnly default_Unit As String = GeneralsMat.Translator.GetDefaultUnit

@@ -33,7 +33,7 @@ Implements Library.IElementCode
         CheckRow()
 
     End Sub
-    Sub New(ByRef SaleEstimates As SaleEstimates_Class, ByVal Code As String, ByRef CopyFromRow As Library.Row)
+    Sub New(ByRef SaleEstimates As SaleEstimates_Class, ByVal Code As String, Optional ByRef CopyFromRow As Library.Row = Nothing)
 
         If Len(Code) = 0 Then
             Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_is_mandatory, "Code")

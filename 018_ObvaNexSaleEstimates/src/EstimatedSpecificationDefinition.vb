@@ -137,7 +137,7 @@ Imports ObvaNex.Library
     Private default_Unit As String = GeneralsMat.Translator.GetDefaultUnit()
 
     Private mParent As EstimatedSpecificationsDefinition
-    Private mSaleEstimates As SaleEstimates_Class
+    Friend mSaleEstimates As SaleEstimates_Class
 
     Private mWorksLink As EstimatedSpecification_Works_Links                                                'Liens avec les ouvrages (lignes de détail)
     Private mArticlesLink As EstimatedSpecification_Articles_Links                                         'Liens avec les produits

@@ -381,8 +381,8 @@ Imports System.Drawing.Printing
     Public Sub Add(ByVal Code As String, ByRef MaterialItemDefinition As Object, ByVal Quantity As Double, Optional ByVal SubWork As Boolean = False)
         If TypeOf (MaterialItemDefinition) Is WorkDefinition Then
             Add(True, Code, CType(MaterialItemDefinition, WorkDefinition), Quantity, SubWork)
-        ElseIf TypeOf (MaterialItemDefinition) Is ArticleDefinition Then
-            Add(True, Code, CType(MaterialItemDefinition, ArticleDefinition), Quantity)
+        ElseIf TypeOf (MaterialItemDefinition) Is ObvaNex.Materials.ArticleDefinition Then
+            Add(True, Code, CType(MaterialItemDefinition, ObvaNex.Materials.ArticleDefinition), Quantity)
         Else
             Throw New ExceptionTranslated(Translation.Message.ParameterIsNotAsExpected, Code)
         End If
@@ -401,7 +401,7 @@ Imports System.Drawing.Printing
         Dim mEstimatedSpecification As EstimatedSpecificationDefinition
         Dim mRow As Row
         Dim mCodeUnit As String
-        Dim mVATDefinition As VATDefinition
+        Dim mVATDefinition As ObvaNex.Materials.VATDefinition
         Dim mCodeAffected, mCodeEnd As String
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         If Code.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.MandatoryParameter, "Code")
@@ -682,14 +682,14 @@ Imports System.Drawing.Printing
         If Not SubWork Then mEstimatedSpecification.Price_Purchase = mEstimatedSpecification.Price_Purchase
         If AutoRefreshControl Then RefreshControlView()
     End Sub
-    Public Sub Add(ByVal Code As String, ByRef ArticleItem As ArticleDefinition, ByVal Quantity As Double)
+    Public Sub Add(ByVal Code As String, ByRef ArticleItem As ObvaNex.Materials.ArticleDefinition, ByVal Quantity As Double)
         Add(True, Code, ArticleItem, Quantity)
     End Sub
     ''' <summary>
     ''' Inserts a library article as line Code. A unit or VAT code unknown to the estimate is taken
     ''' from the library's lists before the row is built.
     ''' </summary>
-    Protected Friend Sub Add(ByVal AutoRefreshControl As Boolean, ByVal Code As String, ByRef ArticleItem As ArticleDefinition, ByVal Quantity As Double)
+    Protected Friend Sub Add(ByVal AutoRefreshControl As Boolean, ByVal Code As String, ByRef ArticleItem As ObvaNex.Materials.ArticleDefinition, ByVal Quantity As Double)
         Dim mKeys1() As String
         If Me.sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.InvalidatedWhileSaleEstimatesLocked)
         If Code.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.MandatoryParameter, "Code")
@@ -748,7 +748,7 @@ Imports System.Drawing.Printing
         End If
         Using mEstimatedSpecifications As EstimatedSpecificationDefinition = Me(Code)
             If ArticleItem.ContractorsLink.Count > 0 Then
-                Dim mKeys() As String = ArticleItem.ContractorsLink.Keys, mContractorLink As Article_Contractors_Link
+                Dim mKeys() As String = ArticleItem.ContractorsLink.Keys, mContractorLink As ObvaNex.Materials.Article_Contractors_Link
                 Dim mEstSpecContractorLinkDef As EstimatedSpecification_Contractors_Link
                 If Not mKeys Is Nothing Then
                     For mCompteur As Integer = 0 To mKeys.Length - 1

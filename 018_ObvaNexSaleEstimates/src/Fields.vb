@@ -12,6 +12,11 @@ End Class
 
 Partial Public Class ContractorDefinition
     Private mParent As ContractorsDefinition
+    Friend Row As Library.Row
+End Class
+
+Partial Public Class TechnicalSpecificationDefinition
+    Friend Row As Library.Row
 End Class
 
 Partial Public Class EstimatedSpecification_Contractors_Links
@@ -49,6 +54,10 @@ End Class
 Partial Public Class GeneralitiesDetail
     ''' <summary>The thread of ReadAsynch.</summary>
     Private tRead As System.Threading.Thread
+End Class
+
+Partial Friend Class GeneratorSaleTaskQuantitative
+    Public Quantities As List(Of QuantityDefinition)
 End Class
 
 Namespace RepairProject

@@ -315,7 +315,7 @@ Public Class GeneralitiesDefinition
     ''' key, not the project key. An empty Code skips the batch update and only the VAT rows and
     ''' project totals change.
     ''' </summary>
-    Friend Sub UpdatePrice_VAT(ByVal Code As String, ByVal CodeVAT As Integer, ByVal Diff_Total As Double, ByVal Diff_Total_Reserved As Double, ByVal Diff_TotalTTC_Reserved As Double)
+    Friend Sub UpdatePrice_VAT(ByVal Code As String, ByVal CodeVAT As Integer, Optional ByVal Diff_Total As Double = 0, Optional ByVal Diff_Total_Reserved As Double = 0, Optional ByVal Diff_TotalTTC_Reserved As Double = 0)
         'Warning this proc update only VAT table entries and Project.
 
         'Update VAT table entries

@@ -192,7 +192,7 @@ Friend Module GeneralsMat
     ''' the chain moves from the far end back: when B follows A and C follows B, C moves, then B,
     ''' then A. CodeRemember follows whichever key it names. The array is not sorted here.
     ''' </summary>
-    Friend Sub ShiftCode(ByRef mKeys() As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean, ByVal Code As String, ByRef Result As Library.CopyDefinition, ByRef CodeRemember As String)
+    Friend Sub ShiftCode(ByRef mKeys() As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean, ByVal Code As String, ByRef Result As Library.CopyDefinition, Optional ByRef CodeRemember As String = "")
         Dim I As Integer
         Dim NextCode As String
         Dim FilterStartWith As String

@@ -251,7 +251,7 @@ Public Class QuantityDefinition
                             ' Each link has its own coefficient. Quantity_Total is the rounded
                             ' product, e.g. quantity 12.5 with coefficient 2 gives 25 before unit
                             ' rounding.
-                            Total = CDbl(mSaleEstimates.EstimatedSpecifications.sDataQuantitativeLink.GetRows(oKeys(LignSE).Code, oKeys(LignSE).Code2, oKeys(LignSE).Code3, "Coefficient"))
+                            Total = CDbl(mSaleEstimates.EstimatedSpecifications.sDataQuantitativeLink.Rows(oKeys(LignSE).Code, oKeys(LignSE).Code2, oKeys(LignSE).Code3, "Coefficient"))
                             Using oValues As ValuesDefinition = New ValuesDefinition(mSaleEstimates.EstimatedSpecifications.sDataQuantitativeLink.Columns)
                                 oValues.Add("Quantity", LQty)
                                 oValues.Add("Quantity_Total", GetQuantity_Rounded(LQty * Total))

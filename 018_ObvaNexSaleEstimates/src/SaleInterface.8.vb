@@ -343,7 +343,7 @@ Partial Public Class SaleInterface
     End Sub
     Public Sub ShowArticle(ByVal Code As String, ByVal FindIfInSelection As Boolean, Optional ByRef IsUpdated As Boolean = False)
         Try
-            Using i As ObvaNex.Materials.ArticleDefinition = mSaleEstimates.Articles.Item(Code)
+            Using i As ArticleDefinition = mSaleEstimates.Articles.Item(Code)
                 ' For an unknown code this returns at once, and the other views are not refreshed.
                 If (i Is Nothing) Then Exit Sub
                 Using frm As New frmArticle(mSaleEstimates, Library.frmIProperty.enMode.Modify, i.IsFolder)

@@ -45,7 +45,7 @@ Imports ObvaNex.Library.Translation
         Remove(Unit.Code, UpdateToOlderUnit)
     End Sub
 
-    Public ReadOnly Property Units(ByVal Code As String) As UnitDefinition
+    Default Public ReadOnly Property Units(ByVal Code As String) As UnitDefinition
         Get
             Dim nameArray() As String = Split(Code, mParent.Parent.CodeDelimitation)
             ' Only the last segment is kept and prefixed with this dimension's code: with

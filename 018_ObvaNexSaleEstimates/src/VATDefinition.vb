@@ -25,7 +25,7 @@ Public Class VATDefinition
 		Me.Row = Row
 		CheckRow()
 	End Sub
-	Sub New(ByRef SaleEstimates As SaleEstimates_Class, ByVal Code As Integer, ByRef CopyFromRow As ObvaNex.Library.Row)
+	Sub New(ByRef SaleEstimates As SaleEstimates_Class, ByVal Code As Integer, Optional ByRef CopyFromRow As ObvaNex.Library.Row = Nothing)
 
 		If Len(Code) = 0 Then Throw New ObvaNex.Library.ExceptionTranslated(Message.ItsMandatoryIndicate, "Code")
 		If SaleEstimates Is Nothing Then Throw New ObvaNex.Library.ExceptionTranslated(Message.ItsMandatoryIndicate, "SaleEstimates")

@@ -201,14 +201,14 @@ Public Class VATsDefinition
         Return Array.IndexOf(GetKeys, Code)
     End Function
 
-    Public ReadOnly Property Item(ByVal Code As Integer) As VATDefinition
+    Default Public ReadOnly Property Item(ByVal Code As Integer) As VATDefinition
         Get
             Dim Row As ObvaNex.Library.Row = Me.sData(Code)
             If Row Is Nothing Then Return Nothing
             Return New VATDefinition(Me, Row)
         End Get
     End Property
-    Public ReadOnly Property Item(ByVal Code As String) As VATDefinition Implements ObvaNex.Library.IElements(Of VATDefinition).Item
+    Default Public ReadOnly Property Item(ByVal Code As String) As VATDefinition Implements ObvaNex.Library.IElements(Of VATDefinition).Item
         Get
             ' A Nothing or empty code looks up -1. A non-numeric code makes CInt throw
             ' InvalidCastException.

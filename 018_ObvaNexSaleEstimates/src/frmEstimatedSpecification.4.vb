@@ -107,7 +107,7 @@ Partial Class frmEstimatedSpecification
                             If Filtres.Count = 0 Then
                                 CodesEstimatedSpecifications = New List(Of String)
                             Else
-                                CodesEstimatedSpecifications = New List(Of String)(ParentClass.EstimatedSpecifications.GetKeys(Filtres))
+                                CodesEstimatedSpecifications = New List(Of String)(CType(ParentClass, SaleEstimates_Class).EstimatedSpecifications.GetKeys(Filtres))
                                 ' Criteria that match nothing end the handler here. Filtres is
                                 ' still disposed by Using, e.Cancel stays False, the dialog
                                 ' closes, and the selections are left unchanged.

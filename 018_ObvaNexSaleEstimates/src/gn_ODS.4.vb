@@ -234,7 +234,7 @@ Partial Public Class gn_ODS
             Me.ModeleIs = ModeleIs
 
             If Not GetParameters Then
-                For Each Column In gODS.mSale.Generalities.sData.Columns.GetColumns
+                For Each Column In gODS.mSale.Generalities.sData.Columns.ToArray
                     ' Each column may be placed several times: first under the plain name Prefix &
                     ' Column, then as Prefix & Column & "_1", "_2" and so on. Numbering must run
                     ' without gaps from 1. With Name, Name_1 and Name_3 in the template, Name_3 is

@@ -141,7 +141,7 @@ Friend Class RPFolderA : Inherits RPItemA
         'Update prices
         Using mValues As New ValuesDefinition(Estimate.sData.Columns)
             ' Unit is written only when the stored value differs from UnitFolder.
-            If UnitFolder <> Articles.sData.GetRows(Code, "Unit") Then mValues.Add("Unit", UnitFolder)
+            If UnitFolder <> Articles.sData.Rows(Code, "Unit") Then mValues.Add("Unit", UnitFolder)
             mValues.Add("Price_Purchase", Price)
             mValues.Add("Quantity", Quantity)
             mValues.Add("Quantity_Multiple", QuantityMultiple)

@@ -175,7 +175,7 @@ Public Class frmIProperty
     ''' Shows Element. With InSelection the dialog applies to every selected row, so each field
     ''' gets its check box.
     ''' </summary>
-    Public Sub SetValues(ByVal Element As Object, ByVal InSelection As Boolean)
+    Public Sub SetValues(ByVal Element As Object, Optional ByVal InSelection As Boolean = False)
         mElement = Element
         mInSelection = InSelection
         SetValues()

@@ -52,6 +52,11 @@ Public Class odsRow
         End Set
     End Property
 
+    ''' <summary> Takes this row out of its sheet. </summary>
+    Public Sub Remove()
+        Sheet.Rows.Remove(Me)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         GC.SuppressFinalize(Me)
     End Sub

@@ -16,6 +16,11 @@ Public Class ValueDefinition
             Return CStr(Value)
         End Get
     End Property
+    Public ReadOnly Property Value3() As Double
+        Get
+            Return Generals.GetDouble(Value)
+        End Get
+    End Property
     Public ReadOnly Property Value4() As Boolean
         Get
             If Value Is Nothing OrElse Value Is DBNull.Value Then Return False
@@ -428,6 +433,14 @@ Public Class CopyDefinition
             mValues.Add(Code, ToCode)
             mKeys.Add(Code)
         End If
+    End Sub
+    ''' <summary>
+    ''' Adds each code of Codes with the code of ToCodes at the same place.
+    ''' </summary>
+    Public Sub Add(ByVal Codes As List(Of String), ByVal ToCodes As List(Of String))
+        For i As Integer = 0 To Codes.Count - 1
+            Add(Codes(i), ToCodes(i))
+        Next
     End Sub
     Default Public ReadOnly Property Item(ByVal Code As String) As String
         Get

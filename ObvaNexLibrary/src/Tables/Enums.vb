@@ -77,6 +77,7 @@ Public Enum FilterCondition
     _OR = 2
     EitherOr = 2
     Facultatif = 2
+    [Optional] = 2
 End Enum
 
 ''' <summary>

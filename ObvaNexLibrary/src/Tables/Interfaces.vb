@@ -85,6 +85,7 @@ Public Interface ITable3
     ReadOnly Property Keys() As KeyDefinition3()
     ReadOnly Property Keys(ByVal Code As String) As KeyDefinition2()
     ReadOnly Property Keys2(ByVal Code2 As String) As KeyDefinition2()
+    ReadOnly Property Keys3(ByVal Code3 As String) As KeyDefinition2()
     Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition3()
     Default ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String) As Row
     Default ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String, ByVal NameOfColumn As String) As Object
@@ -93,6 +94,7 @@ Public Interface ITable3
     Sub Add(ByRef Codes As CopyDefinition)
     Sub Add(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String, Optional ByRef Row As Row = Nothing)
     Overloads Sub Remove(ByVal Key As KeyDefinition3)
+    Sub Remove2(ByRef Code2() As String)
     Sub Remove3(ByRef Code3() As String)
     Sub Update(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String, ByRef Values As ValuesDefinition)
     Sub Update(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String, ByVal NamOfColumn As String, ByVal Value As Object)

@@ -508,6 +508,12 @@ Public Class Plugin_DBLink3
             Return KeysWhere(1, Code2).ConvertAll(Function(k) New KeyDefinition2(k(0), k(2))).ToArray
         End Get
     End Property
+    ''' <summary>The pairs (Code, Code2) linked to a third code.</summary>
+    Public ReadOnly Property Keys3(ByVal Code3 As String) As KeyDefinition2() Implements ITable3.Keys3
+        Get
+            Return KeysWhere(2, Code3).ConvertAll(Function(k) New KeyDefinition2(k(0), k(1))).ToArray
+        End Get
+    End Property
     Public Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition3() Implements ITable3.GetKeys
         Return KeysFiltered(Filter).ConvertAll(Function(k) New KeyDefinition3(k(0), k(1), k(2))).ToArray
     End Function
@@ -543,6 +549,9 @@ Public Class Plugin_DBLink3
     End Sub
     Public Sub Remove(ByVal Key As KeyDefinition3) Implements ITable3.Remove
         RemoveRow(New String() {Key.Code, Key.Code2, Key.Code3})
+    End Sub
+    Public Sub Remove2(ByRef Code2() As String) Implements ITable3.Remove2
+        RemoveWhere(1, Code2)
     End Sub
     Public Sub Remove3(ByRef Code3() As String) Implements ITable3.Remove3
         RemoveWhere(2, Code3)

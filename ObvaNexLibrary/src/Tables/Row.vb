@@ -45,10 +45,13 @@ Public Class Row
         End Set
     End Property
 
-    Public ReadOnly Property Item1(ByVal Key As String) As String
+    Public Property Item1(ByVal Key As String) As String
         Get
             Return ToText(mValues.Item(Key))
         End Get
+        Set(ByVal value As String)
+            Item(Key) = value
+        End Set
     End Property
     Public ReadOnly Property Item2(ByVal Key As String) As Integer
         Get
