@@ -1,0 +1,65 @@
+Imports Xunit
+Imports ObvaNex.Library
+Imports ObvaNex.SaleEstimates
+
+''' <summary>The sale-estimate editor (018) on tables held in memory: its projects are Access files that Jet opens, which Mono cannot.</summary>
+Public Class SaleEstimatesTests
+
+    ''' <summary>A table in memory; each line is "Code;Column=Value;...".</summary>
+    Private Class MemoryTable
+        Inherits Plugin_DB_Memory
+        Public Sub New(ByVal Name As String, ByVal ParamArray Lines() As String)
+            mNameTable = Name
+            mReadOnly = False
+            Initializes(Nothing)
+            For Each Line As String In Lines
+                Dim Parts() As String = Line.Split(";"c)
+                Dim NewRow As New Row
+                For i As Integer = 1 To Parts.Length - 1
+                    Dim Pair() As String = Parts(i).Split("="c)
+                    If mColumns.IndexOf(Pair(0)) < 0 Then mColumns.Add(Pair(0))
+                    NewRow.Add(Pair(0), Pair(1))
+                Next
+                Add(Parts(0), NewRow)
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>Sets a private field of the editor's classes (a WithEvents field keeps its value in _Name).</summary>
+    Private Shared Sub SetField(ByVal Target As Object, ByVal Name As String, ByVal Value As Object)
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim Field As Reflection.FieldInfo = If(Target.GetType.GetField("_" & Name, Flags), Target.GetType.GetField(Name, Flags))
+        Field.SetValue(Target, Value)
+    End Sub
+
+    ''' <summary>A sale estimate of one batch (a folder) holding one work, for the House project of Mr Smith.</summary>
+    Private Shared Function NewSale() As SaleEstimates_Class
+        Dim Sale As New SaleEstimates_Class
+        Dim Estimate As New MemoryTable("EstimatedSpecifications", "01;Title=Walls", "01.01;Title=Brick wall;Quantity_Total=2;Unit=m2;Price_UnitTTC=10;Price_TotalTTC=20;Reference=R1")
+        SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, Nothing, Nothing, Nothing, Nothing, Nothing))
+        Dim Project As New MemoryTable("Generalities", "1;Project_Name=House;Client_Name=Smith")
+        SetField(Sale, "mGeneralities", New GeneralitiesDefinition(Sale, Project, New Plugin_DBLink2, New Plugin_DBLink2, New Plugin_DBLink2,
+                                                                   New MemoryTable("BatchAllocation"), New MemoryTable("Types"), New MemoryTable("Status"), New MemoryTable("Civilities")))
+        Return Sale
+    End Function
+
+    <Fact>
+    Public Sub DevFile_ListsTheWorksOfTheEstimate_WithTheProjectAndItsClient()
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesTests.dev")
+        IO.File.Delete(FileName)
+        Using Generator As New gn_DEV
+            ' What the generator's dialog would have given.
+            SetField(Generator, "mSale", NewSale())
+            SetField(Generator, "mOutputFileName", FileName)
+            SetField(Generator, "mOpenIt", False)
+            Generator.Generate()
+        End Using
+        Dim Lines() As String = IO.File.ReadAllLines(FileName, System.Text.Encoding.Unicode)
+        Assert.Equal(3, Lines.Length)
+        Assert.StartsWith("Code" & vbTab & "Designation", Lines(0))
+        Assert.EndsWith("""House""" & vbTab & """Smith""", Lines(1))
+        ' The batch 01 is a folder and is not written.
+        Assert.Equal("""01.01""" & vbTab & """Brick wall""" & vbTab & """2""" & vbTab & """m2""" & vbTab & """10""" & vbTab & """20""" & vbTab & """R1""", Lines(2))
+    End Sub
+
+End Class
