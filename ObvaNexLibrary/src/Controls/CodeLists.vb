@@ -166,16 +166,6 @@ Public Class PricesFromContractors
         End If
     End Sub
 
-    ''' <summary>
-    ''' The prices are shown with the rounding of the prices, the discounts with that of the rates.
-    ''' </summary>
-    Public Sub Initialize(ByVal ArroundPrice As IArround, ByVal ArroundRate As IArround)
-        mGrid.Columns("Price").DefaultCellStyle.Format = ArroundPrice.DefaultFormat
-        mGrid.Columns("Purchase").DefaultCellStyle.Format = ArroundPrice.DefaultFormat
-        mGrid.Columns("Discount1").DefaultCellStyle.Format = ArroundRate.DefaultFormat
-        mGrid.Columns("Discount2").DefaultCellStyle.Format = ArroundRate.DefaultFormat
-    End Sub
-
     Public Sub Add(ByVal Code As String, ByVal Society As String, ByVal Title As String, ByVal Price As Double, ByVal Discount1 As Double, ByVal Discount2 As Double, ByVal Purchase As Double, ByVal Reference As String, ByVal Selected As Boolean)
         mUpdating = True
         mGrid.Rows.Add(Selected, Code, Society, Title, Reference, Price, Discount1, Discount2, Purchase)
