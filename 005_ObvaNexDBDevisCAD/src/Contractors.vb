@@ -189,9 +189,9 @@ Public Class Contractors
             mCodeDelimitation = ""
         End Try
         Try
-            ' Val turns non-numeric text into 0, which reads as False. If the query fails, the
-            ' value set earlier is kept.
-            mAutoResizeCodeFormat = Val(CType(GetCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='AutoResizeFormatCodeContractor' ORDER BY [Id]"), Data.Common.DbCommand).ExecuteScalar())
+            ' The setter and the options store the text of a Boolean ('True'), which CBool reads
+            ' as well as '1'. If the query fails, the value set earlier is kept.
+            mAutoResizeCodeFormat = CBool(CType(GetCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='AutoResizeFormatCodeContractor' ORDER BY [Id]"), Data.Common.DbCommand).ExecuteScalar())
         Catch ex As Exception
 
         End Try

@@ -609,4 +609,7 @@ Friend Class Conversion_6
 
 #End Region
 
+    ''' <summary>The new file copied from the template, open while the old one is read.</summary>
+    Private ConnexionDest As System.Data.OleDb.OleDbConnection = Nothing
+
 End Class

@@ -304,7 +304,7 @@ Public Class DefinePlugin
         End Get
     End Property
 
-    Public Sub SetReadOnly(ByVal value As Boolean)
+    Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePluginLibrary.SetReadOnly
         mReadOnly = value
 
         If Me.mConnexion Is Nothing = False AndAlso mConnexion.State = ConnectionState.Open Then
@@ -445,7 +445,7 @@ Public Class DefinePlugin
         Me.mIsInitialized = True
     End Sub
 
-    Public Sub SetConnexion(ByVal FileNameFromProject As String)
+    Public Sub SetConnexion(ByVal FileNameFromProject As String) Implements IDefinePluginLibrary.SetConnexion
         If File.Exists(FileNameFromProject) = False Then
             Dim ex As New FileNotFoundException(New FileNotFoundException().Message, FileNameFromProject)
             Me.SendErr(ex)
@@ -462,7 +462,7 @@ Public Class DefinePlugin
         mIsInitialized = True
     End Sub
 
-    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String)
+    Public Sub SetConnexionParameters(ByVal ParametersFromProject As String) Implements IDefinePluginLibrary.SetConnexionParameters
 
         '[Type]<TAB>[FileName]<TAB>[SecurityFile]<TAB>[Server]<TAB>[Database]<TAB>[UserName]<TAB>[PWD]<TAB>[UseOutlook]<TAB>[UseCodeFormatOfLibrary]
 
@@ -486,7 +486,7 @@ Public Class DefinePlugin
         mIsInitialized = True
     End Sub
 
-    Public Sub SetConnexion()
+    Public Sub SetConnexion() Implements IDefinePluginLibrary.SetConnexion
         If mConnexion Is Nothing = False Then Me.Close()
         Try
             mConnexion = Me.SetConnexionPlug(Me.TypeQuerySQL, mFileName, mSecurityFile, mServer, mDatabase, _
@@ -833,7 +833,7 @@ Public Class DefinePlugin
         RaiseEvent SendErrorEx(NameOfAssembly, Ex)
     End Sub
 
-    Public Function GetAdapter(ByVal Requete As String) As DbDataAdapter Implements IDefinePluginLibrary.GetAdapter
+    Public Function GetAdapter(ByVal Requete As String) As DbDataAdapter
         Select Case TypeQuerySQL
             Case Library.TypeQuerySQL.SQL
                 Return New SqlClient.SqlDataAdapter(Requete, CType(mConnexion, SqlClient.SqlConnection))
@@ -842,7 +842,7 @@ Public Class DefinePlugin
         End Select
     End Function
 
-    Public Function GetCommand(ByVal Requete As String) As DbCommand Implements IDefinePluginLibrary.GetCommand
+    Public Function GetCommand(ByVal Requete As String) As DbCommand
         Select Case TypeQuerySQL
             Case Library.TypeQuerySQL.SQL
                 Return New SqlClient.SqlCommand(Requete, CType(mConnexion, SqlClient.SqlConnection))
@@ -915,7 +915,7 @@ Public Class DefinePlugin
         End Using
     End Sub
 
-    Public Function GetParametersForProject() As String
+    Public Function GetParametersForProject() As String Implements IDefinePluginLibrary.GetParametersForProject
         Dim tList As New List(Of String)
 
         tList.Add(CStr(CInt(Me.TypeQuerySQL)))

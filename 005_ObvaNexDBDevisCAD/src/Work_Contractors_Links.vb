@@ -62,7 +62,7 @@ Public Class Work_Contractors_Links
     End Try
 
     Try
-      Using cmd As DbCommand = GetCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='DelimitationContractor' ORDER BY [Id]", mConnexion)
+      Using cmd As DbCommand = GetCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='DelimitationCodeContractor' ORDER BY [Id]", mConnexion)
         mCodeDelimitation2 = CStr(cmd.ExecuteScalar)
       End Using
       If mCodeDelimitation2 Is Nothing Then mCodeDelimitation2 = ""

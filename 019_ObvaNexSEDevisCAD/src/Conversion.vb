@@ -113,7 +113,7 @@ Public MustInherit Class Conversion
             ' Only a row still holding FromVersion is moved to ToVersion. The new number goes
             ' in as a parameter, while the old one is written into the text.
             Using Command As System.Data.Common.DbCommand = Me.GetCommand("UPDATE [Version] SET [Number]=?" & Req & " WHERE [Number]=" & Me.FromVersion, Me.Connexion)
-                Me.AddParameter(Command, "Number", Me.ToVersion)
+                Me.AddParameter(CObj(Command), "Number", Me.ToVersion)
                 Command.ExecuteNonQuery()
             End Using
 

@@ -57,9 +57,7 @@ Public Class EstimatedSpecification_Contractors_Links
 
         'Récupère le délimiteur du [CodeContractor]
         Try
-            ' This Id has no 'Code' in it, unlike the format and auto-resize Ids for
-            ' contractors; it must match the Parameters row exactly.
-            Using Requete As New OleDb.OleDbCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='DelimitationContractor' ORDER BY [Id];", mConnexion)
+            Using Requete As New OleDb.OleDbCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='DelimitationCodeContractor' ORDER BY [Id];", mConnexion)
                 mCodeDelimitation2 = Requete.ExecuteScalar()
             End Using
         Catch ex As Exception
