@@ -176,7 +176,7 @@ Public MustInherit Class Conversion
     ''' Otherwise it adds the column and reads the schema again, throwing if the column still
     ''' does not appear.
     ''' </summary>
-    Protected Friend Sub ColumnCreate(ByVal Table As String, ByVal Column As String, ByVal Type As String, ByVal IsUnique As Boolean, ByVal IsNotNull As Boolean, Optional ByVal DefaultValue As Object = Nothing)
+    Protected Friend Sub ColumnCreate(ByVal Table As String, ByVal Column As String, ByVal Type As String, Optional ByVal IsUnique As Boolean = False, Optional ByVal IsNotNull As Boolean = False, Optional ByVal DefaultValue As Object = Nothing)
 
         Using CmdVeriif As System.Data.Common.DbCommand = Me.GetCommand("SELECT TOP 1 * FROM [" & Table & "];", Me.Connexion)
             Using reader As System.Data.Common.DbDataReader = CmdVeriif.ExecuteReader
@@ -320,7 +320,7 @@ Public MustInherit Class Conversion
     ''' ColumnFrom is missing, ColumnTo is still created but left unfilled. If ColumnTo already
     ''' exists, its current type is kept.
     ''' </summary>
-    Protected Friend Sub ColumnReName(ByVal Table As String, ByVal ColumnFrom As String, ByVal ColumnTo As String, ByVal Type As String, ByVal IsUnique As Boolean, ByVal IsNotNull As Boolean, Optional ByVal DefaultValue As Object = Nothing)
+    Protected Friend Sub ColumnReName(ByVal Table As String, ByVal ColumnFrom As String, ByVal ColumnTo As String, ByVal Type As String, Optional ByVal IsUnique As Boolean = False, Optional ByVal IsNotNull As Boolean = False, Optional ByVal DefaultValue As Object = Nothing)
 
         Me.ColumnCreate(Table, ColumnTo, Type, IsUnique, IsNotNull, DefaultValue)
         Me.ColumnCopy(Table, ColumnFrom, ColumnTo)

@@ -122,7 +122,7 @@ Public Class DefinePluginProject
     ''' Reconnects so the new mode takes effect at once. Before any file is set, the value is only
     ''' stored for the next connection.
     ''' </summary>
-    Public Sub SetReadOnly(ByVal value As Boolean)
+    Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePluginProject.SetReadOnly
         mReadOnly = value
         If mFileName.Length > 0 Then SetConnexion(mFileName)
     End Sub
@@ -344,7 +344,7 @@ Public Class DefinePluginProject
         End Get
     End Property
 
-    Public ReadOnly Property IsTransactionable() As Boolean Implements Library.IDefinePlugin.IsTransactionable
+    Public ReadOnly Property IsTransactionable() As Boolean Implements Library.IDefinePluginProject.IsTransactionable
         Get
             Return True
         End Get
@@ -354,7 +354,7 @@ Public Class DefinePluginProject
     ''' Counts nesting so TransactionStarted stays True until every Begin is matched by a Commit or
     ''' Rollback. Read-only mode skips all three calls, so the count stays 0.
     ''' </summary>
-    Public Sub StartTransaction() Implements Library.IDefinePlugin.StartTransaction
+    Public Sub StartTransaction() Implements Library.IDefinePluginProject.StartTransaction
         If Me.ReadOnly Then Return
         Using Cmd As New OleDbCommand("BEGIN TRANSACTION", mConnexion)
             Cmd.ExecuteNonQuery()
@@ -362,7 +362,7 @@ Public Class DefinePluginProject
         mTransactionStarted += 1
     End Sub
 
-    Public Sub EndTransaction() Implements Library.IDefinePlugin.EndTransaction
+    Public Sub EndTransaction() Implements Library.IDefinePluginProject.EndTransaction
         If Me.ReadOnly Then Return
         Using Cmd As New OleDbCommand("COMMIT TRANSACTION", mConnexion)
             Cmd.ExecuteNonQuery()
@@ -370,7 +370,7 @@ Public Class DefinePluginProject
         mTransactionStarted -= 1
     End Sub
 
-    Public Sub CancelTransaction() Implements Library.IDefinePlugin.CancelTransaction
+    Public Sub CancelTransaction() Implements Library.IDefinePluginProject.CancelTransaction
         If Me.ReadOnly Then Return
         Using Cmd As New OleDbCommand("ROLLBACK TRANSACTION", mConnexion)
             Cmd.ExecuteNonQuery()
@@ -378,7 +378,7 @@ Public Class DefinePluginProject
         mTransactionStarted -= 1
     End Sub
 
-    Public ReadOnly Property TransactionStarted() As Boolean Implements Library.IDefinePlugin.TransactionStarted
+    Public ReadOnly Property TransactionStarted() As Boolean Implements Library.IDefinePluginProject.TransactionStarted
         Get
             Return mTransactionStarted <> 0
         End Get

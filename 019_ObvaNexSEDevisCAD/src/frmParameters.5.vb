@@ -93,40 +93,40 @@ Partial Friend Class frmParameters
                                 End Using
 
                                 'Tables EstimatedSpecification_Articles_Links
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Articles_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Articles_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
                                 'Table EstimatedSpecification_Works_Links
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Works_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Works_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
                                 ' This table holds the code in two columns, Code and CodeWork, and
                                 ' both are renamed.
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Works_Links] SET [CodeWork]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [CodeWork]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Works_Links] SET [CodeWork]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [CodeWork]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
                                 'Table EstimatedSpecification_TechnicalSpecifications_Links
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_TechnicalSpecifications_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_TechnicalSpecifications_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Contractors_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Contractors_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
                                 'Tables Batch
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Batch] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Batch] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [BatchAllocation] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [BatchAllocation] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
                             End If
@@ -211,19 +211,19 @@ Partial Friend Class frmParameters
                                 End If
 
                                 'Tables Articles
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Articles] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Articles] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     If cmd.ExecuteNonQuery() = 0 Then
                                         Throw New Exception("The format '" & SeparatorAfter & "' is not applied. Probably the limit is reached.")
                                     End If
                                 End Using
 
                                 'Table EstimatedSpecification_Articles_Links
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Articles_Links] SET [CodeArticle]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [CodeArticle]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Articles_Links] SET [CodeArticle]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [CodeArticle]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
 
                                 'Table Article_Contractors_Links
-                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Article_Contractors_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & "WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
+                                Using cmd As DbCommand = Plugin_DB.GetCommand("UPDATE [Article_Contractors_Links] SET [Code]=" & SQL.GetStringForDB(CodesAfter(i)) & " WHERE [Code]=" & SQL.GetStringForDB(Codesbefore(i)) & ";", mCon)
                                     cmd.ExecuteNonQuery()
                                 End Using
                             End If

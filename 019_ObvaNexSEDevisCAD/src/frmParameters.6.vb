@@ -133,7 +133,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [BuildingContract] SET [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [Code]=" &
+                                        " WHERE [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -152,7 +152,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [EstimatedSpecifications] SET [BuildingContract_CodeAffected]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [BuildingContract_CodeAffected]=" &
+                                        " WHERE [BuildingContract_CodeAffected]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -342,7 +342,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [TechnicalSpecifications] SET [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [Code]=" &
+                                        " WHERE [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -359,7 +359,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [EstimatedSpecification_TechnicalSpecifications_Links] SET [CodeTechnicalSpecification]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [CodeTechnicalSpecification]=" &
+                                        " WHERE [CodeTechnicalSpecification]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -540,7 +540,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [Contractors] SET [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [Code]=" &
+                                        " WHERE [Code]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -557,7 +557,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [EstimatedSpecification_Contractors_Links] SET [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [CodeContractor]=" &
+                                        " WHERE [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -574,7 +574,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [Article_Contractors_Links] SET [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [CodeContractor]=" &
+                                        " WHERE [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 
@@ -589,7 +589,7 @@ Partial Friend Class frmParameters
                                 Using DBCmd As DbCommand = Plugin_DB.GetCommand(
                                         "UPDATE [BatchAllocation] SET [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeAfter(i)) &
-                                        "WHERE [CodeContractor]=" &
+                                        " WHERE [CodeContractor]=" &
                                         SQL.GetStringForDB(ListFormatedCodeBefore(i)) &
                                         ";", mCon)
 

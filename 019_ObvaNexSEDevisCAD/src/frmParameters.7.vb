@@ -61,14 +61,14 @@ Partial Friend Class frmParameters
                                     e.Cancel = True
                                     Throw New ExceptionTranslated(Message.UserCancelledOperation)
                                 End If
-                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [Quantitative] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & "WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
+                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [Quantitative] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & " WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
                                     ' No row matched the old code, so the whole job stops here and
                                     ' the rest of the codes keep their old values.
                                     If cmd.ExecuteNonQuery = 0 Then Throw New Exception("The format '" & SeparatorAfter & "' is not applied. Probably the limit is reached.")
                                 End Using
                                 ' Links follow the renamed code. A code with no links updates
                                 ' nothing, which is not treated as an error.
-                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [CodeQuantity]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & "WHERE [CodeQuantity]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
+                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [CodeQuantity]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & " WHERE [CodeQuantity]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
                                     cmd.ExecuteNonQuery()
                                 End Using
                             End If
@@ -140,12 +140,12 @@ Partial Friend Class frmParameters
                                     e.Cancel = True
                                     Throw New ExceptionTranslated(Message.UserCancelledOperation)
                                 End If
-                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [Locations] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & "WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
+                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [Locations] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & " WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
                                     If cmd.ExecuteNonQuery = 0 Then Throw New Exception("The format '" & SeparatorAfter & "' is not applied. Probably the limit is reached.")
                                 End Using
                                 ' Quantity links refer to locations by code, so they are renamed
                                 ' together with the location.
-                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [CodeLocation]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & "WHERE [CodeLocation]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
+                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [EstimatedSpecification_Quantitative_Links] SET [CodeLocation]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & " WHERE [CodeLocation]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
                                     cmd.ExecuteNonQuery()
                                 End Using
                             End If
@@ -208,7 +208,7 @@ Partial Friend Class frmParameters
                                     e.Cancel = True
                                     Throw New ExceptionTranslated(Message.UserCancelledOperation)
                                 End If
-                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [UserParameters] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & "WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
+                                Using cmd As DbCommand = CType(Plugin_DB.GetCommand("UPDATE [UserParameters] SET [Code]=" & SQL.GetStringForDB(ConcernedListAfter(iRow)) & " WHERE [Code]=" & SQL.GetStringForDB(ConcernedListBefore(iRow)) & ";", mCon), System.Data.Common.DbCommand)
                                     If cmd.ExecuteNonQuery = 0 Then Throw New Exception("The format '" & SeparatorAfter & "' is not applied. Probably the limit is reached.")
                                 End Using
                             End If

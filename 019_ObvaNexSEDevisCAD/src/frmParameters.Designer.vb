@@ -151,7 +151,7 @@ Partial Friend Class frmParameters
         'gdDetails
         '
         Me.gdDetails.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.gdDetails.ContextMenuStripUserParameters = Nothing
+        Me.gdDetails.ContextMenuStripUserParameters = Me.mnuUserParameters
         resources.ApplyResources(Me.gdDetails, "gdDetails")
         Me.gdDetails.Name = "gdDetails"
         '
