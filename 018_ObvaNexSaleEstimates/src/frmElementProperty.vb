@@ -8,7 +8,7 @@
 ''' selected or unselected.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> _
-Friend MustInherit Class frmElementProperty
+Public MustInherit Class frmElementProperty
     Inherits frmIProperty
 
     Friend WithEvents txtCode As System.Windows.Forms.TextBox
@@ -347,7 +347,7 @@ End Class
 ''' <summary>
 ''' A VAT rate, whose code is the rate's number.
 ''' </summary>
-Friend Class frmVAT
+Public Class frmVAT
     Inherits frmElementProperty
     Public Sub New(ByVal Sale As SaleEstimates_Class, ByVal Mode As enMode)
         MyBase.New(Sale, Mode, False, "VAT", "Rate")
