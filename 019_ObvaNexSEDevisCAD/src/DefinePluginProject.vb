@@ -1,6 +1,5 @@
 Imports System.IO
 Imports ObvaNex.Library
-Imports ObvaNex.Library.IDefinePlugin
 Imports System.Data.OleDb
 
 ''' <summary>

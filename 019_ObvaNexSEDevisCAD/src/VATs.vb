@@ -34,7 +34,7 @@ Public Class VATs
         Try
             ' The layout is kept in the [Parameters] row with Id 'LayoutVAT', the same row the
             ' Layout setter writes.
-            Using CmdSql As New OleDbCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='LayoutVAT' ORDER BY [Id];", mConnexion)
+            Using CmdSql As New OleDbCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='LayoutVAT' ORDER BY [Id];", CType(mConnexion, OleDbConnection))
                 mLayout = New Library.TableViewStyle.ViewStyle
                 Dim str As String = CStr(CmdSql.ExecuteScalar)
 
@@ -57,7 +57,7 @@ Public Class VATs
             End If
 
             Using cmdSql As New OleDbCommand("UPDATE [Parameters] SET [Value]=" & Library.SQL.GetStringForDB(New String(Encoding.Unicode.GetChars(bytes))) &
-                                                           " WHERE [Id]='LayoutVAT';", mConnexion)
+                                                           " WHERE [Id]='LayoutVAT';", CType(mConnexion, OleDbConnection))
                 If cmdSql.ExecuteNonQuery = 0 Then
                     Throw New Library.ExceptionTranslated(Library.Translation.Message.Dimensions_UnabletoSaveDefaultViewStyle)
                 End If
