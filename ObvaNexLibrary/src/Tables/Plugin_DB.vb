@@ -183,7 +183,7 @@ Public Class Plugin_DB
     End Function
 
     ''' <summary>A command of the provider of the connection.</summary>
-    Protected Friend Shared Function GetCommand(ByVal Requete As String, ByVal Connexion As DbConnection) As DbCommand
+    Public Shared Function GetCommand(ByVal Requete As String, ByVal Connexion As DbConnection) As DbCommand
         Dim Command As DbCommand = Connexion.CreateCommand
         Command.CommandText = Requete
         Return Command
