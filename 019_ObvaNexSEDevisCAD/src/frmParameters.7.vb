@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.Data.Common
 Imports ObvaNex.Library
