@@ -76,6 +76,9 @@ Partial Friend Class frmParameters
                             Exit Do
                         Else
                             CodeLines = reader(0).ToString()
+                            ' The code takes the new separator, as the format does: "01.002" with "."
+                            ' changed to "-" is read "01-002".
+                            If SeparatorAfter <> SeparatorBefore Then CodeLines = CodeLines.Replace(SeparatorBefore, SeparatorAfter)
                             CodeLines = MakeFormatCode(CodeLines, SeparatorAfter, FormatCodeAfter, AutoResizeFormatCode)
                             ' A code must not repeat one already produced in this run, so the next
                             ' code is tried until it is unused. Array.IndexOf scans the whole
