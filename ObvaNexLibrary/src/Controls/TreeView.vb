@@ -341,6 +341,8 @@ Public Class TreeView
 #End Region
 
 #Region "Display properties"
+    ' A view is shown again in another code or title mode, or title column (018 changes them after
+    ' Initialize, without a Refresh).
 
     <DefaultValue(GetType(ControlToView.eCodeView), "Court")>
     Public Property ShowCode() As ControlToView.eCodeView Implements ControlToView.ShowCode
@@ -348,7 +350,9 @@ Public Class TreeView
             Return mShowCode
         End Get
         Set(ByVal value As ControlToView.eCodeView)
+            If mShowCode = value Then Exit Property
             mShowCode = value
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue(True)>
@@ -357,7 +361,9 @@ Public Class TreeView
             Return mShowTitle
         End Get
         Set(ByVal value As Boolean)
+            If mShowTitle = value Then Exit Property
             mShowTitle = value
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue("Title")>
@@ -366,7 +372,9 @@ Public Class TreeView
             Return mTitleColumn
         End Get
         Set(ByVal value As String)
+            If mTitleColumn = If(value, "") Then Exit Property
             mTitleColumn = If(value, "")
+            If mData IsNot Nothing Then Refresh()
         End Set
     End Property
     <DefaultValue("")>
