@@ -44,6 +44,18 @@ Public Class SaleEstimatesTests
     End Function
 
     <Fact>
+    Public Sub WithoutTheLicence_TheEditorRefusesToStart_ThenLooksForItsPluginByName()
+        Using Sale As New SaleEstimates_Class
+            Assert.ThrowsAny(Of Exception)(Sub() Sale.HardDongle("1", "1234567890", 1, 0, 0))
+            Assert.Equal(Translation.Message.Sys_BadActivation, Assert.Throws(Of ExceptionTranslated)(Sub() Sale.Initialize("Project.mdb", "No such plug-in")).IDMessage)
+            Assert.Equal(Translation.Message.Sys_BadActivation, Assert.Throws(Of ExceptionTranslated)(Function() Sale.ShowDialog()).IDMessage)
+            ' Behind the licence, the project plug-ins beside the library are searched by name.
+            SetField(Sale, "bHaveDongle", CShort(6))
+            Assert.Equal(Translation.Message.Sys_InterfaceNotModuleValid, Assert.Throws(Of ExceptionTranslated)(Sub() Sale.Initialize("Project.mdb", "No such plug-in")).IDMessage)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DevFile_ListsTheWorksOfTheEstimate_WithTheProjectAndItsClient()
         Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesTests.dev")
         IO.File.Delete(FileName)
