@@ -1,9 +1,6 @@
 Imports Xunit
 Imports ObvaNex.Library
 
-' Mono's WinForms is not safe across threads: the windows of the tests are made one test at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>The library's controls as the windows of 017, 018 and 019 place and drive them.</summary>
 Public Class ControlsTests
 
@@ -56,21 +53,18 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
-    Public Sub CollectorView_CodeModes_And_Refresh_KeepCurrentNode()
+    Public Sub CollectorView_CodeModes_ShowAtOnce_AndKeepCurrentNode()
         Dim Form As Form = Nothing, Table As WorksInMemory = Nothing
         Dim View As CollectorView = NewView(Form, Table)
         Try
             Dim Tree As TreeView = View.GetTreeView
             View.SelectedNode = "01.01"
             View.ShowCode = ControlToView.eCodeView.LongCode
-            View.Refresh()
             Assert.Equal("01.01 Brick", Tree.Nodes(0).Nodes(0).Text)
             View.ShowCode = ControlToView.eCodeView.ShortCode
             View.ShowTitle = False
-            View.Refresh()
             Assert.Equal("01", Tree.Nodes(0).Nodes(0).Text)
             View.ShowCode = ControlToView.eCodeView.Title
-            View.Refresh()
             Assert.Equal("Brick", Tree.Nodes(0).Nodes(0).Text)
             Assert.Equal("01.01", View.SelectedNode)
 

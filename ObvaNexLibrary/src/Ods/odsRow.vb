@@ -52,7 +52,7 @@ Public Class odsRow
         End Set
     End Property
 
-    ''' <summary> Takes this row out of its sheet. </summary>
+    ''' <summary> Removes this row from its sheet. </summary>
     Public Sub Remove()
         Sheet.Rows.Remove(Me)
     End Sub
