@@ -35,9 +35,10 @@ Partial Friend Class RPCommon
     Next
     If Me.Items.Count = 0 AndAlso Me.ItemsArticles.Count = 0 Then Exit Sub
     '
-    If Progress.ShowDialog() <> DialogResult.OK Then Throw New ExceptionTranslated(Translation.Message.Cancelled)
+    ' A worker's error is thrown before the cancel it leads to.
+    Dim Result As DialogResult = Progress.ShowDialog()
     If Progress.Response IsNot Nothing AndAlso Progress.Response.Error IsNot Nothing Then Throw Progress.Response.Error
-    If Progress.Response IsNot Nothing AndAlso Progress.Response.Cancelled Then Throw New ExceptionTranslated(Translation.Message.Cancelled)
+    If Result <> DialogResult.OK OrElse (Progress.Response IsNot Nothing AndAlso Progress.Response.Cancelled) Then Throw New ExceptionTranslated(Translation.Message.Cancelled)
   End Sub
   '
   ''' <summary>
