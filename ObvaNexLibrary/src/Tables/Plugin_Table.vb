@@ -136,9 +136,10 @@ Public MustInherit Class Plugin_Table
             Return mTypeQuerySQL
         End Get
     End Property
+    ''' <summary>A copy: callers change the keys they get (GeneralsMat.ChangeCode sorts them renamed).</summary>
     Public Overridable ReadOnly Property Keys() As String() Implements ITable1.Keys
         Get
-            Return mKeys
+            Return If(mKeys Is Nothing, Nothing, CType(mKeys.Clone, String()))
         End Get
     End Property
 
