@@ -1,0 +1,329 @@
+Imports System.Reflection
+Imports Xunit
+Imports ObvaNex.Library
+Imports ObvaNex.SaleEstimates
+
+''' <summary>
+''' Jobs of the sale-estimate editor (018) that run without Jet, on tables held in memory: the repair
+''' of a project (RepairProject), the undo and redo of a change, the conversion of an ODS template
+''' of the previous version.
+''' </summary>
+Public Class SaleEstimatesJobsTests
+
+    ''' <summary>A table in memory; each line is "Code;Column=Value;...".</summary>
+    Private Class MemoryTable
+        Inherits Plugin_DB_Memory
+        Public Sub New(ByVal ParamArray Lines() As String)
+            mReadOnly = False
+            Initializes(Nothing)
+            For Each Line As String In Lines
+                Dim Parts() As String = Line.Split(";"c)
+                Add(Parts(0), RowOf(mColumns, Parts, 1))
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>The values "Column=Value" of Parts from First on, their columns added to Columns.</summary>
+    Private Shared Function RowOf(ByVal Columns As Columns, ByVal Parts() As String, ByVal First As Integer) As Row
+        Dim NewRow As New Row
+        For i As Integer = First To Parts.Length - 1
+            Dim Pair() As String = Parts(i).Split("="c)
+            If Columns.IndexOf(Pair(0)) < 0 Then Columns.Add(Pair(0))
+            NewRow.Add(Pair(0), Pair(1))
+        Next
+        Return NewRow
+    End Function
+
+    ''' <summary>
+    ''' A link table in memory (the project's batches, charges and links): a row by code and second
+    ''' code, kept under the key "Code|Code2"; each line is "Code;Code2;Column=Value;...".
+    ''' </summary>
+    Private Class MemoryLink
+        Inherits Plugin_DB_Memory
+        Implements ITable2
+        Private ReadOnly mName2 As String
+
+        Public Sub New(ByVal Name2 As String, ByVal ParamArray Lines() As String)
+            mName2 = Name2
+            mNameColumnOfCode = "Key"
+            mReadOnly = False
+            Initializes(Nothing)
+            mColumns.Add("Code")
+            mColumns.Add(Name2)
+            For Each Line As String In Lines
+                Dim Parts() As String = Line.Split(";"c)
+                AddLink(Parts(0), Parts(1), RowOf(mColumns, Parts, 2))
+            Next
+        End Sub
+
+        Private Function Links(ByVal Match As Func(Of Row, Boolean)) As List(Of Row)
+            Dim Result As New List(Of Row)
+            For Each Item As Row In mRows.Values
+                If Match(Item) Then Result.Add(Item.Clone)
+            Next
+            Return Result
+        End Function
+        Private Function KeyOf(ByVal Item As Row) As KeyDefinition2
+            Return New KeyDefinition2(CStr(Item.Item("Code")), CStr(Item.Item(mName2)))
+        End Function
+
+        ''' <summary>A change of a code moves the row to its new key.</summary>
+        Public Overrides Sub Updates(ByRef Filter As FiltersDefinition, ByRef Values As ValuesDefinition)
+            MyBase.Updates(Filter, Values)
+            For Each Item As Row In Links(Function(r) True)
+                Dim Key As String = CStr(Item.Item("Key"))
+                If Key <> Item.Item("Code") & "|" & Item.Item(mName2) Then
+                    mRows.Remove(Key)
+                    AddLink(CStr(Item.Item("Code")), CStr(Item.Item(mName2)), Item)
+                End If
+            Next
+        End Sub
+
+        Public ReadOnly Property AutoResizeCodeFormat2 As Boolean Implements ITable2.AutoResizeCodeFormat2
+            Get
+                Return True
+            End Get
+        End Property
+        Public ReadOnly Property CodeDelimitation2 As String Implements ITable2.CodeDelimitation2
+            Get
+                Return "."
+            End Get
+        End Property
+        Public ReadOnly Property CodeFormat2 As String Implements ITable2.CodeFormat2
+            Get
+                Return ""
+            End Get
+        End Property
+        Public Function GetFormatedCode2(ByVal Code2 As String) As String Implements ITable2.GetFormatedCode2
+            Return Code2
+        End Function
+        Public ReadOnly Property AllKeys As KeyDefinition2() Implements ITable2.Keys
+            Get
+                Return Links(Function(r) True).ConvertAll(AddressOf KeyOf).ToArray
+            End Get
+        End Property
+        Public ReadOnly Property KeysOf(ByVal Code As String) As String() Implements ITable2.Keys
+            Get
+                Return Links(Function(r) r.Item("Code") = Code).ConvertAll(Function(r) CStr(r.Item(mName2))).ToArray
+            End Get
+        End Property
+        Public ReadOnly Property Keys2(ByVal Code2 As String) As String() Implements ITable2.Keys2
+            Get
+                Return Links(Function(r) r.Item(mName2) = Code2).ConvertAll(Function(r) CStr(r.Item("Code"))).ToArray
+            End Get
+        End Property
+        Public ReadOnly Property KeysBySeparator(ByVal UseSeparator As String) As String() Implements ITable2.KeysBySeparator
+            Get
+                Return Links(Function(r) True).ConvertAll(Function(r) r.Item("Code") & UseSeparator & r.Item(mName2)).ToArray
+            End Get
+        End Property
+        Public Function GetLinks(ByRef Filter As FiltersDefinition) As KeyDefinition2() Implements ITable2.GetKeys
+            Dim Chosen As FiltersDefinition = Filter
+            Return Links(Function(r) Chosen Is Nothing OrElse Chosen.IsMatch(r)).ConvertAll(AddressOf KeyOf).ToArray
+        End Function
+        Public ReadOnly Property Link(ByVal Code As String, ByVal Code2 As String) As Row Implements ITable2.Rows
+            Get
+                Return Rows(Code & "|" & Code2)
+            End Get
+        End Property
+        Public ReadOnly Property LinkValue(ByVal Code As String, ByVal Code2 As String, ByVal NameOfColumn As String) As Object Implements ITable2.Rows
+            Get
+                Return Rows(Code & "|" & Code2, NameOfColumn)
+            End Get
+        End Property
+        Public ReadOnly Property RowsAllForCode(ByVal Code As String) As Row() Implements ITable2.RowsAllForCode
+            Get
+                Return Links(Function(r) r.Item("Code") = Code).ToArray
+            End Get
+        End Property
+        Public ReadOnly Property RowsAllForCode2(ByVal Code2 As String) As Row() Implements ITable2.RowsAllForCode2
+            Get
+                Return Links(Function(r) r.Item(mName2) = Code2).ToArray
+            End Get
+        End Property
+        Public ReadOnly Property RowsCountForCode(ByVal Code As String) As Integer Implements ITable2.RowsCountForCode
+            Get
+                Return RowsAllForCode(Code).Length
+            End Get
+        End Property
+        Public ReadOnly Property RowsCountForCode2(ByVal Code2 As String) As Integer Implements ITable2.RowsCountForCode2
+            Get
+                Return RowsAllForCode2(Code2).Length
+            End Get
+        End Property
+        Public Sub AddCopies(ByRef Codes As CopyDefinition) Implements ITable2.Add
+            Throw New NotSupportedException
+        End Sub
+        Public Sub AddLink(ByVal Code As String, ByVal Code2 As String, Optional ByRef Row As Row = Nothing) Implements ITable2.Add
+            Dim NewRow As Row = If(Row Is Nothing, New Row, Row.Clone)
+            NewRow.Item("Code") = Code
+            NewRow.Item(mName2) = Code2
+            Add(Code & "|" & Code2, NewRow)
+        End Sub
+        Public Sub AddCopies2(ByRef Codes2 As CopyDefinition) Implements ITable2.Add2
+            Throw New NotSupportedException
+        End Sub
+        Public Sub RemoveLink(ByVal CodeCode2 As KeyDefinition2) Implements ITable2.Remove
+            Remove(New String() {CodeCode2.Code & "|" & CodeCode2.Code2})
+        End Sub
+        Public Sub Remove2(ByRef Code2() As String) Implements ITable2.Remove2
+            Dim Codes As String() = Code2
+            Remove(Links(Function(r) Array.IndexOf(Codes, r.Item(mName2)) >= 0).ConvertAll(Function(r) CStr(r.Item("Key"))).ToArray)
+        End Sub
+        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByRef Values As ValuesDefinition) Implements ITable2.Update
+            Update(Code & "|" & Code2, Values)
+        End Sub
+        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByVal NamOfColumn As String, ByVal Value As Object) Implements ITable2.Update
+            Update(Code & "|" & Code2, NamOfColumn, Value)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The project plug-in's place (019 keeps the project in an Access file, which Mono cannot
+    ''' open): its rounding (2 decimals) and no transactions.
+    ''' </summary>
+    Private Class ProjectInMemory
+        Implements IDefinePluginProject
+        Public Event SendError(ByVal Name As String, ByVal Message As String) Implements IDefinePlugin.SendError
+        Public Event SendErrorEx(ByVal Name As String, ByRef Ex As Exception) Implements IDefinePlugin.SendErrorEx
+        Public ReadOnly Property Name As String = "Project in memory" Implements IDefinePlugin.Name
+        Public ReadOnly Property Description As String = "" Implements IDefinePlugin.Description
+        Public ReadOnly Property Version As Version = New Version(1, 0) Implements IDefinePlugin.Version
+        Public ReadOnly Property VersionLibrary As Integer = 41 Implements IDefinePlugin.VersionLibrary
+        Public ReadOnly Property Logo As Drawing.Image = Nothing Implements IDefinePlugin.Logo
+        Public ReadOnly Property FileName As String = "" Implements IDefinePlugin.FileName
+        Public ReadOnly Property PathInRegistry As String = "" Implements IDefinePlugin.PathInRegistry
+        Public ReadOnly Property Connexion(ByVal Index As Integer) As Object Implements IDefinePlugin.Connexion
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public ReadOnly Property ArroundPrice As Integer = 2 Implements IDefinePlugin.ArroundPrice
+        Public ReadOnly Property ArroundQuantity As Integer = 2 Implements IDefinePlugin.ArroundQuantity
+        Public ReadOnly Property ArroundRate As Integer = 2 Implements IDefinePlugin.ArroundRate
+        Public ReadOnly Property SymbolePrice As String = "" Implements IDefinePlugin.SymbolePrice
+        Public ReadOnly Property IsInitialized As Boolean = True Implements IDefinePlugin.IsInitialized
+        Public ReadOnly Property [ReadOnly] As Boolean = False Implements IDefinePlugin.ReadOnly
+        Public ReadOnly Property MultiThread As Boolean = True Implements IDefinePlugin.MultiThread
+        Public ReadOnly Property ImportLinkAfterTable As Boolean = True Implements IDefinePlugin.ImportLinkAfterTable
+        Public ReadOnly Property IsTemplate As Boolean = False Implements IDefinePluginProject.IsTemplate
+        Public ReadOnly Property IsTransactionable As Boolean = False Implements IDefinePluginProject.IsTransactionable
+        Public ReadOnly Property TransactionStarted As Boolean = False Implements IDefinePluginProject.TransactionStarted
+        Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePlugin.SetReadOnly
+        End Sub
+        Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
+            Return False
+        End Function
+        Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
+        End Sub
+        Public Sub Close() Implements IDefinePlugin.Close
+        End Sub
+        Public Sub NewProject(ByVal TemporaryFileName As String) Implements IDefinePluginProject.NewProject
+        End Sub
+        Public Sub Open(ByVal FileName As String) Implements IDefinePluginProject.Open
+        End Sub
+        Public Sub Save() Implements IDefinePluginProject.Save
+        End Sub
+        Public Sub StartTransaction() Implements IDefinePluginProject.StartTransaction
+        End Sub
+        Public Sub EndTransaction() Implements IDefinePluginProject.EndTransaction
+        End Sub
+        Public Sub CancelTransaction() Implements IDefinePluginProject.CancelTransaction
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+
+    ''' <summary>Sets a private field of the editor, through its WithEvents property where it has one.</summary>
+    Private Shared Sub SetField(ByVal Sale As SaleEstimates_Class, ByVal Name As String, ByVal Value As Object)
+        Dim WithEventsField As PropertyInfo = GetType(SaleEstimates_Class).GetProperty(Name, Flags)
+        If WithEventsField IsNot Nothing Then WithEventsField.SetValue(Sale, Value) Else GetType(SaleEstimates_Class).GetField(Name, Flags).SetValue(Sale, Value)
+    End Sub
+
+    ''' <summary>
+    ''' An estimate as Open leaves it, from the tables given (the others empty), behind the licence. The
+    ''' link to the quantities (three codes) is the library's, read only (no row), or none.
+    ''' </summary>
+    Private Shared Function NewSale(ByVal Estimate As MemoryTable, Optional ByVal Quantitative As MemoryTable = Nothing,
+                                    Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As ITable3 = Nothing) As SaleEstimates_Class
+        Dim Sale As New SaleEstimates_Class
+        SetField(Sale, "bHaveDongle", CShort(6))
+        SetField(Sale, "mPlugin", New PluginDefine(Sale, New ProjectInMemory))
+        SetField(Sale, "mDimensions", New DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
+        SetField(Sale, "mVATs", New VATsDefinition(Sale, If(VATs, New MemoryTable)))
+        SetField(Sale, "mQuantitative", New QuantitativeDefinition(Sale, If(Quantitative, New MemoryTable)))
+        SetField(Sale, "mArticles", New ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
+        SetField(Sale, "mBuildingContract", New BuildingContractDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mContractors", New ContractorsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
+                                                                                        New MemoryLink("CodeContractor"), New MemoryLink("CodeTechnicalSpecification"), QuantitativeLink))
+        SetField(Sale, "mGeneralities", New GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
+                                                                   If(Batch, New MemoryLink("CodeVAT")), New MemoryTable, New MemoryTable, New MemoryTable, New MemoryTable))
+        Return Sale
+    End Function
+
+    <Fact>
+    Public Sub RepairProject_WorksOutTheQuantitiesFormulas_ThenThePricesOfEachBatch()
+        Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=2*3;Unit=m2", "B;Calculate=True;Formula=[A]+1;Unit=m2", "C;Calculate=False;Formula=9;Unit=m2;Quantity=5")
+        Dim Estimate As New MemoryTable("01;Title=Walls",
+                                        "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_RateFG=10;Price_RateBen=20;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
+        Dim Batch As New MemoryLink("CodeVAT")
+        Using Sale As SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Plugin_DBLink3)
+            ' A message box (an error of the repair) would wait for a click: it is closed and kept.
+            Dim Shown As New List(Of String)
+            Dim CloseMessages As EventHandler = Sub(s, e)
+                                                    For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                                        If Form.Modal AndAlso Not TypeOf Form Is Progress Then Shown.Add(Form.Text) : Form.Close() : Exit For
+                                                    Next
+                                                End Sub
+            AddHandler Windows.Forms.Application.Idle, CloseMessages
+            Try
+                Sale.Generalities.Refresh(False)
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, CloseMessages
+            End Try
+            Assert.Empty(Shown)
+
+            ' The quantities: a formula reads the quantity of another code; a code not calculated keeps its own.
+            Assert.Equal(6.0, CDbl(Quantitative.Rows("A", "Quantity")))
+            Assert.Equal(7.0, CDbl(Quantitative.Rows("B", "Quantity")))
+            Assert.Equal("6+1", Quantitative.Rows("B", "Formula2"))
+            Assert.Equal("5", Quantitative.Rows("C", "Quantity"))
+
+            ' The work: 10 purchased, 10 % of charges (11), 20 % of profit (13.2) for 4 m2, VAT 20 %.
+            Assert.Equal(13.2, CDbl(Estimate.Rows("01.01", "Price_Unit")), 6)
+            Assert.Equal(52.8, CDbl(Estimate.Rows("01.01", "Price_Total")), 6)
+            Assert.Equal(63.36, CDbl(Estimate.Rows("01.01", "Price_TotalTTC")), 6)
+            ' The batch totals its works, on its line and in its row of the VAT.
+            Assert.Equal(52.8, CDbl(Estimate.Rows("01", "Price_Total")), 6)
+            Assert.Equal(1.0, CDbl(Estimate.Rows("01", "Quantity_Total")))
+            Assert.Equal(52.8, CDbl(Batch.LinkValue("01", "1", "Total")), 6)
+            Assert.Equal(63.36, CDbl(Batch.LinkValue("01", "1", "TotalTTC")), 6)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Undo_GivesBackTheCodeOfARenamedBatch_AndRedoRenamesItAgain()
+        Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")
+        Using Sale As SaleEstimates_Class = NewSale(Estimate)
+            ' What the window does for a change: a group of the history, then the change.
+            GetType(Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"Renaming"})
+            Sale.EstimatedSpecifications.ChangeCode("01", "03")
+            Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
+
+            Sale.Undo.Undo()
+            Assert.Equal(New String() {"01", "01.01", "02"}, Estimate.Keys)
+            Assert.Equal("Brick wall", Estimate.Rows("01.01", "Title"))
+            Assert.Equal(0, Sale.Undo.Undo_s.Count)
+            Assert.Equal(1, Sale.Undo.Redo_s.Count)
+
+            Sale.Undo.Redo()
+            Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
+            Assert.Equal(1, Sale.Undo.Undo_s.Count)
+            Assert.Equal(0, Sale.Undo.Redo_s.Count)
+        End Using
+    End Sub
+
+End Class
