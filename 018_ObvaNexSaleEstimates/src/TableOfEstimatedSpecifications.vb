@@ -40,13 +40,12 @@ Public Class TableOfSaleEstimates
   End Enum
 
   Public Shared Function ToString() As String()
-    ' Only the count of values is used here.
+    ' Only the highest value is used here (the enum names several values twice).
     Dim tTypes As Integer() = [Enum].GetValues(GetType(TableOfSaleEstimates.Name))
     Dim tvItems As New List(Of String)()
-    ' The position in the returned array equals the enum value, which holds only while the
-    ' values stay contiguous from 0. A value with no case, such as UserParameters, gives an
-    ' empty entry.
-    For i As Integer = 0 To tTypes.Length - 1
+    ' The position in the returned array equals the enum value, from 0. A value with no case,
+    ' such as UserParameters, gives an empty entry.
+    For i As Integer = 0 To System.Linq.Enumerable.Max(tTypes)
       tvItems.Add(ToString(CType(i, TableOfSaleEstimates.Name)))
     Next
     Return tvItems.ToArray()

@@ -611,15 +611,14 @@ Partial Public Class gn_ODS
                 .Cellule(2, 4).SetValueString("Non utilisé = ")
                 .Cellule(2, 5).SetValueFloat(-1)
 
-                ' The legend starts at row 3 in columns 4 and 5, one row per index i. The label
-                ' and the code are paired by position in the two arrays.
+                ' The legend starts at row 3 in columns 4 and 5, one row per index i. The index
+                ' of a label is its code.
                 Dim tableNames = TableOfSaleEstimates.ToString
-                Dim tableCode As Integer() = System.Enum.GetValues(GetType(TableOfSaleEstimates.Name))
 
                 ' With n entries, the legend fills rows 3 to n + 2 of columns 4 and 5.
                 For i = 0 To tableNames.Length - 1
                     .Cellule(3 + i, 4).SetValueString(tableNames(i) & " = ")
-                    .Cellule(3 + i, 5).SetValueFloat(tableCode(i))
+                    .Cellule(3 + i, 5).SetValueFloat(i)
                 Next
 
             End With
