@@ -326,4 +326,80 @@ Public Class SaleEstimatesJobsTests
         End Using
     End Sub
 
+    ''' <summary>Presses OK on the dialog shown (the generator's choices, then those of the conversion).</summary>
+    Private Shared Sub PressOK(ByVal sender As Object, ByVal e As EventArgs)
+        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+            If Form.Modal AndAlso Form.Visible AndAlso Form.AcceptButton IsNot Nothing Then Form.AcceptButton.PerformClick() : Exit For
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' An ODS template of the previous version: the sheets Style and Modele, and the names it gave to
+    ''' its cells (the name of the project, where the elements start, the code and title of a work, the
+    ''' end of the table).
+    ''' </summary>
+    Private Shared Function WriteTemplateV2(ByVal Folder As String) As String
+        Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
+        Dim FileName As String = IO.Path.Combine(Folder, "Model.ods")
+        Dim Names As String = ""
+        For Each Name As String In New String() {"Projet_Nom;A1", "DepartElement;A2", "CodeDQE;A2", "Designation;B2", "LimiteTableau;A3"}
+            Dim Parts() As String = Name.Split(";"c)
+            Names &= "<table:named-range table:name=""" & Parts(0) & """ table:base-cell-address=""$Modele.$" & Parts(1) & """ table:cell-range-address=""$Modele.$" & Parts(1) & """/>"
+        Next
+        Using Zip As New Ionic.Zip.ZipFile
+            Zip.AddEntry("mimetype", "application/vnd.oasis.opendocument.spreadsheet").CompressionMethod = Ionic.Zip.CompressionMethod.None
+            Zip.AddEntry("content.xml", "<office:document-content " & Ns & "><office:body><office:spreadsheet>" &
+                "<table:table table:name=""Style""><table:table-column/><table:table-row><table:table-cell/></table:table-row></table:table>" &
+                "<table:table table:name=""Modele""><table:table-column table:number-columns-repeated=""2""/>" &
+                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
+                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
+                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row></table:table>" &
+                "<table:named-expressions>" & Names & "</table:named-expressions></office:spreadsheet></office:body></office:document-content>")
+            Zip.AddEntry("styles.xml", "<office:document-styles " & Ns & "><office:styles><style:style style:name=""Default"" style:family=""table-cell""/></office:styles></office:document-styles>")
+            Zip.Save(FileName)
+        End Using
+        Return FileName
+    End Function
+
+    <Fact>
+    Public Sub OdsGenerator_ConvertsATemplateOfThePreviousVersion_AndKeepsItForTheNextTime()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(Folder)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+            Key.SetValue("frmODS_Template", WriteTemplateV2(Folder))
+        End Using
+        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall")), Generator As New gn_ODS
+            AddHandler Windows.Forms.Application.Idle, AddressOf PressOK
+            Try
+                Assert.True(Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods")))
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf PressOK
+            End Try
+        End Using
+
+        ' The converted template is saved beside the old one, under the date, and chosen for the next time.
+        Dim Converted As String = IO.Path.Combine(Folder, "Model_" & Now.ToString("yyyy_MM_dd") & ".ods")
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SaleEstimates_Class.RegKey)
+            Assert.Equal(Converted, Key.GetValue("frmODS_Template"))
+        End Using
+        Using Template As New odsDocument
+            Template.Initialize(Converted)
+            Assert.True(Template.WorkSheets.Contains("Template"))
+            ' The cells take the names of this version; the end of the table is no longer marked.
+            Assert.Equal(New String() {"Project_Name", "ElementStart", "Code", "Title"}, Template.WorkSheets.NamedCellules.Keys)
+            ' Its parameters: version 3, the works of the estimate as the first table, no second one,
+            ' then the legend of the tables, each name with its number.
+            Dim Parameters As odsWorkSheet = Template.WorkSheets.WorkSheet("Parameters")
+            Assert.Equal("3", Parameters.Cellule(1, 2).Value)
+            Assert.Equal("0", Parameters.Cellule(2, 2).Value)
+            Assert.Equal("-1", Parameters.Cellule(3, 2).Value)
+            Dim Names As String() = TableOfSaleEstimates.ToString
+            For Table As Integer = TableOfSaleEstimates.Name.EstimatedSpecifications To TableOfSaleEstimates.Name.UserParameters
+                Assert.Equal(Names(Table) & " = ", Parameters.Cellule(3 + Table, 4).Value)
+                Assert.Equal(CStr(Table), Parameters.Cellule(3 + Table, 5).Value)
+            Next
+        End Using
+        IO.Directory.Delete(Folder, True)
+    End Sub
+
 End Class
