@@ -63,7 +63,7 @@ Partial Class frmEstimatedSpecification
                         ' UpdateOuvrage fills in the dialog values.
                         ParentClass.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Add, TableOfSaleEstimates.Name.EstimatedSpecifications, mEstimatedSpec.Code, mEstimatedSpec.GetRow))
                         UpdateOuvrage(mEstimatedSpec, Me.IsFolder())
-                    Case frmIProperty.enMode.Filter, frmIProperty.enMode.Selection
+                    Case frmIProperty.enMode.Filter, frmIProperty.enMode.Deselection
                         Dim CodesEstimatedSpecifications As List(Of String)
                         Using Filtres As New Library.FiltersDefinition(CType(ParentClass.EstimatedSpecifications.sData, Library.ITable).Columns)
                             If Me.lblTitle.CheckedBox Then Filtres.Add("Title", Me.txtTitle.Text)
