@@ -45,6 +45,8 @@ Public Interface ControlToView
     ''' <summary>Lets go of the table before it is closed; Initialize takes the view up again.</summary>
     Sub Disconnect()
     Sub Refresh()
+    ''' <summary>Draws the control again (its selection changed).</summary>
+    Sub Invalidate()
     ReadOnly Property Data() As ITable1
     ReadOnly Property Selections() As SelectionsDefinition
     Property ShowCode() As eCodeView

@@ -123,6 +123,10 @@ Public Class TreeView
         Return Array.FindAll(Keys, Function(Code) Not IsTrue(mData.Rows(Code), "Hidden"))
     End Function
 
+    Private Sub InvalidateView() Implements ControlToView.Invalidate
+        Invalidate()
+    End Sub
+
     ''' <summary>
     ''' Builds the nodes again from the table, on the window's thread; the open nodes, the current
     ''' node (without raising SelectedNode_Changed) and the scroll stay.
