@@ -334,7 +334,7 @@ Partial Public Class frmOption
             End With
             'lister les codes de chantiers
             Using COM_SELECT_Articles As System.Data.Common.DbCommand = mPlugin.GetCommand("SELECT [" & NameColCode & "] FROM [" & Table & "] ORDER BY [" & NameColCode & "] DESC;")
-                Using MyReaderCode As System.Data.OleDb.OleDbDataReader = COM_SELECT_Articles.ExecuteReader
+                Using MyReaderCode As System.Data.Common.DbDataReader = COM_SELECT_Articles.ExecuteReader
                     Dim i As Integer = 0
                     ' ReDim takes an upper bound, so each array gets CountWork + 1 slots. The last
                     ' slot stays Nothing in both arrays, and the callers' key/value comparison
