@@ -14,8 +14,9 @@ Public Enum ColumnTypeDefinition
     _String = 0
     Strings = 0
     ColumnText = 0
-    STRING_ID = 0
-    STRING_CODE = 0
+    ''' <summary>Own values: a writer (gn_ODS) tells them apart from the texts above.</summary>
+    STRING_ID = 6
+    STRING_CODE = 7
     eId = 0
     PrimaryKey = 0
     Reference = 0
@@ -56,7 +57,8 @@ Public Enum ColumnTypeDefinition
     ''' <summary>Long text: rich text (RTF), HTML or a description kept as a blob.</summary>
     Description = 5
     RFT = 5
-    Html = 5
+    ''' <summary>A text column as gn_ODS writes it (the code, the title...): the texts above.</summary>
+    Html = 0
     BlobDescription = 5
 End Enum
 
