@@ -257,9 +257,12 @@ Public Class SaleEstimatesJobsTests
         SetField(Sale, "mArticles", New ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
         SetField(Sale, "mBuildingContract", New BuildingContractDefinition(Sale, New MemoryTable))
         SetField(Sale, "mContractors", New ContractorsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mLocations", New LocationsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mTechnicalSpecifications", New TechnicalSpecificationsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mUserParameters", New UserParameters(Sale, New MemoryTable))
         SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
                                                                                         New MemoryLink("CodeContractor"), New MemoryLink("CodeTechnicalSpecification"), QuantitativeLink))
-        SetField(Sale, "mGeneralities", New GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
+        SetField(Sale, "mGeneralities", New GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Code=1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
                                                                    If(Batch, New MemoryLink("CodeVAT")), New MemoryTable, New MemoryTable, New MemoryTable, New MemoryTable))
         Return Sale
     End Function
@@ -271,20 +274,8 @@ Public Class SaleEstimatesJobsTests
                                         "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_RateFG=10;Price_RateBen=20;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
         Dim Batch As New MemoryLink("CodeVAT")
         Using Sale As SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Plugin_DBLink3)
-            ' A message box (an error of the repair) would wait for a click: it is closed and kept.
-            Dim Shown As New List(Of String)
-            Dim CloseMessages As EventHandler = Sub(s, e)
-                                                    For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-                                                        If Form.Modal AndAlso Not TypeOf Form Is Progress Then Shown.Add(Form.Text) : Form.Close() : Exit For
-                                                    Next
-                                                End Sub
-            AddHandler Windows.Forms.Application.Idle, CloseMessages
-            Try
-                Sale.Generalities.Refresh(False)
-            Finally
-                RemoveHandler Windows.Forms.Application.Idle, CloseMessages
-            End Try
-            Assert.Empty(Shown)
+            Answering(Sub() Sale.Generalities.Refresh(False))
+            Assert.Empty(Messages)
 
             ' The quantities: a formula reads the quantity of another code; a code not calculated keeps its own.
             Assert.Equal(6.0, CDbl(Quantitative.Rows("A", "Quantity")))
@@ -326,11 +317,34 @@ Public Class SaleEstimatesJobsTests
         End Using
     End Sub
 
-    ''' <summary>Presses OK on the dialog shown (the generator's choices, then those of the conversion).</summary>
-    Private Shared Sub PressOK(ByVal sender As Object, ByVal e As EventArgs)
+    ''' <summary>The messages a job showed (each closed at once: a box waits for a click).</summary>
+    Private Shared ReadOnly Messages As New List(Of String)
+
+    ''' <summary>
+    ''' Answers the dialogs a job shows: OK on a dialog of choices (the file written not opened), a
+    ''' message closed and kept.
+    ''' </summary>
+    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-            If Form.Modal AndAlso Form.Visible AndAlso Form.AcceptButton IsNot Nothing Then Form.AcceptButton.PerformClick() : Exit For
+            If Not Form.Modal OrElse Not Form.Visible OrElse TypeOf Form Is Progress Then Continue For
+            If Form.AcceptButton Is Nothing Then Messages.Add(Form.Text) : Form.Close() : Exit For
+            For Each OpenIt As Windows.Forms.CheckBox In Form.Controls.Find("chkOpenIt", True)
+                OpenIt.Checked = False
+            Next
+            Form.AcceptButton.PerformClick()
+            Exit For
         Next
+    End Sub
+
+    ''' <summary>Runs a job whose dialogs are answered.</summary>
+    Private Shared Sub Answering(ByVal Job As Action)
+        Messages.Clear()
+        AddHandler Windows.Forms.Application.Idle, AddressOf AnswerDialogs
+        Try
+            Job()
+        Finally
+            RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerDialogs
+        End Try
     End Sub
 
     ''' <summary>
@@ -369,12 +383,7 @@ Public Class SaleEstimatesJobsTests
             Key.SetValue("frmODS_Template", WriteTemplateV2(Folder))
         End Using
         Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall")), Generator As New gn_ODS
-            AddHandler Windows.Forms.Application.Idle, AddressOf PressOK
-            Try
-                Assert.True(Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods")))
-            Finally
-                RemoveHandler Windows.Forms.Application.Idle, AddressOf PressOK
-            End Try
+            Answering(Sub() Assert.True(Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
         End Using
 
         ' The converted template is saved beside the old one, under the date, and chosen for the next time.
@@ -398,6 +407,68 @@ Public Class SaleEstimatesJobsTests
                 Assert.Equal(Names(Table) & " = ", Parameters.Cellule(3 + Table, 4).Value)
                 Assert.Equal(CStr(Table), Parameters.Cellule(3 + Table, 5).Value)
             Next
+        End Using
+        IO.Directory.Delete(Folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub OdsGenerator_WritesEachLineOfTheEstimate_OnARowOfTheTemplate()
+        Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(Folder)
+        ' A template of this version: a title row, the row of an element (its code and title), a
+        ' last row; and its parameters: version 3, the works of the estimate alone.
+        Dim TemplateFile As String = IO.Path.Combine(Folder, "Model.ods")
+        Using Zip As New Ionic.Zip.ZipFile
+            Zip.AddEntry("mimetype", "application/vnd.oasis.opendocument.spreadsheet").CompressionMethod = Ionic.Zip.CompressionMethod.None
+            Zip.AddEntry("content.xml", "<office:document-content " & Ns & "><office:body><office:spreadsheet>" &
+                "<table:table table:name=""Template""><table:table-column table:number-columns-repeated=""2""/>" &
+                "<table:table-row><table:table-cell office:value-type=""string""><text:p>Estimate</text:p></table:table-cell><table:table-cell/></table:table-row>" &
+                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
+                "<table:table-row><table:table-cell office:value-type=""string""><text:p>End</text:p></table:table-cell><table:table-cell/></table:table-row></table:table>" &
+                "<table:table table:name=""Parameters""><table:table-column/><table:table-row><table:table-cell/></table:table-row></table:table>" &
+                "<table:named-expressions><table:named-range table:name=""ElementStart"" table:base-cell-address=""$Template.$A$2"" table:cell-range-address=""$Template.$A$2""/>" &
+                "<table:named-range table:name=""Code"" table:base-cell-address=""$Template.$A$2"" table:cell-range-address=""$Template.$A$2""/>" &
+                "<table:named-range table:name=""Title"" table:base-cell-address=""$Template.$B$2"" table:cell-range-address=""$Template.$B$2""/>" &
+                "</table:named-expressions></office:spreadsheet></office:body></office:document-content>")
+            Zip.AddEntry("styles.xml", "<office:document-styles " & Ns & "><office:styles><style:style style:name=""Default"" style:family=""table-cell""/></office:styles></office:document-styles>")
+            Zip.Save(TemplateFile)
+        End Using
+        Using Template As New odsDocument
+            Template.Initialize(TemplateFile)
+            With Template.WorkSheets.WorkSheet("Parameters")
+                For Each Parameter As Integer() In {({1, 3}), ({2, TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, -1}), ({4, -1}), ({23, -1}), ({24, 0})}
+                    .Cellule(Parameter(0), 2).SetValueFloat(Parameter(1))
+                Next
+                For Row As Integer = 7 To 20
+                    .Cellule(Row, 2).SetValueFloat(0)
+                Next
+            End With
+            Template.SaveAs(TemplateFile)
+        End Using
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+            Key.SetValue("frmODS_Template", TemplateFile)
+        End Using
+
+        Dim OutputFile As String = IO.Path.Combine(Folder, "Estimate.ods")
+        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")), Generator As New gn_ODS
+            Answering(Sub()
+                          Assert.True(Generator.Initialize(Sale, OutputFile))
+                          Generator.Generate()
+                      End Sub)
+            Assert.Empty(Messages)
+        End Using
+
+        Using Result As New odsDocument
+            Result.Initialize(OutputFile)
+            Dim Rows As odsRows = Result.WorkSheets.WorkSheet("Result").Rows
+            Dim Lines As New List(Of String)
+            For Position As Integer = 1 To Rows.Count
+                Lines.Add(Rows.RowPosition(Position).Cellules.CellulePosition(1).Value & " " & Rows.RowPosition(Position).Cellules.CellulePosition(2).Value)
+            Next
+            ' Each batch is written by its own worker on a copy of the template, then the copies
+            ' are put one after the other.
+            Assert.Equal(New String() {"Estimate ", "01 Walls", "01.01 Brick wall", "End ", "Estimate ", "02 Roof", "End "}, Lines)
         End Using
         IO.Directory.Delete(Folder, True)
     End Sub
