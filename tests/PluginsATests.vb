@@ -89,6 +89,28 @@ Public Class PluginsATests
     End Sub
 
     <Xunit.Fact>
+    Public Sub DeviSocFileGivesWorksCodedUnderTheirParents()
+        ' UTF-7 reads plain ASCII as it is. A line without code carries the description of the line
+        ' above; a line with fewer than four fields ends the file.
+        Dim FileName As String = WriteFile("library.txt", 20127,
+            "Code" & vbTab & "Title" & vbTab & "Description" & vbTab & "Unit",
+            "GO" & vbTab & "Gros oeuvre" & vbTab & "" & vbTab & "1",
+            "GO1" & vbTab & "Beton dose a 350 kg" & vbTab & "" & vbTab & "m3",
+            "" & vbTab & "" & vbTab & "Coule en place" & vbTab & "",
+            "GO2" & vbTab & "Cut short")
+
+        With OpenCatalogue("DeviSOC", FileName).Works
+            Xunit.Assert.Equal(New String() {"GO", "GO.1"}, .Keys)
+            Xunit.Assert.Equal("GO1", .GetStringValue("GO.1", "Reference"))
+            Xunit.Assert.Equal("Coule en place", .GetStringValue("GO.1", "Description"))
+            Xunit.Assert.Equal("m³", .GetStringValue("GO.1", "Unit"))
+            Xunit.Assert.Equal("U", .GetStringValue("GO", "Unit"))
+            Xunit.Assert.Equal(0.0, .GetDoubleValue("GO.1", "Price_Unit"))
+            Xunit.Assert.Equal("True", .GetStringValue("GO", "HiddenPrice"))
+        End With
+    End Sub
+
+    <Xunit.Fact>
     Public Sub EuclidePriceListGivesWorksWithTheirUnitsAndPrices()
         Dim FileName As String = WriteFile("list.xml", 65001,
             "<computo><prezzario>",
