@@ -40,7 +40,7 @@ Public Class PluginsBTests
         Return FileName
     End Function
 
-    <Xunit.Fact(Skip:="The plug-in is built once 018 compiles")>
+    <Xunit.Fact>
     Public Sub DescWordFileGivesWorksUnderTheCodesTheyExtend()
         Dim FileName As String = WriteFile("descword.txt", Join(New String() {
             "1" & vbTab & "Masonry",
@@ -71,7 +71,7 @@ Public Class PluginsBTests
         Return Id & " " & Unit.PadRight(5) & Title.PadRight(40) & "".PadRight(320) & "001250" & "010124" & "".PadRight(23) & " "
     End Function
 
-    <Xunit.Fact(Skip:="The plug-in is built once 018 compiles")>
+    <Xunit.Fact>
     Public Sub ProgemiFilesGiveArticlesUnderTheirGroupsAndDropEmptyGroups()
         Dim Cp850 As Text.Encoding = Text.Encoding.GetEncoding(850)
         WriteFile("procde01.d", ProgemiGroup("10", "Maçonnerie") & ProgemiGroup("11", "Empty"), Cp850)
@@ -151,7 +151,7 @@ Public Class PluginsBTests
     ''' works are read with SQL of CODIAL's own driver (string "+", Len, TOP), which SQLite does not
     ''' speak: they are not read here.
     ''' </summary>
-    <Xunit.Fact(Skip:="The plug-in is built once 018 compiles")>
+    <Xunit.Fact>
     Public Sub CodialVatRatesAreReadThroughTheDsn()
         Using Db As New Data.Odbc.OdbcConnection("DSN=codial")
             Db.Open()
