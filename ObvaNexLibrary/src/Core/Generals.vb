@@ -80,6 +80,13 @@ Public Module Generals
     End Function
 
     ''' <summary>
+    ''' The last part of the code, cut at the delimiter of the table.
+    ''' </summary>
+    Public Function GetEndCode(ByVal Code As String, ByVal Table As ITable) As String
+        Return GetEndCode(Code, Table.CodeDelimitation)
+    End Function
+
+    ''' <summary>
     ''' The level of the code: the count of its delimiters ("01" is 0, "01.002.003" is 2).
     ''' </summary>
     Public Function GetLevelCode(ByVal Code As String, ByVal CodeDelimitation As String) As Integer
