@@ -87,6 +87,27 @@ Public Class PluginsBTests
         End With
     End Sub
 
+    <Xunit.Fact>
+    Public Sub ProgemiPriceListsChosenKeepOnlyTheArticlesTheyPrice()
+        Dim Cp850 As Text.Encoding = Text.Encoding.GetEncoding(850)
+        WriteFile("procde01.d", ProgemiGroup("10", "Maçonnerie"), Cp850)
+        ' A price-list record (44 characters): supplier, article, then its price.
+        WriteFile("probor01.d", "F0001" & "10234" & " " & "001250" & "".PadRight(32), Cp850)
+        Dim FileName As String = WriteFile("proart01.d", ProgemiArticle("10233", "M2", "Mur") & ProgemiArticle("10234", "U", "Porte"), Cp850)
+        ' The price lists chosen are the plug-in's own settings (its options write them there).
+        Dim RegKey As String = ObvaNex.Library.Generals.PathInRegistry & "\ObvaNex.DB_Progemi"
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(RegKey)
+            Key.SetValue("Bordereaux", "F0001")
+        End Using
+        Try
+            Xunit.Assert.Equal(New String() {"10", "10.234"}, OpenCatalogue("Progemi", FileName).Works.Keys)
+        Finally
+            Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RegKey, True)
+                Key.DeleteValue("Bordereaux")
+            End Using
+        End Try
+    End Sub
+
     Private Const LisHeader As String = ChrW(3) & "This file is exported by ArchiTECH.PC"
 
     <Xunit.Fact>
