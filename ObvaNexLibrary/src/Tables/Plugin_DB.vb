@@ -92,17 +92,26 @@ Public Class Plugin_DB
     End Function
 
     ''' <summary>
-    ''' Reads the columns of mNameTable, with their types, from an empty query.
+    ''' Reads the columns of mNameTable (of JoinedTable when set), with their types, from an empty
+    ''' query. A name that comes again in a join is numbered as a DataTable numbers it (NOMPHASE1).
     ''' </summary>
     Private Sub ReadColumns()
-        mColumns = ReadColumns(mConnexion, mNameTable, mConvertNameColumns, New String() {mNameColumnOfCode})
+        mColumns = ReadColumns(mConnexion, mNameTable, mConvertNameColumns, New String() {mNameColumnOfCode}, FromSQL())
     End Sub
-    Friend Shared Function ReadColumns(ByVal Connexion As DbConnection, ByVal NameTable As String, ByVal Convert As ConvertNameColumns, ByVal Codes() As String) As Columns
+    Friend Shared Function ReadColumns(ByVal Connexion As DbConnection, ByVal NameTable As String, ByVal Convert As ConvertNameColumns, ByVal Codes() As String, Optional ByVal From As String = "") As Columns
         Dim Result As New Columns(NameTable)
-        Using Command As DbCommand = GetCommand("SELECT * FROM [" & NameTable & "] WHERE 1=0;", Connexion)
+        If Len(From) = 0 Then From = "[" & NameTable & "]"
+        Using Command As DbCommand = GetCommand("SELECT * FROM " & From & " WHERE 1=0;", Connexion)
             Using Reader As DbDataReader = Command.ExecuteReader
+                Dim Seen As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
                 For i As Integer = 0 To Reader.FieldCount - 1
                     Dim NameInDB As String = Reader.GetName(i)
+                    If Seen.ContainsKey(NameInDB) Then
+                        Seen(NameInDB) += 1
+                        NameInDB &= Seen(NameInDB)
+                    Else
+                        Seen.Add(NameInDB, 0)
+                    End If
                     Dim Name As String = NameInDB
                     Dim NameOfTable As String = NameTable
                     If Convert IsNot Nothing AndAlso Convert.ContainsKey(Name) Then
