@@ -296,6 +296,26 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     <Fact>
+    Public Sub RepairProject_StopsWithAMessage_AtAFormulaOfAnUnknownCode_OrAWorkerThatFails()
+        ' A formula reading a code the quantities don't hold: the repair stops before the batches.
+        Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=[Z]*2;Unit=m2")
+        Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
+        Using Sale As SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Nothing, New Plugin_DBLink3)
+            Answering(Sub() Sale.Generalities.Refresh(False))
+            Assert.Single(Messages)
+            Assert.Null(Estimate.Rows("01.01", "Price_Total"))
+        End Using
+
+        ' A work whose VAT code is no number: its batch's worker fails, and the repair with it.
+        Estimate = New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Unit=m2;Price_CodeVAT=x;BuildingContract_CodeEnd=1")
+        Using Sale As SaleEstimates_Class = NewSale(Estimate, Nothing, New MemoryTable("1;Rate=20"), Nothing, New Plugin_DBLink3)
+            Answering(Sub() Sale.Generalities.Refresh(False))
+            Assert.Single(Messages)
+            Assert.Null(Estimate.Rows("01", "Price_Total"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Undo_GivesBackTheCodeOfARenamedBatch_AndRedoRenamesItAgain()
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")
         Using Sale As SaleEstimates_Class = NewSale(Estimate)
@@ -317,6 +337,24 @@ Public Class SaleEstimatesJobsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Undo_GivesBackTheLinesOfAChangedVAT_AndRedoGivesTheNewPricesAgain()
+        Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Price_Unit=100;Price_CodeVAT=1;Price_UnitVAT=20;Price_UnitTTC=120")
+        Using Sale As SaleEstimates_Class = NewSale(Estimate, VATs:=New MemoryTable("1;Rate=20"))
+            GetType(Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"VAT"})
+            Sale.VATs.Item(1).Rate = 10
+            Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+
+            ' The line is written back as it was, and the line as it is goes to the redo.
+            Sale.Undo.Undo()
+            Assert.Equal(120.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+            Assert.Equal(20.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
+            Sale.Undo.Redo()
+            Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+            Assert.Equal(10.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
+        End Using
+    End Sub
+
     ''' <summary>The messages a job showed (each closed at once: a box waits for a click).</summary>
     Private Shared ReadOnly Messages As New List(Of String)
 
@@ -327,7 +365,7 @@ Public Class SaleEstimatesJobsTests
     Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
             If Not Form.Modal OrElse Not Form.Visible OrElse TypeOf Form Is Progress Then Continue For
-            If Form.AcceptButton Is Nothing Then Messages.Add(Form.Text) : Form.Close() : Exit For
+            If Form.AcceptButton Is Nothing OrElse Form.GetType.Name.Contains("MessageBox") Then Messages.Add(Form.Text) : Form.Close() : Exit For
             For Each OpenIt As Windows.Forms.CheckBox In Form.Controls.Find("chkOpenIt", True)
                 OpenIt.Checked = False
             Next
