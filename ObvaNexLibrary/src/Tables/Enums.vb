@@ -14,6 +14,8 @@ Public Enum ColumnTypeDefinition
     _String = 0
     Strings = 0
     ColumnText = 0
+    ''' <summary>The text columns as gn_ODS writes them (the code, the title...).</summary>
+    Html = 0
     ''' <summary>Own values: a writer (gn_ODS) tells them apart from the texts above.</summary>
     STRING_ID = 6
     STRING_CODE = 7
@@ -54,11 +56,9 @@ Public Enum ColumnTypeDefinition
     DateTime = 4
     DATE_TIME = 4
     TypeDate = 4
-    ''' <summary>Long text: rich text (RTF), HTML or a description kept as a blob.</summary>
+    ''' <summary>Long text: rich text (RTF) or a description kept as a blob.</summary>
     Description = 5
     RFT = 5
-    ''' <summary>A text column as gn_ODS writes it (the code, the title...): the texts above.</summary>
-    Html = 0
     BlobDescription = 5
 End Enum
 
