@@ -386,11 +386,11 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     ''' <summary>
-    ''' An ODS template of the previous version: the sheets Style and Modele, and the names it gave to
-    ''' its cells (the name of the project, where the elements start, the code and title of a work, the
-    ''' end of the table).
+    ''' An ODS template of the previous version: the sheets Style and Modele (under the name given),
+    ''' and the names it gave to its cells (the name of the project, where the elements start, the
+    ''' code and title of a work, the end of the table).
     ''' </summary>
-    Private Shared Function WriteTemplateV2(ByVal Folder As String) As String
+    Private Shared Function WriteTemplateV2(ByVal Folder As String, Optional ByVal Modele As String = "Modele") As String
         Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
         Dim FileName As String = IO.Path.Combine(Folder, "Model.ods")
         Dim Names As String = ""
@@ -402,7 +402,7 @@ Public Class SaleEstimatesJobsTests
             Zip.AddEntry("mimetype", "application/vnd.oasis.opendocument.spreadsheet").CompressionMethod = Ionic.Zip.CompressionMethod.None
             Zip.AddEntry("content.xml", "<office:document-content " & Ns & "><office:body><office:spreadsheet>" &
                 "<table:table table:name=""Style""><table:table-column/><table:table-row><table:table-cell/></table:table-row></table:table>" &
-                "<table:table table:name=""Modele""><table:table-column table:number-columns-repeated=""2""/>" &
+                "<table:table table:name=""" & Modele & """><table:table-column table:number-columns-repeated=""2""/>" &
                 "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
                 "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
                 "<table:table-row><table:table-cell/><table:table-cell/></table:table-row></table:table>" &
@@ -446,6 +446,23 @@ Public Class SaleEstimatesJobsTests
                 Assert.Equal(CStr(Table), Parameters.Cellule(3 + Table, 5).Value)
             Next
         End Using
+        IO.Directory.Delete(Folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub OdsGenerator_RefusesATemplateOfThePreviousVersion_WithoutItsModeleSheet()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(Folder)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+            Key.SetValue("frmODS_Template", WriteTemplateV2(Folder, "Sheet1"))
+        End Using
+        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls")), Generator As New gn_ODS
+            Dim Refused As ExceptionTranslated = Nothing
+            Answering(Sub() Refused = Assert.Throws(Of ExceptionTranslated)(Function() Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
+            Assert.Equal(Translation.Message.FileIsIncompatible, Refused.Data("IDTranslation"))
+        End Using
+        ' Nothing is written.
+        Assert.Single(IO.Directory.GetFiles(Folder))
         IO.Directory.Delete(Folder, True)
     End Sub
 
