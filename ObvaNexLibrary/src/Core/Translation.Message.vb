@@ -6,7 +6,6 @@ Partial Public Class Translation
     ''' The texts are in Messages.txt, keyed by any name of the message.
     ''' </summary>
     Public Enum Message As Integer
-        _0 = 0
         AccessCanceled_Layout_NotSaved = 1
         AccessCanceled_Line_NotExists = 2
         AccessCanceled_Line_NotUpdated = 3
@@ -224,11 +223,6 @@ Partial Public Class Translation
         You_cannot_duplicate_this_code = 193
         You_cannot_modify_this_code = 194
         YouCantModifyThisTable = 195
-        _207 = 207
-        _222 = 222
-        _22810 = 22810
-        _22811 = 22811
-        _45915 = 45915
         Existing_file__0__Do_you_really_want_to_overload_it = 45915
         FileAlreadyExists001 = 45915
         FileExist1 = 45915
@@ -238,17 +232,13 @@ Partial Public Class Translation
         MSG_52002 = 52002
         Data = 52002
         LibraryMessage52002 = 52002
-        _52003 = 52003
         Articles = 52003
         TbName_Articles = 52003
-        _52004 = 52004
         BuildingContract = 52004
         TbName_BuildingContract = 52004
-        _52005 = 52005
         TbName_TechnicalSpecifications = 52005
         TechnicalSpecification = 52005
         TechnicalSpecifications = 52005
-        _52006 = 52006
         Contractor = 52006
         Contractors = 52006
         TbName_Contractors = 52006
@@ -264,10 +254,6 @@ Partial Public Class Translation
         MSG_52012 = 52012
         ContractorsLink = 52012
         LibraryMessage52012 = 52012
-        _52014 = 52014
-        _52015 = 52015
-        _52016 = 52016
-        _52024 = 52024
         _52101 = 52101
         CodeErrorSqlProvider = 52101
         E52101L = 52101
@@ -290,9 +276,6 @@ Partial Public Class Translation
         ObjectNotCreated = 52123
         UNABLE_TO_CREATE_NEW_ITEM = 52123
         _52125 = 52125
-        _52300 = 52300
-        _52301 = 52301
-        _52302 = 52302
         M52303_Exist = 52303
         CodeAlreadyExists_Codes = 52303
         CodeAlreadyUseInto_0 = 52303
@@ -302,7 +285,6 @@ Partial Public Class Translation
         MSG_052_Column_Already_Exist = 52303
         StringIsAlreadyExist = 52303
         Unit_already_exist = 52303
-        _52304 = 52304
         AlreadyExist = 52304
         cnElementoGiaPresente = 52304
         EmpyLinks_KeyAllreadyExist = 52304
@@ -417,7 +399,6 @@ Partial Public Class Translation
         MSG_52319 = 52319
         CanNotClear = 52319
         LibraryMessage52319 = 52319
-        _52324 = 52324
         MSG_52330 = 52330
         M52330_MaterialBCTypeIncorrect = 52330
         MSG_52334 = 52334
@@ -430,7 +411,6 @@ Partial Public Class Translation
         msMod_RemoveSelectionQuestion = 52337
         RemoveSelectionQ = 52337
         txtSupprimerEvaluation = 52337
-        _52338 = 52338
         E0832 = 52338
         MSG_52346 = 52346
         Access_denied = 52346
@@ -507,19 +487,12 @@ Partial Public Class Translation
         ModifyMultiplesFailed = 52364
         msMod_RenameSelection = 52364
         LibraryMessage52366 = 52366
-        _52369 = 52369
         I52370L = 52370
         Err52371 = 52371
         LibraryMessage52376 = 52376
         LibraryMessage52377 = 52377
-        _52380 = 52380
         F52657 = 52657
-        _52661 = 52661
-        _52667 = 52667
-        _52682 = 52682
-        _52683 = 52683
         F52688 = 52688
-        _52692 = 52692
         F52697 = 52697
         _52700_CodeDelimitationCannotBeUpdated = 52700
         DevisCAD52700 = 52700
@@ -533,11 +506,7 @@ Partial Public Class Translation
         Err52703 = 52703
         Err52704 = 52704
         Err52705 = 52705
-        _52706 = 52706
         Default_plugin_name = 52706
-        _52707 = 52707
-        _52708 = 52708
-        _52709 = 52709
         _52712 = 52712
         CodeOpenDbWithErrByProvider = 52712
         ErrMaybeDisconnected = 52712
@@ -549,7 +518,6 @@ Partial Public Class Translation
         _52714_ErrorUpdatingLayoutDataBaseParameterForTheReferential = 52714
         DevisCAD52714 = 52714
         Err52714 = 52714
-        _52720 = 52720
         Err52721 = 52721
     End Enum
 
