@@ -99,7 +99,7 @@ Public Class CoreTests
             Assert.Equal("#03/09/2024 14:05:06#", SQL.GetDateForDB(d, TypeQuerySQL.Access))
             Assert.Equal("#03/09/2024 14:05:06#", SQL.GetDateForDB(d))
             Assert.Equal("'2024-03-09T14:05:06'", SQL.GetDateForDB(d, TypeQuerySQL.SQLServer))
-            Assert.Equal("{ts '2024-03-09 14:05:06'}", SQL.GetDateForDB(d, TypeQuerySQL.ODBC))
+            Assert.Equal("{ts '2024-03-09 14:05:06'}", SQL.GetDateForDB(d, TypeQuerySQL.Reader))
             Assert.Equal("NULL", SQL.GetDateForDB("", TypeQuerySQL.Insert, True))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = Saved

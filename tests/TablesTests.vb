@@ -211,8 +211,8 @@ Public Class TablesTests
         Filters.Add(Library.FilterCondition.EitherOr, "Unit", Library.FilterOperator.Equal, "l'u")
         Filters.Add(Library.FilterCondition.And, "Price_Unit", Library.FilterOperator.NotEqual, 12.5)
         Filters.Add(Library.FilterCondition.EitherOr, "Unit", Library.FilterOperator.Equal, "m")
-        Xunit.Assert.Equal("[Works].[PU]<>12.5 AND ([Works].[Unit]='l''u' OR [Works].[Unit]='m')", Filters.ToSQL(Library.TypeQuerySQL.ODBC))
-        Xunit.Assert.Equal("[PU]<>12.5 AND ([Unit]='l''u' OR [Unit]='m')", Filters.ToSQLNoTable(Library.TypeQuerySQL.ODBC))
+        Xunit.Assert.Equal("[Works].[PU]<>12.5 AND ([Works].[Unit]='l''u' OR [Works].[Unit]='m')", Filters.ToSQL(Library.TypeQuerySQL.Reader))
+        Xunit.Assert.Equal("[PU]<>12.5 AND ([Unit]='l''u' OR [Unit]='m')", Filters.ToSQLNoTable(Library.TypeQuerySQL.Reader))
     End Sub
 
     <Xunit.Fact>

@@ -12,9 +12,7 @@ End Enum
 Public Class RelatedCAD
     ''' <summary>The action code the CAD program gives with message 11002 (through lParam).</summary>
     Public Enum ActionToDo As Integer
-        REMOTE_DBCHECKING = 0
         REMOTE_RELOADMATERIALS = 1
-        REMOTE_DBPARAM = 2
     End Enum
 End Class
 

@@ -26,9 +26,6 @@ Public Class TreeViewParameters
         FTList = List
         [Date] = 5
         Dat = [Date]
-        Button = 6
-        CodeOfStructureAndComponement = 7
-        Node = 8
     End Enum
 
 End Class

@@ -23,9 +23,7 @@ Public Enum TypeQuerySQL As Integer
     SQLServer = 1
     SqlServerOleDb = 1
     ''' <summary>An ODBC data source: dates in the {ts '…'} escape.</summary>
-    ODBC = 2
     Reader = 2
-    TOP = 2
 End Enum
 
 ''' <summary>
@@ -86,7 +84,7 @@ Public NotInheritable Class SQL
         Select Case Type
             Case TypeQuerySQL.SQL
                 Return "'" & Value1.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture) & "'"
-            Case TypeQuerySQL.ODBC
+            Case TypeQuerySQL.Reader
                 Return "{ts '" & Value1.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'}"
             Case Else
                 Return "#" & Value1.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"

@@ -29,8 +29,7 @@ Public Class frmIProperty
         Show = Modify
         View = 3
         [ReadOnly] = View
-        Duplicate = 4
-        eDuplicate = Duplicate
+        eDuplicate = 4
         MultiCreate = 5
         MultiModif = 6
         ''' <summary>Rows matching the dialog are added to the selection.</summary>

@@ -2,7 +2,6 @@
 ''' Type of the value a cell holds (office:value-type).
 ''' </summary>
 Public Enum odsValueType
-    odsNone = 0
     odsFloat = 1
     odsPercentage = 2
     odsCurrency = 3

@@ -37,7 +37,6 @@ Public Enum ColumnTypeDefinition
     [Double] = 2
     Dbl = 2
     Number = 2
-    Numeric = 2
     [Decimal] = 2
     TypeNumeric = 2
     TypeReal = 2
@@ -101,7 +100,6 @@ End Enum
 ''' </summary>
 Public Enum eTypeSort
     None = 0
-    eTSk_Asc = 1
     eNumerical = 2
     [Integer] = 2
 End Enum
