@@ -35,7 +35,6 @@ Public Class TableViewStyle
         Public Name As String = ""
         Public Caption As String = ""
         Public Width As Integer = 80
-        Public TypeData As enTypeData = enTypeData.Value
     End Class
 
     ''' <summary>

@@ -138,9 +138,6 @@ Partial Public Class Translation
         Public Const M2702 As Message = Message._52702_ErrorUpdatingTheFormatDatabaseParameterForCodes
         Public Const M2714 As Message = Message._52714_ErrorUpdatingLayoutDataBaseParameterForTheReferential
     End Class
-    Public NotInheritable Class Messages
-        Public Const ErrMaybeDisconnected As Message = Message.ErrMaybeDisconnected
-    End Class
     ''' <summary>
     ''' Titles of the undo groups.
     ''' </summary>

@@ -88,12 +88,6 @@ Public Class Columns
     Public Function ContainsKey(ByVal Name As String) As Boolean
         Return IndexOf(Name) >= 0
     End Function
-    ''' <summary>
-    ''' The column of that name in the database, or Nothing.
-    ''' </summary>
-    Public Function FindInDB(ByVal NameInDB As String) As Column
-        Return mList.Find(Function(c) String.Compare(c.NameInDB, NameInDB, StringComparison.OrdinalIgnoreCase) = 0)
-    End Function
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Column
         Get

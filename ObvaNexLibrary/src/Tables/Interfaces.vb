@@ -79,9 +79,6 @@ Public Interface ITable3
     ReadOnly Property AutoResizeCodeFormat2() As Boolean
     ReadOnly Property CodeDelimitation2() As String
     ReadOnly Property CodeFormat2() As String
-    ReadOnly Property AutoResizeCodeFormat3() As Boolean
-    ReadOnly Property CodeDelimitation3() As String
-    ReadOnly Property CodeFormat3() As String
     ReadOnly Property Keys() As KeyDefinition3()
     ReadOnly Property Keys(ByVal Code As String) As KeyDefinition2()
     ReadOnly Property Keys2(ByVal Code2 As String) As KeyDefinition2()

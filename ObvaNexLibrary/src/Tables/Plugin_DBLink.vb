@@ -475,21 +475,6 @@ Public Class Plugin_DBLink3
             Return mCodeFormat2
         End Get
     End Property
-    Public ReadOnly Property AutoResizeCodeFormat3() As Boolean Implements ITable3.AutoResizeCodeFormat3
-        Get
-            Return mAutoResizeCodeFormat3
-        End Get
-    End Property
-    Public ReadOnly Property CodeDelimitation3() As String Implements ITable3.CodeDelimitation3
-        Get
-            Return mCodeDelimitation3
-        End Get
-    End Property
-    Public ReadOnly Property CodeFormat3() As String Implements ITable3.CodeFormat3
-        Get
-            Return mCodeFormat3
-        End Get
-    End Property
 
     Public ReadOnly Property Keys() As KeyDefinition3() Implements ITable3.Keys
         Get
