@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A field of the property dialogs that edit several rows at once, with a box before it that says
 ''' whether the field is to be written (CheckedBox); a change made in the field by the user ticks it.

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A list of rows of another table, one line a code, in the property dialog of an estimated
 ''' specification (its technical specifications, its contractors), with the box that says whether

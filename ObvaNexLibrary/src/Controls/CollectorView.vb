@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.Drawing.Printing
-
 ''' <summary>
 ''' The view of one table in the windows of 017, 018 and 019: the tree of its rows (the library's
 ''' TreeView, GetTreeView) above the preview of the current row (SetPreview). It passes on the

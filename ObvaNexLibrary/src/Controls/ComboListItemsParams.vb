@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A combo box of the elements of a list file (countries.txt, states_xx.txt beside the program):
 ''' one element a line, each field an attribute, e.g. &lt;item code="FR" name="France" /&gt;.

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' Base of the previews a CollectorView shows under its tree (PreviewVAT): it is given the code of
 ''' the current row and reads it (Read). The edit commands of the windows act on the text box of

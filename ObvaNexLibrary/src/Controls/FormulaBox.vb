@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A text box for a quantity formula (see Formula). Value is the result rounded for Unit; a
 ''' variable is the code of another row of the table given to Initialize, and stands for its

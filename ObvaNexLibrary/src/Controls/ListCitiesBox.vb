@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' The list of the cities of a country (cities_xx.txt beside the program, read as
 ''' ComboListItemsParams reads a list: code, name, state) that pops up under the postal code and

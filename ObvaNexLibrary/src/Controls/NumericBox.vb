@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A text box for a number: only digits, one decimal separator (point or comma) and a leading minus
 ''' can be typed or pasted. On leaving, the text is written again in FormatString; Value is the number.

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Xml
-Imports System.Xml.Serialization
-
 ''' <summary>
 ''' The layout of a table's view (its grid: the columns shown, the main and secondary data, a break
 ''' by first level), as the tables keep it (ITable.Layout) and store it as bytes (Save, Open), and

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' A text box for a code format ("00.000"): one "0" a character of a level, Separator between two
 ''' levels. Other characters cannot be typed; changing Separator rewrites the format with it.

@@ -1,5 +1,3 @@
-Imports System.Drawing.Drawing2D
-
 ''' <summary>
 ''' The look of the suite's tool bars: a light gradient behind a tool bar (Tool), a flat band for a
 ''' status bar (Status).

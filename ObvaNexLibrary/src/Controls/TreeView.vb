@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' Shows the rows of a table as a tree: each code hangs under its parent code (the code up to its
 ''' last delimiter). A node shows its code as ShowCode asks and, with ShowTitle, the value of

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The log of messages and errors of a program, kept as an XML file (message.xml beside the
 ''' program): one Message element an entry, with its date and source, appended as it comes.

@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Helpers shared by every part: the codes of the tables, conversions of values, the places of
 ''' the suite (registry key, plug-in folder) and its translator.

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Runtime.CompilerServices
-
 ''' <summary>
 ''' What every plug-in of the suite gives its host: its name and version, its connection, its
 ''' rounding rules and its errors (through SendError and SendErrorEx).

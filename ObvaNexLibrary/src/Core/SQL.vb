@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' The kind of database a table reads or a query is written for (the tables' plug-ins name it
 ''' each in their way; the names of one kind share one value).

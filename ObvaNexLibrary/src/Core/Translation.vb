@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' Gives the text of a message. The texts are read once from Messages.txt, embedded in this
 ''' library: one line a message, "Name=Text", where Name is any name of the message in the

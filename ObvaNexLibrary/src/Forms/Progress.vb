@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' Runs the BackgroundWorkers given to Add while it is shown (ShowDialog), one bar a worker.
 ''' Parallel runs them all at once, else one after the other in the order added (workers that

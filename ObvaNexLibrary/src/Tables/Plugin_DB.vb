@@ -1,5 +1,3 @@
-Imports System.Data.Common
-
 ''' <summary>
 ''' A table over a database connection of the plug-in (MyDefPlugin.Connexion(mIndexConnexion)). Its
 ''' columns are read from the table mNameTable, renamed by mConvertNameColumns; keys, rows, filters

@@ -1,5 +1,3 @@
-Imports System.Data.Common
-
 ''' <summary>
 ''' What the link tables share: rows keyed by several codes (mNameColumnOfCode, mNameColumnOfCode2
 ''' and, for three, mNameColumnOfCode3) in one table of the plug-in's database.
