@@ -1,6 +1,3 @@
-Imports Xunit
-Imports ObvaNex.Library
-
 ''' <summary>The library's controls as the windows of 017, 018 and 019 place and drive them.</summary>
 Public Class ControlsTests
 
@@ -34,7 +31,7 @@ Public Class ControlsTests
         Dim Form As Form = Nothing, Table As WorksInMemory = Nothing
         Dim View As CollectorView = NewView(Form, Table)
         Try
-            Dim Tree As TreeView = View.GetTreeView
+            Dim Tree As ObvaNex.Library.TreeView = View.GetTreeView
             Assert.Equal(2, Tree.Nodes.Count)
             Assert.Equal(2, Tree.Nodes(0).Nodes.Count)
             Assert.Equal("01.02", Tree.Nodes(0).Nodes(1).Name)
@@ -57,7 +54,7 @@ Public Class ControlsTests
         Dim Form As Form = Nothing, Table As WorksInMemory = Nothing
         Dim View As CollectorView = NewView(Form, Table)
         Try
-            Dim Tree As TreeView = View.GetTreeView
+            Dim Tree As ObvaNex.Library.TreeView = View.GetTreeView
             View.SelectedNode = "01.01"
             View.ShowCode = ControlToView.eCodeView.LongCode
             Assert.Equal("01.01 Brick", Tree.Nodes(0).Nodes(0).Text)

@@ -1,9 +1,3 @@
-Imports System.Globalization
-Imports System.Reflection
-Imports System.Reflection.Emit
-Imports ObvaNex.Library
-Imports Xunit
-
 Public Class CoreTests
 
 #Region "Codes"

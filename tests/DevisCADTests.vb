@@ -1,8 +1,3 @@
-Imports System.Reflection
-Imports Microsoft.Win32
-Imports Xunit
-Imports System.Data.Odbc
-
 ''' <summary>
 ''' 005 (the catalogue kept in an Access or SQL Server database) as far as it runs without Jet: the
 ''' catalogue loads it by name, its options kept in the registry, the connection parameters a

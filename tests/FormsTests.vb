@@ -1,8 +1,3 @@
-Imports System.ComponentModel
-Imports System.Windows.Forms
-Imports ObvaNex.Library
-Imports Xunit
-
 ''' <summary>
 ''' The library's dialogs as the windows of the parts use them: shown modally, driven by their
 ''' buttons once shown.

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports Xunit
-Imports ObvaNex.Library
-Imports ObvaNex.Materials
-
 Namespace MaterialsCatalogue
 
     ''' <summary>
@@ -201,7 +195,7 @@ Public Class MaterialsTests
     Private Shared Function NewMaterials() As Materials_Class
         Dim Materials As New Materials_Class
         GetType(Materials_Class).GetField("bHaveDongle", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Materials, CShort(6))
-        GetType(Materials_Class).GetField("mVersion", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Materials, New VersionDefinition(New Version(3, 0, 0, 0)))
+        GetType(Materials_Class).GetField("mVersion", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Materials, New ObvaNex.Materials.VersionDefinition(New Version(3, 0, 0, 0)))
         Return Materials
     End Function
 

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports ObvaNex.Materials
-
 ''' <summary>
 ''' The file-based catalogue plug-ins (001 ARTPRO, 002 ALVOLOR, 006 DeviSOC, 007 Euclide), each
 ''' loaded by its name through Materials_Class on a small file written by the test, the way a

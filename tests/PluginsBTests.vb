@@ -1,6 +1,3 @@
-Imports System.IO
-Imports ObvaNex.Materials
-
 ''' <summary>
 ''' The catalogue plug-ins 004 CODIAL (through the ODBC DSN codial), 011 Progemi, 013 DescWord,
 ''' 014 ArchiTECH.PC LIS and 015 Hercule (Firebird on localhost), each loaded by its name through

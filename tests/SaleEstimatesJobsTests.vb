@@ -1,8 +1,3 @@
-Imports System.Reflection
-Imports Xunit
-Imports ObvaNex.Library
-Imports ObvaNex.SaleEstimates
-
 ''' <summary>
 ''' Jobs of the sale-estimate editor (018) that run without Jet, on tables held in memory: the repair
 ''' of a project (RepairProject), the undo and redo of a change, the conversion of an ODS template
@@ -250,15 +245,15 @@ Public Class SaleEstimatesJobsTests
                                     Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As ITable3 = Nothing) As SaleEstimates_Class
         Dim Sale As New SaleEstimates_Class
         SetField(Sale, "bHaveDongle", CShort(6))
-        SetField(Sale, "mPlugin", New PluginDefine(Sale, New ProjectInMemory))
-        SetField(Sale, "mDimensions", New DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
-        SetField(Sale, "mVATs", New VATsDefinition(Sale, If(VATs, New MemoryTable)))
+        SetField(Sale, "mPlugin", New ObvaNex.SaleEstimates.PluginDefine(Sale, New ProjectInMemory))
+        SetField(Sale, "mDimensions", New ObvaNex.SaleEstimates.DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
+        SetField(Sale, "mVATs", New ObvaNex.SaleEstimates.VATsDefinition(Sale, If(VATs, New MemoryTable)))
         SetField(Sale, "mQuantitative", New QuantitativeDefinition(Sale, If(Quantitative, New MemoryTable)))
-        SetField(Sale, "mArticles", New ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
-        SetField(Sale, "mBuildingContract", New BuildingContractDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mContractors", New ContractorsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mArticles", New ObvaNex.SaleEstimates.ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
+        SetField(Sale, "mBuildingContract", New ObvaNex.SaleEstimates.BuildingContractDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mContractors", New ObvaNex.SaleEstimates.ContractorsDefinition(Sale, New MemoryTable))
         SetField(Sale, "mLocations", New LocationsDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mTechnicalSpecifications", New TechnicalSpecificationsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mTechnicalSpecifications", New ObvaNex.SaleEstimates.TechnicalSpecificationsDefinition(Sale, New MemoryTable))
         SetField(Sale, "mUserParameters", New UserParameters(Sale, New MemoryTable))
         SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
                                                                                         New MemoryLink("CodeContractor"), New MemoryLink("CodeTechnicalSpecification"), QuantitativeLink))

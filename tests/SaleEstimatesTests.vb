@@ -1,7 +1,3 @@
-Imports Xunit
-Imports ObvaNex.Library
-Imports ObvaNex.SaleEstimates
-
 ''' <summary>The sale-estimate editor (018) on tables held in memory: its projects are Access files that Jet opens, which Mono cannot.</summary>
 Public Class SaleEstimatesTests
 
