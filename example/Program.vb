@@ -1,5 +1,3 @@
-Imports ObvaNex.Materials
-
 ''' <summary>
 ''' Does the part of the CAD program that drives the catalogue, and no more: it creates the class,
 ''' passes the licence given on the command line to HardDongle, initializes the catalogue on a
