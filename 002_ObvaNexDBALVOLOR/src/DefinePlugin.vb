@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports Microsoft.Win32
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Plug-in entry for an ALVOLOR library: a folder of fixed-width text files (Fcorp0, Ffam0, Fsfam0
 ''' and Fouvra0 for the works, Fcompo0, Ffamc0 and Fsfamc0 for the articles), whose path is kept

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Options of the ALVOLOR plug-in: the folder of its files, and whether the articles are filed
 ''' under their families. OK stays disabled until a folder is picked.
