@@ -1,14 +1,3 @@
-#Region "Imports"
-
-Imports ObvaNex.Library
-Imports ObvaNex.Library.SQL
-Imports ObvaNex.Library.Translation
-Imports ObvaNex.Library.TableViewStyle
-
-Imports System.Data.Common
-
-#End Region ' Imports
-
 ''' <summary>
 ''' The technical specifications (table TechnicalSpecifications) of the library, as
 ''' BuildingContract: code settings and grid layout as rows of the Parameters table, the code
