@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports Microsoft.Win32
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Plug-in entry for a DeviSOC library: one tab-separated text file, whose path is kept under the
 ''' user's registry key in the value "FileName".
