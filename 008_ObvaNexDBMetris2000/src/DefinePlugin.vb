@@ -1,9 +1,3 @@
-Imports System.Data.OleDb
-Imports System.IO
-Imports System.Reflection
-Imports Microsoft.Win32
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Plug-in entry for a Metris2000 price table: one dBASE file read through Jet OLE DB, whose path
 ''' is kept under the user's registry key in the value "FileName". The connection is opened on the

@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 Public Class Dimensions
     Inherits DimensionsGeneric
     Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean

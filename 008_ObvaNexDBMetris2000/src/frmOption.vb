@@ -1,6 +1,3 @@
-Imports System.Data.OleDb
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Options of the Metris2000 plug-in: the dBASE file of its price table. OK stays disabled until a
 ''' file picked with btChangeFile opens.
