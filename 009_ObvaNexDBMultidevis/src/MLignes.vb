@@ -1,5 +1,3 @@
-Imports System.Data.Common
-
 ''' <summary>
 ''' A line written into the quote by MultiQuoteGenerator: its IdDetail in [Etude] and its unit
 ''' prices (PAU, PRU, PVU), quantities, VAT rate as a multiplier and unit time.
