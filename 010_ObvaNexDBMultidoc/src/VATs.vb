@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' The VAT rates of the Multidoc database (table [TVA], by [Id]); registers itself on the
 ''' DefinePlugin, where Works finds it.
