@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Reads a catalogue exported by ArchiTECH.PC as a .lis file (Works). Read-only; the file is
 ''' chosen in ShowParameters and kept in the registry, or given by a project.
