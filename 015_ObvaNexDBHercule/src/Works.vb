@@ -1,6 +1,3 @@
-Imports ObvaNex.Library
-Imports FirebirdSql.Data.FirebirdClient
-
 ''' <summary>
 ''' Read-only catalogue read once from the table WORKS of the Hercule database (Connexion(0)):
 ''' CODE ("." between levels), TITLE, DESCRIPTION, UNIT and PRICE_PURCHASE. The library's SQL
