@@ -1,6 +1,3 @@
-Imports System.Data.OleDb
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Reads the components of a Herakles database (an Access .mdb, table "B50-Composants") through
 ''' Jet. Read-only; the file is chosen in the options and kept in the registry, or given by a
