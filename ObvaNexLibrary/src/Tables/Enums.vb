@@ -56,8 +56,9 @@ Public Enum ColumnTypeDefinition
     DateTime = 4
     DATE_TIME = 4
     TypeDate = 4
+    ''' <summary>017's ODS import takes every text column (and the RTF of the descriptions) under this name.</summary>
+    Description = 0
     ''' <summary>Long text: rich text (RTF) or a description kept as a blob.</summary>
-    Description = 5
     RFT = 5
     BlobDescription = 5
 End Enum
