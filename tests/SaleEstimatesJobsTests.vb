@@ -1,8 +1,3 @@
-Imports System.Reflection
-Imports Xunit
-Imports ObvaNex.Library
-Imports ObvaNex.SaleEstimates
-
 ''' <summary>
 ''' Jobs of the sale-estimate editor (018) that run without Jet, on tables held in memory: the repair
 ''' of a project (RepairProject), the undo and redo of a change, the conversion of an ODS template
@@ -12,7 +7,7 @@ Public Class SaleEstimatesJobsTests
 
     ''' <summary>A table in memory; each line is "Code;Column=Value;...".</summary>
     Private Class MemoryTable
-        Inherits Plugin_DB_Memory
+        Inherits Library.Plugin_DB_Memory
         Public Sub New(ByVal ParamArray Lines() As String)
             mReadOnly = False
             Initializes(Nothing)
@@ -24,8 +19,8 @@ Public Class SaleEstimatesJobsTests
     End Class
 
     ''' <summary>The values "Column=Value" of Parts from First on, their columns added to Columns.</summary>
-    Private Shared Function RowOf(ByVal Columns As Columns, ByVal Parts() As String, ByVal First As Integer) As Row
-        Dim NewRow As New Row
+    Private Shared Function RowOf(ByVal Columns As Library.Columns, ByVal Parts() As String, ByVal First As Integer) As Library.Row
+        Dim NewRow As New Library.Row
         For i As Integer = First To Parts.Length - 1
             Dim Pair() As String = Parts(i).Split("="c)
             If Columns.IndexOf(Pair(0)) < 0 Then Columns.Add(Pair(0))
@@ -39,8 +34,8 @@ Public Class SaleEstimatesJobsTests
     ''' code, kept under the key "Code|Code2"; each line is "Code;Code2;Column=Value;...".
     ''' </summary>
     Private Class MemoryLink
-        Inherits Plugin_DB_Memory
-        Implements ITable2
+        Inherits Library.Plugin_DB_Memory
+        Implements Library.ITable2
         Private ReadOnly mName2 As String
 
         Public Sub New(ByVal Name2 As String, ByVal ParamArray Lines() As String)
@@ -56,21 +51,21 @@ Public Class SaleEstimatesJobsTests
             Next
         End Sub
 
-        Private Function Links(ByVal Match As Func(Of Row, Boolean)) As List(Of Row)
-            Dim Result As New List(Of Row)
-            For Each Item As Row In mRows.Values
+        Private Function Links(ByVal Match As Func(Of Library.Row, Boolean)) As List(Of Library.Row)
+            Dim Result As New List(Of Library.Row)
+            For Each Item As Library.Row In mRows.Values
                 If Match(Item) Then Result.Add(Item.Clone)
             Next
             Return Result
         End Function
-        Private Function KeyOf(ByVal Item As Row) As KeyDefinition2
-            Return New KeyDefinition2(CStr(Item.Item("Code")), CStr(Item.Item(mName2)))
+        Private Function KeyOf(ByVal Item As Library.Row) As Library.KeyDefinition2
+            Return New Library.KeyDefinition2(CStr(Item.Item("Code")), CStr(Item.Item(mName2)))
         End Function
 
         ''' <summary>A change of a code moves the row to its new key.</summary>
-        Public Overrides Sub Updates(ByRef Filter As FiltersDefinition, ByRef Values As ValuesDefinition)
+        Public Overrides Sub Updates(ByRef Filter As Library.FiltersDefinition, ByRef Values As Library.ValuesDefinition)
             MyBase.Updates(Filter, Values)
-            For Each Item As Row In Links(Function(r) True)
+            For Each Item As Library.Row In Links(Function(r) True)
                 Dim Key As String = CStr(Item.Item("Key"))
                 If Key <> Item.Item("Code") & "|" & Item.Item(mName2) Then
                     mRows.Remove(Key)
@@ -79,101 +74,101 @@ Public Class SaleEstimatesJobsTests
             Next
         End Sub
 
-        Public ReadOnly Property AutoResizeCodeFormat2 As Boolean Implements ITable2.AutoResizeCodeFormat2
+        Public ReadOnly Property AutoResizeCodeFormat2 As Boolean Implements Library.ITable2.AutoResizeCodeFormat2
             Get
                 Return True
             End Get
         End Property
-        Public ReadOnly Property CodeDelimitation2 As String Implements ITable2.CodeDelimitation2
+        Public ReadOnly Property CodeDelimitation2 As String Implements Library.ITable2.CodeDelimitation2
             Get
                 Return "."
             End Get
         End Property
-        Public ReadOnly Property CodeFormat2 As String Implements ITable2.CodeFormat2
+        Public ReadOnly Property CodeFormat2 As String Implements Library.ITable2.CodeFormat2
             Get
                 Return ""
             End Get
         End Property
-        Public Function GetFormatedCode2(ByVal Code2 As String) As String Implements ITable2.GetFormatedCode2
+        Public Function GetFormatedCode2(ByVal Code2 As String) As String Implements Library.ITable2.GetFormatedCode2
             Return Code2
         End Function
-        Public ReadOnly Property AllKeys As KeyDefinition2() Implements ITable2.Keys
+        Public ReadOnly Property AllKeys As Library.KeyDefinition2() Implements Library.ITable2.Keys
             Get
                 Return Links(Function(r) True).ConvertAll(AddressOf KeyOf).ToArray
             End Get
         End Property
-        Public ReadOnly Property KeysOf(ByVal Code As String) As String() Implements ITable2.Keys
+        Public ReadOnly Property KeysOf(ByVal Code As String) As String() Implements Library.ITable2.Keys
             Get
                 Return Links(Function(r) r.Item("Code") = Code).ConvertAll(Function(r) CStr(r.Item(mName2))).ToArray
             End Get
         End Property
-        Public ReadOnly Property Keys2(ByVal Code2 As String) As String() Implements ITable2.Keys2
+        Public ReadOnly Property Keys2(ByVal Code2 As String) As String() Implements Library.ITable2.Keys2
             Get
                 Return Links(Function(r) r.Item(mName2) = Code2).ConvertAll(Function(r) CStr(r.Item("Code"))).ToArray
             End Get
         End Property
-        Public ReadOnly Property KeysBySeparator(ByVal UseSeparator As String) As String() Implements ITable2.KeysBySeparator
+        Public ReadOnly Property KeysBySeparator(ByVal UseSeparator As String) As String() Implements Library.ITable2.KeysBySeparator
             Get
                 Return Links(Function(r) True).ConvertAll(Function(r) r.Item("Code") & UseSeparator & r.Item(mName2)).ToArray
             End Get
         End Property
-        Public Function GetLinks(ByRef Filter As FiltersDefinition) As KeyDefinition2() Implements ITable2.GetKeys
-            Dim Chosen As FiltersDefinition = Filter
+        Public Function GetLinks(ByRef Filter As Library.FiltersDefinition) As Library.KeyDefinition2() Implements Library.ITable2.GetKeys
+            Dim Chosen As Library.FiltersDefinition = Filter
             Return Links(Function(r) Chosen Is Nothing OrElse Chosen.IsMatch(r)).ConvertAll(AddressOf KeyOf).ToArray
         End Function
-        Public ReadOnly Property Link(ByVal Code As String, ByVal Code2 As String) As Row Implements ITable2.Rows
+        Public ReadOnly Property Link(ByVal Code As String, ByVal Code2 As String) As Library.Row Implements Library.ITable2.Rows
             Get
                 Return Rows(Code & "|" & Code2)
             End Get
         End Property
-        Public ReadOnly Property LinkValue(ByVal Code As String, ByVal Code2 As String, ByVal NameOfColumn As String) As Object Implements ITable2.Rows
+        Public ReadOnly Property LinkValue(ByVal Code As String, ByVal Code2 As String, ByVal NameOfColumn As String) As Object Implements Library.ITable2.Rows
             Get
                 Return Rows(Code & "|" & Code2, NameOfColumn)
             End Get
         End Property
-        Public ReadOnly Property RowsAllForCode(ByVal Code As String) As Row() Implements ITable2.RowsAllForCode
+        Public ReadOnly Property RowsAllForCode(ByVal Code As String) As Library.Row() Implements Library.ITable2.RowsAllForCode
             Get
                 Return Links(Function(r) r.Item("Code") = Code).ToArray
             End Get
         End Property
-        Public ReadOnly Property RowsAllForCode2(ByVal Code2 As String) As Row() Implements ITable2.RowsAllForCode2
+        Public ReadOnly Property RowsAllForCode2(ByVal Code2 As String) As Library.Row() Implements Library.ITable2.RowsAllForCode2
             Get
                 Return Links(Function(r) r.Item(mName2) = Code2).ToArray
             End Get
         End Property
-        Public ReadOnly Property RowsCountForCode(ByVal Code As String) As Integer Implements ITable2.RowsCountForCode
+        Public ReadOnly Property RowsCountForCode(ByVal Code As String) As Integer Implements Library.ITable2.RowsCountForCode
             Get
                 Return RowsAllForCode(Code).Length
             End Get
         End Property
-        Public ReadOnly Property RowsCountForCode2(ByVal Code2 As String) As Integer Implements ITable2.RowsCountForCode2
+        Public ReadOnly Property RowsCountForCode2(ByVal Code2 As String) As Integer Implements Library.ITable2.RowsCountForCode2
             Get
                 Return RowsAllForCode2(Code2).Length
             End Get
         End Property
-        Public Sub AddCopies(ByRef Codes As CopyDefinition) Implements ITable2.Add
+        Public Sub AddCopies(ByRef Codes As Library.CopyDefinition) Implements Library.ITable2.Add
             Throw New NotSupportedException
         End Sub
-        Public Sub AddLink(ByVal Code As String, ByVal Code2 As String, Optional ByRef Row As Row = Nothing) Implements ITable2.Add
-            Dim NewRow As Row = If(Row Is Nothing, New Row, Row.Clone)
+        Public Sub AddLink(ByVal Code As String, ByVal Code2 As String, Optional ByRef Row As Library.Row = Nothing) Implements Library.ITable2.Add
+            Dim NewRow As Library.Row = If(Row Is Nothing, New Library.Row, Row.Clone)
             NewRow.Item("Code") = Code
             NewRow.Item(mName2) = Code2
             Add(Code & "|" & Code2, NewRow)
         End Sub
-        Public Sub AddCopies2(ByRef Codes2 As CopyDefinition) Implements ITable2.Add2
+        Public Sub AddCopies2(ByRef Codes2 As Library.CopyDefinition) Implements Library.ITable2.Add2
             Throw New NotSupportedException
         End Sub
-        Public Sub RemoveLink(ByVal CodeCode2 As KeyDefinition2) Implements ITable2.Remove
+        Public Sub RemoveLink(ByVal CodeCode2 As Library.KeyDefinition2) Implements Library.ITable2.Remove
             Remove(New String() {CodeCode2.Code & "|" & CodeCode2.Code2})
         End Sub
-        Public Sub Remove2(ByRef Code2() As String) Implements ITable2.Remove2
+        Public Sub Remove2(ByRef Code2() As String) Implements Library.ITable2.Remove2
             Dim Codes As String() = Code2
             Remove(Links(Function(r) Array.IndexOf(Codes, r.Item(mName2)) >= 0).ConvertAll(Function(r) CStr(r.Item("Key"))).ToArray)
         End Sub
-        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByRef Values As ValuesDefinition) Implements ITable2.Update
+        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByRef Values As Library.ValuesDefinition) Implements Library.ITable2.Update
             Update(Code & "|" & Code2, Values)
         End Sub
-        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByVal NamOfColumn As String, ByVal Value As Object) Implements ITable2.Update
+        Public Sub UpdateLink(ByVal Code As String, ByVal Code2 As String, ByVal NamOfColumn As String, ByVal Value As Object) Implements Library.ITable2.Update
             Update(Code & "|" & Code2, NamOfColumn, Value)
         End Sub
     End Class
@@ -183,63 +178,63 @@ Public Class SaleEstimatesJobsTests
     ''' open): its rounding (2 decimals) and no transactions.
     ''' </summary>
     Private Class ProjectInMemory
-        Implements IDefinePluginProject
-        Public Event SendError(ByVal Name As String, ByVal Message As String) Implements IDefinePlugin.SendError
-        Public Event SendErrorEx(ByVal Name As String, ByRef Ex As Exception) Implements IDefinePlugin.SendErrorEx
-        Public ReadOnly Property Name As String = "Project in memory" Implements IDefinePlugin.Name
-        Public ReadOnly Property Description As String = "" Implements IDefinePlugin.Description
-        Public ReadOnly Property Version As Version = New Version(1, 0) Implements IDefinePlugin.Version
-        Public ReadOnly Property VersionLibrary As Integer = 41 Implements IDefinePlugin.VersionLibrary
-        Public ReadOnly Property Logo As Drawing.Image = Nothing Implements IDefinePlugin.Logo
-        Public ReadOnly Property FileName As String = "" Implements IDefinePlugin.FileName
-        Public ReadOnly Property PathInRegistry As String = "" Implements IDefinePlugin.PathInRegistry
-        Public ReadOnly Property Connexion(ByVal Index As Integer) As Object Implements IDefinePlugin.Connexion
+        Implements Library.IDefinePluginProject
+        Public Event SendError(ByVal Name As String, ByVal Message As String) Implements Library.IDefinePlugin.SendError
+        Public Event SendErrorEx(ByVal Name As String, ByRef Ex As Exception) Implements Library.IDefinePlugin.SendErrorEx
+        Public ReadOnly Property Name As String = "Project in memory" Implements Library.IDefinePlugin.Name
+        Public ReadOnly Property Description As String = "" Implements Library.IDefinePlugin.Description
+        Public ReadOnly Property Version As Version = New Version(1, 0) Implements Library.IDefinePlugin.Version
+        Public ReadOnly Property VersionLibrary As Integer = 41 Implements Library.IDefinePlugin.VersionLibrary
+        Public ReadOnly Property Logo As Drawing.Image = Nothing Implements Library.IDefinePlugin.Logo
+        Public ReadOnly Property FileName As String = "" Implements Library.IDefinePlugin.FileName
+        Public ReadOnly Property PathInRegistry As String = "" Implements Library.IDefinePlugin.PathInRegistry
+        Public ReadOnly Property Connexion(ByVal Index As Integer) As Object Implements Library.IDefinePlugin.Connexion
             Get
                 Return Nothing
             End Get
         End Property
-        Public ReadOnly Property ArroundPrice As Integer = 2 Implements IDefinePlugin.ArroundPrice
-        Public ReadOnly Property ArroundQuantity As Integer = 2 Implements IDefinePlugin.ArroundQuantity
-        Public ReadOnly Property ArroundRate As Integer = 2 Implements IDefinePlugin.ArroundRate
-        Public ReadOnly Property SymbolePrice As String = "" Implements IDefinePlugin.SymbolePrice
-        Public ReadOnly Property IsInitialized As Boolean = True Implements IDefinePlugin.IsInitialized
-        Public ReadOnly Property [ReadOnly] As Boolean = False Implements IDefinePlugin.ReadOnly
-        Public ReadOnly Property MultiThread As Boolean = True Implements IDefinePlugin.MultiThread
-        Public ReadOnly Property ImportLinkAfterTable As Boolean = True Implements IDefinePlugin.ImportLinkAfterTable
-        Public ReadOnly Property IsTemplate As Boolean = False Implements IDefinePluginProject.IsTemplate
-        Public ReadOnly Property IsTransactionable As Boolean = False Implements IDefinePluginProject.IsTransactionable
-        Public ReadOnly Property TransactionStarted As Boolean = False Implements IDefinePluginProject.TransactionStarted
-        Public Sub SetReadOnly(ByVal value As Boolean) Implements IDefinePlugin.SetReadOnly
+        Public ReadOnly Property ArroundPrice As Integer = 2 Implements Library.IDefinePlugin.ArroundPrice
+        Public ReadOnly Property ArroundQuantity As Integer = 2 Implements Library.IDefinePlugin.ArroundQuantity
+        Public ReadOnly Property ArroundRate As Integer = 2 Implements Library.IDefinePlugin.ArroundRate
+        Public ReadOnly Property SymbolePrice As String = "" Implements Library.IDefinePlugin.SymbolePrice
+        Public ReadOnly Property IsInitialized As Boolean = True Implements Library.IDefinePlugin.IsInitialized
+        Public ReadOnly Property [ReadOnly] As Boolean = False Implements Library.IDefinePlugin.ReadOnly
+        Public ReadOnly Property MultiThread As Boolean = True Implements Library.IDefinePlugin.MultiThread
+        Public ReadOnly Property ImportLinkAfterTable As Boolean = True Implements Library.IDefinePlugin.ImportLinkAfterTable
+        Public ReadOnly Property IsTemplate As Boolean = False Implements Library.IDefinePluginProject.IsTemplate
+        Public ReadOnly Property IsTransactionable As Boolean = False Implements Library.IDefinePluginProject.IsTransactionable
+        Public ReadOnly Property TransactionStarted As Boolean = False Implements Library.IDefinePluginProject.TransactionStarted
+        Public Sub SetReadOnly(ByVal value As Boolean) Implements Library.IDefinePlugin.SetReadOnly
         End Sub
-        Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
+        Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements Library.IDefinePlugin.ShowParameters
             Return False
         End Function
-        Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
+        Public Sub VerificationAndCompact() Implements Library.IDefinePlugin.VerificationAndCompact
         End Sub
-        Public Sub Close() Implements IDefinePlugin.Close
+        Public Sub Close() Implements Library.IDefinePlugin.Close
         End Sub
-        Public Sub NewProject(ByVal TemporaryFileName As String) Implements IDefinePluginProject.NewProject
+        Public Sub NewProject(ByVal TemporaryFileName As String) Implements Library.IDefinePluginProject.NewProject
         End Sub
-        Public Sub Open(ByVal FileName As String) Implements IDefinePluginProject.Open
+        Public Sub Open(ByVal FileName As String) Implements Library.IDefinePluginProject.Open
         End Sub
-        Public Sub Save() Implements IDefinePluginProject.Save
+        Public Sub Save() Implements Library.IDefinePluginProject.Save
         End Sub
-        Public Sub StartTransaction() Implements IDefinePluginProject.StartTransaction
+        Public Sub StartTransaction() Implements Library.IDefinePluginProject.StartTransaction
         End Sub
-        Public Sub EndTransaction() Implements IDefinePluginProject.EndTransaction
+        Public Sub EndTransaction() Implements Library.IDefinePluginProject.EndTransaction
         End Sub
-        Public Sub CancelTransaction() Implements IDefinePluginProject.CancelTransaction
+        Public Sub CancelTransaction() Implements Library.IDefinePluginProject.CancelTransaction
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 
-    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+    Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
 
     ''' <summary>Sets a private field of the editor, through its WithEvents property where it has one.</summary>
-    Private Shared Sub SetField(ByVal Sale As SaleEstimates_Class, ByVal Name As String, ByVal Value As Object)
-        Dim WithEventsField As PropertyInfo = GetType(SaleEstimates_Class).GetProperty(Name, Flags)
-        If WithEventsField IsNot Nothing Then WithEventsField.SetValue(Sale, Value) Else GetType(SaleEstimates_Class).GetField(Name, Flags).SetValue(Sale, Value)
+    Private Shared Sub SetField(ByVal Sale As SaleEstimates.SaleEstimates_Class, ByVal Name As String, ByVal Value As Object)
+        Dim WithEventsField As Reflection.PropertyInfo = GetType(SaleEstimates.SaleEstimates_Class).GetProperty(Name, Flags)
+        If WithEventsField IsNot Nothing Then WithEventsField.SetValue(Sale, Value) Else GetType(SaleEstimates.SaleEstimates_Class).GetField(Name, Flags).SetValue(Sale, Value)
     End Sub
 
     ''' <summary>
@@ -247,111 +242,111 @@ Public Class SaleEstimatesJobsTests
     ''' link to the quantities (three codes) is the library's, read only (no row), or none.
     ''' </summary>
     Private Shared Function NewSale(ByVal Estimate As MemoryTable, Optional ByVal Quantitative As MemoryTable = Nothing,
-                                    Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As ITable3 = Nothing) As SaleEstimates_Class
-        Dim Sale As New SaleEstimates_Class
+                                    Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As Library.ITable3 = Nothing) As SaleEstimates.SaleEstimates_Class
+        Dim Sale As New SaleEstimates.SaleEstimates_Class
         SetField(Sale, "bHaveDongle", CShort(6))
-        SetField(Sale, "mPlugin", New PluginDefine(Sale, New ProjectInMemory))
-        SetField(Sale, "mDimensions", New DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
-        SetField(Sale, "mVATs", New VATsDefinition(Sale, If(VATs, New MemoryTable)))
-        SetField(Sale, "mQuantitative", New QuantitativeDefinition(Sale, If(Quantitative, New MemoryTable)))
-        SetField(Sale, "mArticles", New ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
-        SetField(Sale, "mBuildingContract", New BuildingContractDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mContractors", New ContractorsDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mLocations", New LocationsDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mTechnicalSpecifications", New TechnicalSpecificationsDefinition(Sale, New MemoryTable))
-        SetField(Sale, "mUserParameters", New UserParameters(Sale, New MemoryTable))
-        SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
+        SetField(Sale, "mPlugin", New SaleEstimates.PluginDefine(Sale, New ProjectInMemory))
+        SetField(Sale, "mDimensions", New SaleEstimates.DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
+        SetField(Sale, "mVATs", New SaleEstimates.VATsDefinition(Sale, If(VATs, New MemoryTable)))
+        SetField(Sale, "mQuantitative", New SaleEstimates.QuantitativeDefinition(Sale, If(Quantitative, New MemoryTable)))
+        SetField(Sale, "mArticles", New SaleEstimates.ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
+        SetField(Sale, "mBuildingContract", New SaleEstimates.BuildingContractDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mContractors", New SaleEstimates.ContractorsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mLocations", New SaleEstimates.LocationsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mTechnicalSpecifications", New SaleEstimates.TechnicalSpecificationsDefinition(Sale, New MemoryTable))
+        SetField(Sale, "mUserParameters", New SaleEstimates.UserParameters(Sale, New MemoryTable))
+        SetField(Sale, "mEstimatedSpecifications", New SaleEstimates.EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
                                                                                         New MemoryLink("CodeContractor"), New MemoryLink("CodeTechnicalSpecification"), QuantitativeLink))
-        SetField(Sale, "mGeneralities", New GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Code=1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
+        SetField(Sale, "mGeneralities", New SaleEstimates.GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Code=1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
                                                                    If(Batch, New MemoryLink("CodeVAT")), New MemoryTable, New MemoryTable, New MemoryTable, New MemoryTable))
         Return Sale
     End Function
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub RepairProject_WorksOutTheQuantitiesFormulas_ThenThePricesOfEachBatch()
         Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=2*3;Unit=m2", "B;Calculate=True;Formula=[A]+1;Unit=m2", "C;Calculate=False;Formula=9;Unit=m2;Quantity=5")
         Dim Estimate As New MemoryTable("01;Title=Walls",
                                         "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_RateFG=10;Price_RateBen=20;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
         Dim Batch As New MemoryLink("CodeVAT")
-        Using Sale As SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Plugin_DBLink3)
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Library.Plugin_DBLink3)
             Answering(Sub() Sale.Generalities.Refresh(False))
-            Assert.Empty(Messages)
+            Xunit.Assert.Empty(Messages)
 
             ' The quantities: a formula reads the quantity of another code; a code not calculated keeps its own.
-            Assert.Equal(6.0, CDbl(Quantitative.Rows("A", "Quantity")))
-            Assert.Equal(7.0, CDbl(Quantitative.Rows("B", "Quantity")))
-            Assert.Equal("6+1", Quantitative.Rows("B", "Formula2"))
-            Assert.Equal("5", Quantitative.Rows("C", "Quantity"))
+            Xunit.Assert.Equal(6.0, CDbl(Quantitative.Rows("A", "Quantity")))
+            Xunit.Assert.Equal(7.0, CDbl(Quantitative.Rows("B", "Quantity")))
+            Xunit.Assert.Equal("6+1", Quantitative.Rows("B", "Formula2"))
+            Xunit.Assert.Equal("5", Quantitative.Rows("C", "Quantity"))
 
             ' The work: 10 purchased, 10 % of charges (11), 20 % of profit (13.2) for 4 m2, VAT 20 %.
-            Assert.Equal(13.2, CDbl(Estimate.Rows("01.01", "Price_Unit")), 6)
-            Assert.Equal(52.8, CDbl(Estimate.Rows("01.01", "Price_Total")), 6)
-            Assert.Equal(63.36, CDbl(Estimate.Rows("01.01", "Price_TotalTTC")), 6)
+            Xunit.Assert.Equal(13.2, CDbl(Estimate.Rows("01.01", "Price_Unit")), 6)
+            Xunit.Assert.Equal(52.8, CDbl(Estimate.Rows("01.01", "Price_Total")), 6)
+            Xunit.Assert.Equal(63.36, CDbl(Estimate.Rows("01.01", "Price_TotalTTC")), 6)
             ' The batch totals its works, on its line and in its row of the VAT.
-            Assert.Equal(52.8, CDbl(Estimate.Rows("01", "Price_Total")), 6)
-            Assert.Equal(1.0, CDbl(Estimate.Rows("01", "Quantity_Total")))
-            Assert.Equal(52.8, CDbl(Batch.LinkValue("01", "1", "Total")), 6)
-            Assert.Equal(63.36, CDbl(Batch.LinkValue("01", "1", "TotalTTC")), 6)
+            Xunit.Assert.Equal(52.8, CDbl(Estimate.Rows("01", "Price_Total")), 6)
+            Xunit.Assert.Equal(1.0, CDbl(Estimate.Rows("01", "Quantity_Total")))
+            Xunit.Assert.Equal(52.8, CDbl(Batch.LinkValue("01", "1", "Total")), 6)
+            Xunit.Assert.Equal(63.36, CDbl(Batch.LinkValue("01", "1", "TotalTTC")), 6)
         End Using
     End Sub
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub RepairProject_StopsWithAMessage_AtAFormulaOfAnUnknownCode_OrAWorkerThatFails()
         ' A formula reading a code the quantities don't hold: the repair stops before the batches.
         Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=[Z]*2;Unit=m2")
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
-        Using Sale As SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Nothing, New Plugin_DBLink3)
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Nothing, New Library.Plugin_DBLink3)
             Answering(Sub() Sale.Generalities.Refresh(False))
-            Assert.Single(Messages)
-            Assert.Null(Estimate.Rows("01.01", "Price_Total"))
+            Xunit.Assert.Single(Messages)
+            Xunit.Assert.Null(Estimate.Rows("01.01", "Price_Total"))
         End Using
 
         ' A work whose VAT code is no number: its batch's worker fails, and the repair with it.
         Estimate = New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Unit=m2;Price_CodeVAT=x;BuildingContract_CodeEnd=1")
-        Using Sale As SaleEstimates_Class = NewSale(Estimate, Nothing, New MemoryTable("1;Rate=20"), Nothing, New Plugin_DBLink3)
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, Nothing, New MemoryTable("1;Rate=20"), Nothing, New Library.Plugin_DBLink3)
             Answering(Sub() Sale.Generalities.Refresh(False))
-            Assert.Single(Messages)
-            Assert.Null(Estimate.Rows("01", "Price_Total"))
+            Xunit.Assert.Single(Messages)
+            Xunit.Assert.Null(Estimate.Rows("01", "Price_Total"))
         End Using
     End Sub
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub Undo_GivesBackTheCodeOfARenamedBatch_AndRedoRenamesItAgain()
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")
-        Using Sale As SaleEstimates_Class = NewSale(Estimate)
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate)
             ' What the window does for a change: a group of the history, then the change.
-            GetType(Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"Renaming"})
+            GetType(SaleEstimates.Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"Renaming"})
             Sale.EstimatedSpecifications.ChangeCode("01", "03")
-            Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
+            Xunit.Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
 
             Sale.Undo.Undo()
-            Assert.Equal(New String() {"01", "01.01", "02"}, Estimate.Keys)
-            Assert.Equal("Brick wall", Estimate.Rows("01.01", "Title"))
-            Assert.Equal(0, Sale.Undo.Undo_s.Count)
-            Assert.Equal(1, Sale.Undo.Redo_s.Count)
+            Xunit.Assert.Equal(New String() {"01", "01.01", "02"}, Estimate.Keys)
+            Xunit.Assert.Equal("Brick wall", Estimate.Rows("01.01", "Title"))
+            Xunit.Assert.Equal(0, Sale.Undo.Undo_s.Count)
+            Xunit.Assert.Equal(1, Sale.Undo.Redo_s.Count)
 
             Sale.Undo.Redo()
-            Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
-            Assert.Equal(1, Sale.Undo.Undo_s.Count)
-            Assert.Equal(0, Sale.Undo.Redo_s.Count)
+            Xunit.Assert.Equal(New String() {"02", "03", "03.01"}, Estimate.Keys)
+            Xunit.Assert.Equal(1, Sale.Undo.Undo_s.Count)
+            Xunit.Assert.Equal(0, Sale.Undo.Redo_s.Count)
         End Using
     End Sub
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub Undo_GivesBackTheLinesOfAChangedVAT_AndRedoGivesTheNewPricesAgain()
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Price_Unit=100;Price_CodeVAT=1;Price_UnitVAT=20;Price_UnitTTC=120")
-        Using Sale As SaleEstimates_Class = NewSale(Estimate, VATs:=New MemoryTable("1;Rate=20"))
-            GetType(Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"VAT"})
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, VATs:=New MemoryTable("1;Rate=20"))
+            GetType(SaleEstimates.Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"VAT"})
             Sale.VATs.Item(1).Rate = 10
-            Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+            Xunit.Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
 
             ' The line is written back as it was, and the line as it is goes to the redo.
             Sale.Undo.Undo()
-            Assert.Equal(120.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
-            Assert.Equal(20.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
+            Xunit.Assert.Equal(120.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+            Xunit.Assert.Equal(20.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
             Sale.Undo.Redo()
-            Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
-            Assert.Equal(10.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
+            Xunit.Assert.Equal(110.0, CDbl(Estimate.Rows("01.01", "Price_UnitTTC")))
+            Xunit.Assert.Equal(10.0, CDbl(Estimate.Rows("01.01", "Price_UnitVAT")))
         End Using
     End Sub
 
@@ -364,7 +359,7 @@ Public Class SaleEstimatesJobsTests
     ''' </summary>
     Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-            If Not Form.Modal OrElse Not Form.Visible OrElse TypeOf Form Is Progress Then Continue For
+            If Not Form.Modal OrElse Not Form.Visible OrElse TypeOf Form Is Library.Progress Then Continue For
             If Form.AcceptButton Is Nothing OrElse Form.GetType.Name.Contains("MessageBox") Then Messages.Add(Form.Text) : Form.Close() : Exit For
             For Each OpenIt As Windows.Forms.CheckBox In Form.Controls.Find("chkOpenIt", True)
                 OpenIt.Checked = False
@@ -413,60 +408,60 @@ Public Class SaleEstimatesJobsTests
         Return FileName
     End Function
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub OdsGenerator_ConvertsATemplateOfThePreviousVersion_AndKeepsItForTheNextTime()
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates.SaleEstimates_Class.RegKey)
             Key.SetValue("frmODS_Template", WriteTemplateV2(Folder))
         End Using
-        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall")), Generator As New gn_ODS
-            Answering(Sub() Assert.True(Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall")), Generator As New SaleEstimates.gn_ODS
+            Answering(Sub() Xunit.Assert.True(Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
         End Using
 
         ' The converted template is saved beside the old one, under the date, and chosen for the next time.
         Dim Converted As String = IO.Path.Combine(Folder, "Model_" & Now.ToString("yyyy_MM_dd") & ".ods")
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SaleEstimates_Class.RegKey)
-            Assert.Equal(Converted, Key.GetValue("frmODS_Template"))
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SaleEstimates.SaleEstimates_Class.RegKey)
+            Xunit.Assert.Equal(Converted, Key.GetValue("frmODS_Template"))
         End Using
-        Using Template As New odsDocument
+        Using Template As New Library.odsDocument
             Template.Initialize(Converted)
-            Assert.True(Template.WorkSheets.Contains("Template"))
+            Xunit.Assert.True(Template.WorkSheets.Contains("Template"))
             ' The cells take the names of this version; the end of the table is no longer marked.
-            Assert.Equal(New String() {"Project_Name", "ElementStart", "Code", "Title"}, Template.WorkSheets.NamedCellules.Keys)
+            Xunit.Assert.Equal(New String() {"Project_Name", "ElementStart", "Code", "Title"}, Template.WorkSheets.NamedCellules.Keys)
             ' Its parameters: version 3, the works of the estimate as the first table, no second one,
             ' then the legend of the tables, each name with its number.
-            Dim Parameters As odsWorkSheet = Template.WorkSheets.WorkSheet("Parameters")
-            Assert.Equal("3", Parameters.Cellule(1, 2).Value)
-            Assert.Equal("0", Parameters.Cellule(2, 2).Value)
-            Assert.Equal("-1", Parameters.Cellule(3, 2).Value)
-            Dim Names As String() = TableOfSaleEstimates.ToString
-            For Table As Integer = TableOfSaleEstimates.Name.EstimatedSpecifications To TableOfSaleEstimates.Name.UserParameters
-                Assert.Equal(Names(Table) & " = ", Parameters.Cellule(3 + Table, 4).Value)
-                Assert.Equal(CStr(Table), Parameters.Cellule(3 + Table, 5).Value)
+            Dim Parameters As Library.odsWorkSheet = Template.WorkSheets.WorkSheet("Parameters")
+            Xunit.Assert.Equal("3", Parameters.Cellule(1, 2).Value)
+            Xunit.Assert.Equal("0", Parameters.Cellule(2, 2).Value)
+            Xunit.Assert.Equal("-1", Parameters.Cellule(3, 2).Value)
+            Dim Names As String() = SaleEstimates.TableOfSaleEstimates.ToString
+            For Table As Integer = SaleEstimates.TableOfSaleEstimates.Name.EstimatedSpecifications To SaleEstimates.TableOfSaleEstimates.Name.UserParameters
+                Xunit.Assert.Equal(Names(Table) & " = ", Parameters.Cellule(3 + Table, 4).Value)
+                Xunit.Assert.Equal(CStr(Table), Parameters.Cellule(3 + Table, 5).Value)
             Next
         End Using
         IO.Directory.Delete(Folder, True)
     End Sub
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub OdsGenerator_RefusesATemplateOfThePreviousVersion_WithoutItsModeleSheet()
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates.SaleEstimates_Class.RegKey)
             Key.SetValue("frmODS_Template", WriteTemplateV2(Folder, "Sheet1"))
         End Using
-        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls")), Generator As New gn_ODS
-            Dim Refused As ExceptionTranslated = Nothing
-            Answering(Sub() Refused = Assert.Throws(Of ExceptionTranslated)(Function() Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
-            Assert.Equal(Translation.Message.FileIsIncompatible, Refused.Data("IDTranslation"))
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls")), Generator As New SaleEstimates.gn_ODS
+            Dim Refused As Library.ExceptionTranslated = Nothing
+            Answering(Sub() Refused = Xunit.Assert.Throws(Of Library.ExceptionTranslated)(Function() Generator.Initialize(Sale, IO.Path.Combine(Folder, "Estimate.ods"))))
+            Xunit.Assert.Equal(Library.Translation.Message.FileIsIncompatible, Refused.Data("IDTranslation"))
         End Using
         ' Nothing is written.
-        Assert.Single(IO.Directory.GetFiles(Folder))
+        Xunit.Assert.Single(IO.Directory.GetFiles(Folder))
         IO.Directory.Delete(Folder, True)
     End Sub
 
-    <Fact>
+    <Xunit.Fact>
     Public Sub OdsGenerator_WritesEachLineOfTheEstimate_OnARowOfTheTemplate()
         Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
@@ -489,10 +484,10 @@ Public Class SaleEstimatesJobsTests
             Zip.AddEntry("styles.xml", "<office:document-styles " & Ns & "><office:styles><style:style style:name=""Default"" style:family=""table-cell""/></office:styles></office:document-styles>")
             Zip.Save(TemplateFile)
         End Using
-        Using Template As New odsDocument
+        Using Template As New Library.odsDocument
             Template.Initialize(TemplateFile)
             With Template.WorkSheets.WorkSheet("Parameters")
-                For Each Parameter As Integer() In {({1, 3}), ({2, TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, -1}), ({4, -1}), ({23, -1}), ({24, 0})}
+                For Each Parameter As Integer() In {({1, 3}), ({2, SaleEstimates.TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, -1}), ({4, -1}), ({23, -1}), ({24, 0})}
                     .Cellule(Parameter(0), 2).SetValueFloat(Parameter(1))
                 Next
                 For Row As Integer = 7 To 20
@@ -501,29 +496,29 @@ Public Class SaleEstimatesJobsTests
             End With
             Template.SaveAs(TemplateFile)
         End Using
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates.SaleEstimates_Class.RegKey)
             Key.SetValue("frmODS_Template", TemplateFile)
         End Using
 
         Dim OutputFile As String = IO.Path.Combine(Folder, "Estimate.ods")
-        Using Sale As SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")), Generator As New gn_ODS
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")), Generator As New SaleEstimates.gn_ODS
             Answering(Sub()
-                          Assert.True(Generator.Initialize(Sale, OutputFile))
+                          Xunit.Assert.True(Generator.Initialize(Sale, OutputFile))
                           Generator.Generate()
                       End Sub)
-            Assert.Empty(Messages)
+            Xunit.Assert.Empty(Messages)
         End Using
 
-        Using Result As New odsDocument
+        Using Result As New Library.odsDocument
             Result.Initialize(OutputFile)
-            Dim Rows As odsRows = Result.WorkSheets.WorkSheet("Result").Rows
+            Dim Rows As Library.odsRows = Result.WorkSheets.WorkSheet("Result").Rows
             Dim Lines As New List(Of String)
             For Position As Integer = 1 To Rows.Count
                 Lines.Add(Rows.RowPosition(Position).Cellules.CellulePosition(1).Value & " " & Rows.RowPosition(Position).Cellules.CellulePosition(2).Value)
             Next
             ' Each batch is written by its own worker on a copy of the template, then the copies
             ' are put one after the other.
-            Assert.Equal(New String() {"Estimate ", "01 Walls", "01.01 Brick wall", "End ", "Estimate ", "02 Roof", "End "}, Lines)
+            Xunit.Assert.Equal(New String() {"Estimate ", "01 Walls", "01.01 Brick wall", "End ", "Estimate ", "02 Roof", "End "}, Lines)
         End Using
         IO.Directory.Delete(Folder, True)
     End Sub
