@@ -242,20 +242,21 @@ Public Class SaleEstimatesJobsTests
     ''' link to the quantities (three codes) is the library's, read only (no row), or none.
     ''' </summary>
     Private Shared Function NewSale(ByVal Estimate As MemoryTable, Optional ByVal Quantitative As MemoryTable = Nothing,
-                                    Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As Library.ITable3 = Nothing) As SaleEstimates.SaleEstimates_Class
+                                    Optional ByVal VATs As MemoryTable = Nothing, Optional ByVal Batch As MemoryLink = Nothing, Optional ByVal QuantitativeLink As Library.ITable3 = Nothing,
+                                    Optional ByVal Articles As MemoryTable = Nothing, Optional ByVal ArticlesLink As MemoryLink = Nothing) As SaleEstimates.SaleEstimates_Class
         Dim Sale As New SaleEstimates.SaleEstimates_Class
         SetField(Sale, "bHaveDongle", CShort(6))
         SetField(Sale, "mPlugin", New SaleEstimates.PluginDefine(Sale, New ProjectInMemory))
         SetField(Sale, "mDimensions", New SaleEstimates.DimensionsDefinition(Sale, New MemoryTable("SURF;Title=Surface", "SURF.M2;Unit=m2")))
         SetField(Sale, "mVATs", New SaleEstimates.VATsDefinition(Sale, If(VATs, New MemoryTable)))
         SetField(Sale, "mQuantitative", New SaleEstimates.QuantitativeDefinition(Sale, If(Quantitative, New MemoryTable)))
-        SetField(Sale, "mArticles", New SaleEstimates.ArticlesDefinition(Sale, New MemoryTable, New MemoryLink("CodeContractor")))
+        SetField(Sale, "mArticles", New SaleEstimates.ArticlesDefinition(Sale, If(Articles, New MemoryTable), New MemoryLink("CodeContractor")))
         SetField(Sale, "mBuildingContract", New SaleEstimates.BuildingContractDefinition(Sale, New MemoryTable))
         SetField(Sale, "mContractors", New SaleEstimates.ContractorsDefinition(Sale, New MemoryTable))
         SetField(Sale, "mLocations", New SaleEstimates.LocationsDefinition(Sale, New MemoryTable))
         SetField(Sale, "mTechnicalSpecifications", New SaleEstimates.TechnicalSpecificationsDefinition(Sale, New MemoryTable))
         SetField(Sale, "mUserParameters", New SaleEstimates.UserParameters(Sale, New MemoryTable))
-        SetField(Sale, "mEstimatedSpecifications", New SaleEstimates.EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), New MemoryLink("CodeArticle"),
+        SetField(Sale, "mEstimatedSpecifications", New SaleEstimates.EstimatedSpecificationsDefinition(Sale, Estimate, New MemoryLink("CodeWork"), If(ArticlesLink, New MemoryLink("CodeArticle")),
                                                                                         New MemoryLink("CodeContractor"), New MemoryLink("CodeTechnicalSpecification"), QuantitativeLink))
         SetField(Sale, "mGeneralities", New SaleEstimates.GeneralitiesDefinition(Sale, New MemoryTable("1;Project_Code=1;Project_Name=House"), New MemoryLink("CodeVAT"), New MemoryLink("CodeVAT"),
                                                                    If(Batch, New MemoryLink("CodeVAT")), New MemoryTable, New MemoryTable, New MemoryTable, New MemoryTable))
@@ -263,12 +264,15 @@ Public Class SaleEstimatesJobsTests
     End Function
 
     <Xunit.Fact>
-    Public Sub RepairProject_WorksOutTheQuantitiesFormulas_ThenThePricesOfEachBatch()
+    Public Sub RepairProject_WorksOutTheQuantitiesFormulas_ThenThePricesOfEachBatchAndArticle()
         Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=2*3;Unit=m2", "B;Calculate=True;Formula=[A]+1;Unit=m2", "C;Calculate=False;Formula=9;Unit=m2;Quantity=5")
         Dim Estimate As New MemoryTable("01;Title=Walls",
-                                        "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_RateFG=10;Price_RateBen=20;Price_CodeVAT=1;BuildingContract_CodeEnd=1")
+                                        "01.01;Title=Brick wall;Unit=m2;Quantity_Location=4;Price_Purchase=10;Price_RateFG=10;Price_RateBen=20;Price_CodeVAT=1;BuildingContract_CodeEnd=1",
+                                        "01.02;Title=Tiling;Unit=m2;Quantity_Location=3;Quantity_Total=3;Price_CodeVAT=1;BuildingContract_CodeEnd=2")
+        Dim Articles As New MemoryTable("A1;Title=Tile;Unit=m2;Price_Purchase=5")
+        Dim ArticlesLink As New MemoryLink("CodeArticle", "01.02;A1;Quantity=2;Price_RateFG=0")
         Dim Batch As New MemoryLink("CodeVAT")
-        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Library.Plugin_DBLink3)
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, Quantitative, New MemoryTable("1;Rate=20"), Batch, New Library.Plugin_DBLink3, Articles, ArticlesLink)
             Answering(Sub() Sale.Generalities.Refresh(False))
             Xunit.Assert.Empty(Messages)
 
@@ -278,15 +282,22 @@ Public Class SaleEstimatesJobsTests
             Xunit.Assert.Equal("6+1", Quantitative.Rows("B", "Formula2"))
             Xunit.Assert.Equal("5", Quantitative.Rows("C", "Quantity"))
 
-            ' The work: 10 purchased, 10 % of charges (11), 20 % of profit (13.2) for 4 m2, VAT 20 %.
+            ' A work of its own price: 10 purchased, 10 % of charges (11), 20 % of profit (13.2) for 4 m2, VAT 20 %.
             Xunit.Assert.Equal(13.2, CDbl(Estimate.Rows("01.01", "Price_Unit")), 6)
             Xunit.Assert.Equal(52.8, CDbl(Estimate.Rows("01.01", "Price_Total")), 6)
             Xunit.Assert.Equal(63.36, CDbl(Estimate.Rows("01.01", "Price_TotalTTC")), 6)
+            ' A work priced by its articles: 2 tiles of 5 a m2, for 3 m2.
+            Xunit.Assert.Equal(10.0, CDbl(Estimate.Rows("01.02", "Price_Purchase")), 6)
+            Xunit.Assert.Equal(30.0, CDbl(Estimate.Rows("01.02", "Price_Total")), 6)
             ' The batch totals its works, on its line and in its row of the VAT.
-            Xunit.Assert.Equal(52.8, CDbl(Estimate.Rows("01", "Price_Total")), 6)
+            Xunit.Assert.Equal(82.8, CDbl(Estimate.Rows("01", "Price_Total")), 6)
             Xunit.Assert.Equal(1.0, CDbl(Estimate.Rows("01", "Quantity_Total")))
-            Xunit.Assert.Equal(52.8, CDbl(Batch.LinkValue("01", "1", "Total")), 6)
-            Xunit.Assert.Equal(63.36, CDbl(Batch.LinkValue("01", "1", "TotalTTC")), 6)
+            Xunit.Assert.Equal(82.8, CDbl(Batch.LinkValue("01", "1", "Total")), 6)
+            Xunit.Assert.Equal(99.36, CDbl(Batch.LinkValue("01", "1", "TotalTTC")), 6)
+            ' The article counts what the works take of it: 2 a m2 of 3 m2.
+            Xunit.Assert.Equal(6.0, CDbl(ArticlesLink.LinkValue("01.02", "A1", "Quantity_Total")), 6)
+            Xunit.Assert.Equal(6.0, CDbl(Articles.Rows("A1", "Quantity_Total")), 6)
+            Xunit.Assert.Equal(30.0, CDbl(Articles.Rows("A1", "Price_Total")), 6)
         End Using
     End Sub
 
