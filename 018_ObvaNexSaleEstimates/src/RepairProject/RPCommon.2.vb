@@ -19,18 +19,30 @@ Partial Friend Class RPCommon
       Quantities.Calcul()
     End Using
     '
-    For Each Keys As String() In GetBatches(Me.Estimate.Keys, Me.Estimate.CodeDelimitation)
+    Dim Batches As List(Of String()) = GetBatches(Me.Estimate.Keys, Me.Estimate.CodeDelimitation)
+    ' The articles read the works' Quantity_Total: their workers wait until every batch is done.
+    Dim BatchesDone As New System.Threading.CountdownEvent(Batches.Count)
+    For Each Keys As String() In Batches
       Dim Worker As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
       Dim Batch As New RPBatch(Me.Generalities, Me.Estimate, Me.VATs, Me.BuildingContract, Keys, Worker)
       Me.Items.Add(Keys(0), Batch)
-      AddHandler Worker.DoWork, AddressOf Batch.Calcul
+      AddHandler Worker.DoWork, Sub(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+                                  Try
+                                    Batch.Calcul(sender, e)
+                                  Finally
+                                    BatchesDone.Signal()
+                                  End Try
+                                End Sub
       Progress.Add(Worker, Keys(0) & " " & Me.Estimate.GetStringValue(Keys(0), "Title"))
     Next
     For Each Keys As String() In GetBatches(Me.Articles.Keys, Me.Articles.CodeDelimitation)
       Dim Worker As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
       Dim Article As New RPArticles(Me.Generalities, Me.Estimate, Me.Articles, Keys, Worker)
       Me.ItemsArticles.Add(Keys(0), Article)
-      AddHandler Worker.DoWork, AddressOf Article.Calcul
+      AddHandler Worker.DoWork, Sub(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+                                  BatchesDone.Wait()
+                                  Article.Calcul(sender, e)
+                                End Sub
       Progress.Add(Worker, Keys(0) & " " & Me.Articles.GetStringValue(Keys(0), "Title"))
     Next
     If Me.Items.Count = 0 AndAlso Me.ItemsArticles.Count = 0 Then Exit Sub
