@@ -1,9 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports ObvaNex.Library
-Imports ObvaNex.Library.Translation
-
 <ComClass()>
 Partial Public Class ContractorDefinition
     Implements ObvaNex.Library.IElementCode
@@ -18,14 +15,14 @@ Partial Public Class ContractorDefinition
     ''' <param name="Row">Row where storage information</param>
     Public Sub New(ByRef Parent As ContractorsDefinition, ByRef Row As ObvaNex.Library.Row)
         If Parent Is Nothing Then
-            Throw New ExceptionTranslated(Message.Stop_ParameterATNull, "Parent")
+            Throw New ExceptionTranslated(Translation.Message.Stop_ParameterATNull, "Parent")
         End If
         If Row Is Nothing Then
-            Throw New ExceptionTranslated(Message.Stop_ParameterATNull, "Row")
+            Throw New ExceptionTranslated(Translation.Message.Stop_ParameterATNull, "Row")
         End If
         ' Len of Nothing is 0, so a missing or empty Code is rejected the same way.
         If Len(Row("Code")) = 0 Then
-            Throw New ExceptionTranslated(Message.Stop_ParameterATNull, "Code")
+            Throw New ExceptionTranslated(Translation.Message.Stop_ParameterATNull, "Code")
         End If
 
         mParent = Parent
@@ -41,10 +38,10 @@ Partial Public Class ContractorDefinition
     ''' <param name="CopyFromRow">Initialization information</param>
     Public Sub New(ByRef Materials As Materials_Class, ByVal Code As String, ByRef CopyFromRow As ObvaNex.Library.Row)
         If Len(Code) = 0 Then
-            Throw New ExceptionTranslated(Message.Stop_ParameterATNull, "Code")
+            Throw New ExceptionTranslated(Translation.Message.Stop_ParameterATNull, "Code")
         End If
         If Materials Is Nothing Then
-            Throw New ExceptionTranslated(Message.Stop_ParameterATNull, "Materials")
+            Throw New ExceptionTranslated(Translation.Message.Stop_ParameterATNull, "Materials")
         End If
 
         ' A record built this way starts detached. Setters change only the row, IsFolder is

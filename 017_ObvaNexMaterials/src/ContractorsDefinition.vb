@@ -1,7 +1,3 @@
-Imports ObvaNex.Library
-Imports ObvaNex.Library.Translation
-Imports ObvaNex.Library.TableViewStyle
-
 ''' <summary>
 ''' Keeps the contractor list of the catalogue and keeps the work and article link tables in
 ''' step with its codes. The overloads that
@@ -18,8 +14,8 @@ Public Class ContractorsDefinition
 
     Public Sub New(ByRef Parent As Materials_Class, ByRef Data As ITable1)
         ' Both arguments are required. The selection set is bound to the same table.
-        If Parent Is Nothing Then Throw New ExceptionTranslated(Message.eKey_MissingParameter, "Parent")
-        If Data Is Nothing Then Throw New ExceptionTranslated(Message.eKey_MissingParameter, "Data")
+        If Parent Is Nothing Then Throw New ExceptionTranslated(Translation.Message.eKey_MissingParameter, "Parent")
+        If Data Is Nothing Then Throw New ExceptionTranslated(Translation.Message.eKey_MissingParameter, "Data")
         mParent = Parent
         sData = Data
         mSelections = New SelectionsDefinition(sData)
@@ -233,8 +229,8 @@ Public Class ContractorsDefinition
         Dim mCode As String
         Dim aRow As Row
 
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
-        If NewItem Is Nothing Then Throw New ExceptionTranslated(Message.eKey_MissingParameter, "NewItem")
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
+        If NewItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.eKey_MissingParameter, "NewItem")
         mCode = NewItem.Code
         AddCode(sData.Keys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, mCode)
         aRow = NewItem.GetRow
@@ -255,15 +251,15 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
 
     Public Sub Remove(ByVal Code As String) Implements IElements(Of ContractorDefinition).Remove
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         Dim mKeys() As String = sData.Keys
 
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.eKey_NoRowSelected)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_NoRowSelected)
         Dim Result As New List(Of String)
         ' RemoveCode gathers the codes to delete into Result. An empty result means Code
         ' matched nothing.
         RemoveCode(sData, mKeys, "Code", Code, Result)
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.eKey_CodeNotFoundInTable, Code)
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Code)
 
         ' Links are detached before the rows go, and selections are cleaned after, so nothing
         ' keeps pointing at deleted codes. Errors while removing links are caught in
@@ -276,17 +272,17 @@ Public Class ContractorsDefinition
     End Sub
 
     Public Sub Remove(ByRef Code() As String)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         Dim mKeys() As String = sData.Keys
 
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.eKey_NoRowSelected)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_NoRowSelected)
         Dim Result As New List(Of String)
         ' All codes are gathered against the same key snapshot. The error fires only if none
         ' of them matched, and it lists every requested code.
         For i As Integer = 0 To Code.Length - 1
             RemoveCode(sData, mKeys, "Code", Code(i), Result)
         Next
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.eKey_CodeNotFoundInTable, Join(Code, ", "))
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Join(Code, ", "))
         SuppressLink(Result)
         sData.Remove(Result.ToArray)
         mSelections.Remove(Result.ToArray)
@@ -294,7 +290,7 @@ Public Class ContractorsDefinition
     End Sub
 
     Public Sub Remove(ByRef ThisItem As ContractorDefinition) Implements ObvaNex.Library.IElements(Of ContractorDefinition).Remove
-        If ThisItem Is Nothing Then Throw New ExceptionTranslated(Message.eKey_MissingParameter, "ThisItem")
+        If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.eKey_MissingParameter, "ThisItem")
         Dim mCode As String = ThisItem.Code
         Remove(mCode)
     End Sub
@@ -305,17 +301,17 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
 
     Friend Sub Update(ByVal Code As String, ByVal NameOfColumn As String, ByVal Value As Object)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         sData.Update(Code, NameOfColumn, Value)
     End Sub
 
     Friend Sub Update(ByVal Code As String, ByRef Value As ValuesDefinition)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         sData.Update(Code, Value)
     End Sub
 
     Friend Sub Updates(ByRef Filtre As FiltersDefinition, ByVal Values As ValuesDefinition)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         sData.Updates(Filtre, Values)
     End Sub
 
@@ -338,16 +334,16 @@ Public Class ContractorsDefinition
         mIncludeLinkWork = IncludeLinkWork
         mIncludeLinkArticle = IncludeLinkArticle
 
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         Dim mKeys() As String = sData.Keys
 
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.eKey_NoRowSelected)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_NoRowSelected)
         Using DataToAdd As New CopyDefinition
             Using DataToUpdate As New CopyDefinition
                 GeneralsMat.DuplicateCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, ToCode, DataToAdd, DataToUpdate)
 
                 '---> If no codes have been found, no rows are duplicated
-                If DataToAdd.Count = 0 Then Throw New ExceptionTranslated(Message.eKey_CodeNotFoundInTable, Code)
+                If DataToAdd.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Code)
 
                 '---> Updates the rows to be modified
                 If DataToUpdate.Count > 0 Then
@@ -386,13 +382,13 @@ Public Class ContractorsDefinition
     ''' parent becomes a folder, losing its direct links.
     ''' </summary>
     Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of ContractorDefinition).ChangeCode
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         Dim mKeys() As String = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.eKey_NoRowSelected)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_NoRowSelected)
 
         Using DataToUpdate As New CopyDefinition
             GeneralsMat.ChangeCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, ToCode, DataToUpdate)
-            If DataToUpdate.Count = 0 Then Throw New ExceptionTranslated(Message.eKey_CodeNotFoundInTable, Code)
+            If DataToUpdate.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Code)
 
             mKeys = DataToUpdate.Keys
             ' Each rename is applied before the next one. The key order given by GeneralsMat
@@ -420,13 +416,13 @@ Public Class ContractorsDefinition
     ''' into a folder here.
     ''' </summary>
     Public Sub ShiftCode(ByVal Code As String) Implements IElements(Of ContractorDefinition).ShiftCode
-        If [ReadOnly] Then Throw New ExceptionTranslated(Message.eKey_ReadOnlyData)
+        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         Dim mKeys() As String = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.eKey_NoRowSelected)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_NoRowSelected)
 
         Using DataToUpdate As New CopyDefinition
             GeneralsMat.ShiftCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, DataToUpdate, Nothing)
-            If DataToUpdate.Count = 0 Then Throw New ExceptionTranslated(Message.eKey_CodeNotFoundInTable, Code)
+            If DataToUpdate.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Code)
 
             mKeys = DataToUpdate.Keys
             For i As Integer = 0 To DataToUpdate.Count - 1
@@ -622,7 +618,7 @@ Public Class ContractorsDefinition
             End If
             Using newContractor As New ContractorDefinition(mParent, mCode, Nothing)
                 '---> Vérification si Contractoração Ok ---------------------------------------------
-                If newContractor Is Nothing Then Throw New ExceptionTranslated(Message.eKey_CallAssistance)
+                If newContractor Is Nothing Then Throw New ExceptionTranslated(Translation.Message.eKey_CallAssistance)
                 '---> Création de la fenêtre de propriété -------------------------------------------
                 Using frm As New frmContractor(mParent, frmIProperty.enMode.Create, False)
                     frm.SetValues(newContractor, False)

@@ -1,6 +1,3 @@
-Imports ObvaNex.Library
-Imports ObvaNex.Library.Translation
-
 <ComClass()>
 Partial Public Class TechnicalSpecificationDefinition
     Implements ObvaNex.Library.IElementDescription
@@ -12,18 +9,18 @@ Partial Public Class TechnicalSpecificationDefinition
 
     '_______________________________________________ [CONSTRUCTOR - DISPOSE]
     Sub New(ByRef Parent As TechnicalSpecificationsDefinition, ByRef Row As Row)
-        If Parent Is Nothing Then Throw New ExceptionTranslated(Message.MissingParameter, "Parent")
-        If Row Is Nothing Then Throw New ExceptionTranslated(Message.MissingParameter, "Row")
+        If Parent Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MissingParameter, "Parent")
+        If Row Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MissingParameter, "Row")
         ' Len treats Nothing as zero length, so a null code is rejected as well as an empty
         ' one.
-        If Len(Row("Code")) = 0 Then Throw New ExceptionTranslated(Message.MissingParameter, "Code")
+        If Len(Row("Code")) = 0 Then Throw New ExceptionTranslated(Translation.Message.MissingParameter, "Code")
         Me.mParent = Parent
         Me.Row = Row
         CheckRow()
     End Sub
     Sub New(ByRef Materials As Materials_Class, ByVal Code As String, ByRef CopyFromRow As Row)
-        If Len(Code) = 0 Then Throw New ExceptionTranslated(Message.MissingParameter, "Code")
-        If Materials Is Nothing Then Throw New ExceptionTranslated(Message.MissingParameter, "Materials")
+        If Len(Code) = 0 Then Throw New ExceptionTranslated(Translation.Message.MissingParameter, "Code")
+        If Materials Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MissingParameter, "Materials")
         ' An entry built this way has no parent: setters change only the row, GetCodeProperty
         ' returns Nothing, IsFolder is False and GetLevel is -1.
         Me.mParent = Nothing

@@ -1,7 +1,3 @@
-Imports ObvaNex.Library
-Imports ObvaNex.Library.Translation
-Imports ObvaNex.Library.TableViewStyle
-
 ''' <summary>
 ''' ComClass exposes this list to COM. The Object-typed overloads and GetSelectionsCOM serve
 ''' late-bound callers.
@@ -23,8 +19,8 @@ Public Class TechnicalSpecificationsDefinition
     Private tResfreshAsynch As System.Threading.Thread
 
     Public Sub New(ByRef Parent As Materials_Class, ByRef Data As ITable1)
-        If Parent Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "Parent")
-        If Data Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "Data")
+        If Parent Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Parametre_0_est_Nothing, "Parent")
+        If Data Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Parametre_0_est_Nothing, "Data")
         mParent = Parent
         sData = Data
         mSelections = New SelectionsDefinition(sData)
@@ -191,8 +187,8 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Overloads Sub Add(ByRef NewItem As TechnicalSpecificationDefinition) Implements ObvaNex.Library.IElements(Of TechnicalSpecificationDefinition).Add
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
-        If NewItem Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "NewItem")
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
+        If NewItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Parametre_0_est_Nothing, "NewItem")
         Dim NewCode As String = NewItem.Code
         Dim mKeys As String() = sData.Keys
         GeneralsMat.AddCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, NewCode)
@@ -202,14 +198,14 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Overloads Sub Remove(ByVal Code As String) Implements IElements(Of TechnicalSpecificationDefinition).Remove
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         Dim mKeys As String() = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.Attention_5_est_vide)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_5_est_vide)
         Dim Result As New List(Of String)
         ' Result gathers every code RemoveCode selects for deletion. It stays empty only when
         ' Code matches nothing.
         GeneralsMat.RemoveCode(sData, mKeys, "Code", Code, Result)
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.Attention_1_4_est_introuvable_dans_2, Code)
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_1_4_est_introuvable_dans_2, Code)
         ' Links go first so that no work still points to a removed specification.
         SuppressLink(Result)
         sData.Remove(Result.ToArray)
@@ -218,16 +214,16 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Overloads Sub Remove(ByRef Code As String())
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         Dim mKeys As String() = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.Attention_5_est_vide)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_5_est_vide)
         Dim Result As New List(Of String)
         ' All codes are matched against the same snapshot. The error is raised only when none
         ' of them matches; partial matches are removed without notice.
         For cpt As Integer = 0 To Code.Length - 1
             GeneralsMat.RemoveCode(sData, mKeys, "Code", Code(cpt), Result)
         Next
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.Attention_1_4_est_introuvable_dans_2, Join(Code, ", "))
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_1_4_est_introuvable_dans_2, Join(Code, ", "))
         SuppressLink(Result)
         sData.Remove(Result.ToArray)
         mSelections.Remove(Code)
@@ -235,34 +231,34 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Overloads Sub Remove(ByRef ThisItem As TechnicalSpecificationDefinition) Implements ObvaNex.Library.IElements(Of TechnicalSpecificationDefinition).Remove
-        If ThisItem Is Nothing Then Throw New ExceptionTranslated(Message.Parametre_0_est_Nothing, "ThisItem")
+        If ThisItem Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Parametre_0_est_Nothing, "ThisItem")
         Remove(ThisItem.Code)
     End Sub
 
     Friend Overloads Sub Update(ByVal Code As String, ByVal NameOfColumn As String, ByVal Value As Object)
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         sData.Update(Code, NameOfColumn, Value)
     End Sub
 
     Friend Overloads Sub Update(ByVal Code As String, ByRef Value As ValuesDefinition)
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         sData.Update(Code, Value)
     End Sub
 
     Friend Sub Updates(ByRef Filtre As FiltersDefinition, ByVal Values As ValuesDefinition)
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         sData.Updates(Filtre, Values)
     End Sub
 
     Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of TechnicalSpecificationDefinition).ChangeCode
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         Dim mKeys As String() = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.Attention_5_est_vide)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_5_est_vide)
         Dim Result As New CopyDefinition
         ' Result maps each old code to its new code and holds every code the change moves. An
         ' empty Result means Code was not found.
         GeneralsMat.ChangeCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, ToCode, Result)
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.Attention_1_4_est_introuvable_dans_2, Code)
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_1_4_est_introuvable_dans_2, Code)
         mKeys = Result.Keys
         For cpt As Integer = 0 To Result.Count - 1
             Using Filtres As New FiltersDefinition(sData.Columns)
@@ -282,15 +278,15 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Sub DuplicateCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of TechnicalSpecificationDefinition).DuplicateCode
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         Dim mKeys As String() = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.Attention_5_est_vide)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_5_est_vide)
         ' Result maps each source code to the code of its copy. ResultUpdate maps existing
         ' codes that must move to make room.
         Using Result As New CopyDefinition
             Using ResultUpdate As New CopyDefinition
                 GeneralsMat.DuplicateCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, ToCode, Result, ResultUpdate)
-                If Result.Count = 0 Then Throw New ExceptionTranslated(Message.Attention_1_4_est_introuvable_dans_2, Code)
+                If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_1_4_est_introuvable_dans_2, Code)
                 ' Existing rows are renumbered and their links updated before the copies are
                 ' added, so new codes cannot collide with rows still under their old codes.
                 If ResultUpdate.Count > 0 Then
@@ -314,14 +310,14 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     Public Sub ShiftCode(ByVal Code As String) Implements IElements(Of TechnicalSpecificationDefinition).ShiftCode
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Message.Attention_4_est_en_cours_lecture_seule)
+        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         Dim mKeys As String() = sData.Keys
-        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Message.Attention_5_est_vide)
+        If mKeys Is Nothing OrElse mKeys.Length = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_5_est_vide)
         Dim Result As New CopyDefinition
         ' Nothing is passed for the second result list, so only the Result entries are renamed
         ' here.
         GeneralsMat.ShiftCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, Result, Nothing)
-        If Result.Count = 0 Then Throw New ExceptionTranslated(Message.Attention_1_4_est_introuvable_dans_2, Code)
+        If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Attention_1_4_est_introuvable_dans_2, Code)
         mKeys = Result.Keys
         For cpt As Integer = 0 To Result.Count - 1
             Using Filtres As New FiltersDefinition(sData.Columns)
@@ -438,7 +434,7 @@ Public Class TechnicalSpecificationsDefinition
             End If
 
             Using mTechnicalSpecification As New TechnicalSpecificationDefinition(mParent, CodeTechnicalSpecification, Nothing)
-                If mTechnicalSpecification Is Nothing Then Throw New ExceptionTranslated(Message.Erreur_interne_1)
+                If mTechnicalSpecification Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Erreur_interne_1)
                 Using IHM_TechnicalSpecification As New frmTechnicalSpecification(mParent, Library.frmIProperty.enMode.Create, False)
                     IHM_TechnicalSpecification.SetValues(mTechnicalSpecification, False)
                     If IHM_TechnicalSpecification.ShowDialog = Windows.Forms.DialogResult.OK Then

@@ -1,6 +1,3 @@
-Imports ObvaNex.Library
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' Links one work to one contractor. Wraps a single Row holding the two key columns "Code" and
 ''' "CodeContractor", plus the link's own columns (reference, title, selection and prices).

@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' COM interface of the catalogue's building contract (BuildingContractDefinition), the members
 ''' COM clients reach.

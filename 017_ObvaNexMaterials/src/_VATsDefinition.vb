@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' COM interface of the catalogue's VAT rates (VATsDefinition), the members COM clients reach.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Maps the columns of an imported file to the columns of the works table: for each column of
 ''' the table, the column of the file it is read from (or none). A column of the file whose name

@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 Partial Friend Class frmInterface
     Inherits ObvaNex.Library.frmIFORM
 

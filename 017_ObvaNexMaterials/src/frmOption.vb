@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Chooses the database plug-in of the catalogue among those found beside the library, and opens
 ''' the chosen plug-in's own options. OK records the choice under SELECTED_PLUGIN in the

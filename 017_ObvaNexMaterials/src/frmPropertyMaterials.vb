@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' Common part of the catalogue's property dialogs (frmWork, frmArticle, frmContractor, …). Each
 ''' field control is bound to the property of the element that has the same name as the column of
