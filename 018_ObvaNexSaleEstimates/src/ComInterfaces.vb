@@ -1,5 +1,3 @@
-Imports ObvaNex.Library
-
 ''' <summary>
 ''' COM interfaces of the classes that name them in their Implements clauses: only the members
 ''' these classes map onto them.
