@@ -499,8 +499,8 @@ Public Class KeyDefinition3
 End Class
 
 ''' <summary>
-''' What a code is within the keys of its table: its parent, its last part, its level and whether it
-''' holds other codes, by the code rules of Generals.
+''' What a code is within the keys of its table: its parent and whether it holds other codes, by the
+''' code rules of Generals.
 ''' </summary>
 Public Class Code
     Public ReadOnly Value As String
@@ -508,8 +508,6 @@ Public Class Code
     Public ReadOnly CodeFormat As String
     Public ReadOnly AutoResizeCodeFormat As Boolean
     Public ReadOnly Parent As String
-    Public ReadOnly EndCode As String
-    Public ReadOnly Level As Integer
     Public ReadOnly IsFolder As Boolean
     Public ReadOnly Exists As Boolean
 
@@ -519,8 +517,6 @@ Public Class Code
         Me.CodeFormat = CodeFormat
         Me.AutoResizeCodeFormat = AutoResizeCodeFormat
         Parent = Generals.GetParentCode(Code, CodeDelimitation)
-        EndCode = Generals.GetEndCode(Code, CodeDelimitation)
-        Level = Generals.GetLevelCode(Code, CodeDelimitation)
         If Keys IsNot Nothing Then
             Exists = Array.IndexOf(Keys, Code) >= 0
             IsFolder = Generals.IsFolder(Keys, Code, CodeDelimitation)
