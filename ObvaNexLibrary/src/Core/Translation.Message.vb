@@ -3,7 +3,7 @@ Partial Public Class Translation
     ''' <summary>
     ''' Every message of the suite. Names that are one message under several spellings share one
     ''' value; a numbered name keeps its number as value, so a caller may also pass the number.
-    ''' The texts are in Messages.txt, keyed by any name of the message.
+    ''' The texts are in Messages.txt, keyed by any name of the message or its number.
     ''' </summary>
     Public Enum Message As Integer
         AccessCanceled_Layout_NotSaved = 1
