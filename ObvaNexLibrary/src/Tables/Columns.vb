@@ -6,15 +6,12 @@ Public Class Column
     Public Property Name As String = ""
     Public Property NameInDB As String = ""
     Public Property NameOfTable As String = ""
-    Public Property Caption As String = ""
     Public Property Type As ColumnTypeDefinition = ColumnTypeDefinition.String
     ''' <summary>Maximum length of a text; -1 for no limit.</summary>
     Public Property MaxLength As Integer = -1
     Public Property IsPrimaryKey As Boolean = False
     Public Property Unique As Boolean = False
     Public Property DefaultValue As Object = Nothing
-    ''' <summary>NameInDB is an SQL expression rather than a column name.</summary>
-    Public Property IsFormula As Boolean = False
 
     Public Sub New()
     End Sub
@@ -22,14 +19,12 @@ Public Class Column
         Me.Name = Name
         Me.NameInDB = NameInDB
         Me.NameOfTable = NameOfTable
-        Me.Caption = Name
     End Sub
 
     ''' <summary>
-    ''' The column as SQL: [Table].[Column], or the expression of a formula column.
+    ''' The column as SQL: [Table].[Column].
     ''' </summary>
     Public Function ToSQL(Optional ByVal WithTable As Boolean = True) As String
-        If IsFormula Then Return NameInDB
         If WithTable AndAlso Len(NameOfTable) > 0 Then Return "[" & NameOfTable & "].[" & NameInDB & "]"
         Return "[" & NameInDB & "]"
     End Function
@@ -71,16 +66,10 @@ Public Class Columns
     Public Function Add(ByVal NewColumn As Column) As Column
         If Len(NewColumn.NameInDB) = 0 Then NewColumn.NameInDB = NewColumn.Name
         If Len(NewColumn.NameOfTable) = 0 Then NewColumn.NameOfTable = mNameOfTable
-        If Len(NewColumn.Caption) = 0 Then NewColumn.Caption = NewColumn.Name
         Dim Index As Integer = IndexOf(NewColumn.Name)
         If Index >= 0 Then mList(Index) = NewColumn Else mList.Add(NewColumn)
         Return NewColumn
     End Function
-    Public Sub AddRange(ByVal NewColumns As IEnumerable(Of Column))
-        For Each NewColumn As Column In NewColumns
-            Add(NewColumn)
-        Next
-    End Sub
 
     Public Function IndexOf(ByVal Name As String) As Integer
         Return mList.FindIndex(Function(c) String.Compare(c.Name, Name, StringComparison.OrdinalIgnoreCase) = 0)
