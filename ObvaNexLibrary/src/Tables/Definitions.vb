@@ -499,28 +499,19 @@ Public Class KeyDefinition3
 End Class
 
 ''' <summary>
-''' What a code is within the keys of its table: its parent and whether it holds other codes, by the
-''' code rules of Generals.
+''' A code with the code rules of its table.
 ''' </summary>
 Public Class Code
     Public ReadOnly Value As String
     Public ReadOnly CodeDelimitation As String
     Public ReadOnly CodeFormat As String
     Public ReadOnly AutoResizeCodeFormat As Boolean
-    Public ReadOnly Parent As String
-    Public ReadOnly IsFolder As Boolean
-    Public ReadOnly Exists As Boolean
 
     Public Sub New(ByVal Keys() As String, ByVal Code As String, ByVal CodeDelimitation As String, ByVal CodeFormat As String, ByVal AutoResizeCodeFormat As Boolean)
         Value = Code
         Me.CodeDelimitation = CodeDelimitation
         Me.CodeFormat = CodeFormat
         Me.AutoResizeCodeFormat = AutoResizeCodeFormat
-        Parent = Generals.GetParentCode(Code, CodeDelimitation)
-        If Keys IsNot Nothing Then
-            Exists = Array.IndexOf(Keys, Code) >= 0
-            IsFolder = Generals.IsFolder(Keys, Code, CodeDelimitation)
-        End If
     End Sub
 
     Public Overrides Function ToString() As String
