@@ -20,14 +20,10 @@ Public Class DimensionsDefinition
 
     Public Sub Dispose() Implements System.IDisposable.Dispose
         If (Not IsNothing(Me.tResfreshAsynch)) Then
-            ' Worker threads are stopped before sData and mParent are cleared, because both
-            ' threads read them. Only a thread in the exact Running state is aborted.
+            ' The refresh thread is stopped before sData and mParent are cleared, because it
+            ' reads them. Only a thread in the exact Running state is aborted.
             If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
-        End If
-        If (Not IsNothing(Me.thCheck)) Then
-            If (Me.thCheck.ThreadState = Threading.ThreadState.Running) Then Me.thCheck.Abort()
-            Me.thCheck = Nothing
         End If
         Me.mInCheckingTable = False
         If (Not IsNothing(Me.mUpdateControlView)) Then
@@ -47,29 +43,13 @@ Public Class DimensionsDefinition
 #End Region
 
 #Region "CheckTable"
-    Private thCheck As Threading.Thread = Nothing
     Private mInCheckingTable As Boolean = False
     Public ReadOnly Property InCheckingTable As Boolean
         Get
             Return mInCheckingTable
         End Get
     End Property
-    Public Sub CheckTableBegin()
-        ' A previous check is ended, and aborted if it is running, before a new thread starts.
-        If (Not IsNothing(Me.thCheck)) Then
-            Me.CheckTableEnd()
-        End If
-        ' The flag is raised before the thread starts, so InCheckingTable reads True at once
-        ' rather than only when CheckTable begins.
-        Me.mInCheckingTable = True
-        Me.thCheck = New Threading.Thread(New Threading.ThreadStart(AddressOf CheckTable))
-        Me.thCheck.Start()
-    End Sub
     Public Sub CheckTableEnd()
-        If (Not IsNothing(Me.thCheck)) Then
-            If (Me.thCheck.ThreadState = Threading.ThreadState.Running) Then Me.thCheck.Abort()
-            Me.thCheck = Nothing
-        End If
         Me.mInCheckingTable = False
     End Sub
     Public Sub CheckTable()
@@ -78,8 +58,7 @@ Public Class DimensionsDefinition
             Dim DimensionKeys As String()
             If (Not IsNothing(sData)) Then
 
-                ' Raised again here so that a direct, synchronous call also reports the check in
-                ' progress.
+                ' Raised here so that InCheckingTable reports the check in progress.
                 Me.mInCheckingTable = True
 
                 Try
@@ -207,8 +186,7 @@ Public Class DimensionsDefinition
                     GeneralsMat.SendMessageBox(Me.mParent, MsgBoxStyle.Critical, ex)
                 End Try
             End If
-            ' The flag is reset even when sData is Nothing. An aborted thread does not reach this
-            ' line, so CheckTableEnd and Dispose clear the flag themselves.
+            ' The flag is reset even when sData is Nothing.
             mInCheckingTable = False
             DimensionKeys = Nothing
         End Using
@@ -239,18 +217,6 @@ Public Class DimensionsDefinition
                     If Not DimensionKeys(i).Contains(Me.CodeDelimitation) Then k.Add(DimensionKeys(i))
                 Next
             End If
-            If (k.Count = 0) Then Return Nothing
-            Return DirectCast(k.ToArray(GetType(String)), String())
-        End Get
-    End Property
-    Public ReadOnly Property KeysUnits() As String()
-        Get
-            Dim DimensionKeys As String()
-            Dim k As ArrayList = New ArrayList()
-            DimensionKeys = Me.sData.Keys
-            For i As Integer = 0 To DimensionKeys.Length - 1
-                If (DimensionKeys(i).Contains(Me.CodeDelimitation)) Then k.Add(DimensionKeys(i))
-            Next
             If (k.Count = 0) Then Return Nothing
             Return DirectCast(k.ToArray(GetType(String)), String())
         End Get
@@ -397,8 +363,8 @@ Public Class DimensionsDefinition
 #Region "Add/Remove/Update"
 
     ''' <summary>
-    ''' The interface Add overloads always throw. Dimensions and units are added through the public
-    ''' Add overloads, which generate the codes.
+    ''' The interface Add overloads always throw. Units are added through the Add overload below,
+    ''' which generates the codes.
     ''' </summary>
     Private Sub AddCode(ByVal Code As String) Implements Library.IElements(Of DimensionDefinition).Add
         Throw New Exception()
@@ -407,45 +373,6 @@ Public Class DimensionsDefinition
         Throw New Exception()
     End Sub
 
-
-    Public Function Add(ByVal Title As String) As DimensionDefinition
-        If (Me.sData.ReadOnly) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Access_denied)
-        If (Title.Length = 0) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Title_empty)
-
-        Dim CodeDimension As String
-        Dim Keys1 As String()
-
-        Keys1 = Me.KeysDimension
-        CodeDimension = "001"
-        If (Not IsNothing(Keys1)) AndAlso (Keys1.Length > 0) Then
-            ' Numbering continues from the last dimension key in table order and steps past codes
-            ' already in use. With no dimension, the first code is "001".
-            CodeDimension = Library.Generals.GetNextCode(Keys1(Keys1.Length - 1), Me.sData.CodeDelimitation, Me.sData.CodeFormat, False, True)
-            While (Array.IndexOf(Keys1, CodeDimension) >= 0)
-                CodeDimension = Library.Generals.GetNextCode(CodeDimension, Me.sData.CodeDelimitation, Me.sData.CodeFormat, False, True)
-            End While
-        End If
-
-        Dim dimension As DimensionDefinition
-        ' The placeholder unit starts at "AAAA" and advances until no row in the table uses it.
-        ' This way GetCodeOfUnit resolves the new unit text only to this dimension. Four
-        ' characters is the Unit MaxLength that GetColumns declares when that column is missing.
-        Dim CodeUnit As String = "AAAA"
-        Do While Me.GetCodeOfUnit(CodeUnit).Length > 0
-            CodeUnit = Library.Generals.GetNextCode(CodeUnit, ".", "####", False, True)
-        Loop
-        dimension = New DimensionDefinition(Me.mParent, CodeDimension, Title, CodeUnit)
-        Keys1 = Me.sData.Keys
-        GeneralsMat.AddCode(Keys1, Me.sData.CodeDelimitation, Me.sData.CodeFormat, Me.sData.AutoResizeCodeFormat, CodeDimension)
-
-        Me.sData.Add(CodeDimension, dimension.GetRow)
-
-        RefreshControlView()
-
-        ' The returned item is read back from the table instead of returning the object built
-        ' above.
-        Return Item(CodeDimension)
-    End Function
 
     Friend Function Add(ByRef InDimension As DimensionDefinition, ByVal Title As String, ByVal Unit As String) As UnitDefinition
         If (Me.sData.ReadOnly) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Access_denied)
@@ -524,14 +451,6 @@ Public Class DimensionsDefinition
     Friend Sub Update(ByVal Code As String, ByVal NameOfColumn As String, ByVal Value As Object)
         If (Me.sData.ReadOnly) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Access_denied)
         sData.Update(Code, NameOfColumn, Value)
-    End Sub
-    Friend Sub Update(ByVal Code As String, ByRef Value As Library.ValuesDefinition)
-        If (Me.sData.ReadOnly) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Access_denied)
-        sData.Update(Code, Value)
-    End Sub
-    Friend Sub Updates(ByRef Filtre As Library.FiltersDefinition, ByVal Values As Library.ValuesDefinition)
-        If (Me.sData.ReadOnly) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Access_denied)
-        Me.sData.Updates(Filtre, Values)
     End Sub
 
 
@@ -648,36 +567,6 @@ Public Class DimensionsDefinition
         End Try
     End Function
 
-    Public Function GetUnitsInSameDimension(ByVal Unit As String) As String()
-        Dim Result As List(Of String)
-        Dim ParentCode As String
-        Dim Keys1 As String()
-
-        Using oFilters As New Library.FiltersDefinition(sData.Columns)
-            oFilters.Add(Library.FilterCondition.NONE, "Unit", Library.FilterOperator.EQUAL, Unit)
-            Result = New List(Of String)
-            ' The first row holding the unit decides the dimension. The result lists the Unit
-            ' texts, not the codes, of every unit under that dimension, the given one included. An
-            ' unknown unit or any failure gives an empty array.
-            Result.AddRange(sData.GetKeys(oFilters))
-            Keys1 = Me.sData.Keys
-            If (Result.Count > 0) AndAlso (Keys1.Length > 0) Then
-                Try
-                    ParentCode = GetParentCode(Result(0))
-                    Result.Clear()
-                    For i As Integer = 0 To Keys1.Length - 1
-                        If (Keys1(i).StartsWith(ParentCode & Me.sData.CodeDelimitation)) Then
-                            Result.Add(Me.sData.Rows(Keys1(i), "Unit"))
-                        End If
-                    Next
-                Catch ex As Exception
-                    Result.Clear()
-                End Try
-            End If
-            Return Result.ToArray
-        End Using
-    End Function
-
     Public Function ConvertQuantity1(ByVal CodeUnitSource As String, ByVal CodeUnitDestination As String, ByVal Quantity As Double) As Double
         ' Equal codes or a zero quantity return before any code is checked, so even an empty or
         ' unknown code passes here.
@@ -703,18 +592,6 @@ Public Class DimensionsDefinition
         If (UnitSource = UnitDestination) OrElse (Quantity = 0) Then Return Quantity
         Dim CodeUnitSource As String = GetCodeOfUnit(UnitSource)
         Dim CodeUnitDestination As String = GetCodeOfUnit(UnitDestination)
-        Return ConvertQuantity1(CodeUnitSource, CodeUnitDestination, Quantity)
-    End Function
-    Public Function ConvertQuantity3(ByVal CodeUnitSource As String, ByVal UnitDestination As String, ByVal Quantity As Double) As Double
-        ' There is no equality shortcut here, because one side is a code and the other a unit
-        ' text.
-        If (Quantity = 0) Then Return Quantity
-        Dim CodeUnitDestination As String = GetCodeOfUnit(UnitDestination)
-        Return ConvertQuantity1(CodeUnitSource, CodeUnitDestination, Quantity)
-    End Function
-    Public Function ConvertQuantity4(ByVal UnitSource As String, ByVal CodeUnitDestination As String, ByVal Quantity As Double) As Double
-        If (Quantity = 0) Then Return Quantity
-        Dim CodeUnitSource As String = GetCodeOfUnit(UnitSource)
         Return ConvertQuantity1(CodeUnitSource, CodeUnitDestination, Quantity)
     End Function
 
