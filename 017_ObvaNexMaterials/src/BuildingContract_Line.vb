@@ -94,9 +94,6 @@ Implements Library.IElementCode
 #End Region
 
 #Region "Méthodes"
-    Public Function ToObject() As Object
-        Return Me
-    End Function
     Function GetCodeProperty() As Library.Code Implements ObvaNex.Library.IElementCode.GetCodeProperty
         If mParent Is Nothing Then
             Return Nothing

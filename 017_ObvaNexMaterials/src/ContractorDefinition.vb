@@ -109,10 +109,6 @@ Partial Public Class ContractorDefinition
         If Not Row.ContainsKey("Observation") Then Row.Add1("Observation", "")
     End Sub
 
-    Public Function ToObject() As Object
-        Return Me
-    End Function
-
     Public ReadOnly Property Code() As String Implements ObvaNex.Library.IElementCode.Code
         Get
             Return Row("Code")
@@ -241,28 +237,6 @@ Partial Public Class ContractorDefinition
         End Set
     End Property
 
-    Public Property State() As String
-        Get
-            Return Row.Item1("State")
-        End Get
-        Set(ByVal value As String)
-            If Me.IsFolder Then value = ""
-            If mParent IsNot Nothing Then mParent.Update(Row("Code"), "State", value)
-            Row("State") = value
-        End Set
-    End Property
-
-    Public Property State_Name() As String
-        Get
-            Return Row.Item1("State_Name")
-        End Get
-        Set(ByVal value As String)
-            If Me.IsFolder Then value = ""
-            If mParent IsNot Nothing Then mParent.Update(Row("Code"), "State_Name", value)
-            Row("State_Name") = value
-        End Set
-    End Property
-
     Public Property Country() As String
         Get
             Return Row.Item1("Country")
@@ -271,17 +245,6 @@ Partial Public Class ContractorDefinition
             If Me.IsFolder Then value = ""
             If mParent IsNot Nothing Then mParent.Update(Row("Code"), "Country", value)
             Row("Country") = value
-        End Set
-    End Property
-
-    Public Property Country_Name() As String
-        Get
-            Return Row.Item1("Country_Name")
-        End Get
-        Set(ByVal value As String)
-            If Me.IsFolder Then value = ""
-            If mParent IsNot Nothing Then mParent.Update(Row("Code"), "Country_Name", value)
-            Row("Country_Name") = value
         End Set
     End Property
 

@@ -145,12 +145,6 @@ Public Class ContractorsDefinition
         End Get
     End Property
 
-    Public ReadOnly Property Parent() As Materials_Class
-        Get
-            Return mParent
-        End Get
-    End Property
-
     Public ReadOnly Property [ReadOnly]() As Boolean Implements ObvaNex.Library.IElements(Of ContractorDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
@@ -303,16 +297,6 @@ Public Class ContractorsDefinition
     Friend Sub Update(ByVal Code As String, ByVal NameOfColumn As String, ByVal Value As Object)
         If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
         sData.Update(Code, NameOfColumn, Value)
-    End Sub
-
-    Friend Sub Update(ByVal Code As String, ByRef Value As ValuesDefinition)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
-        sData.Update(Code, Value)
-    End Sub
-
-    Friend Sub Updates(ByRef Filtre As FiltersDefinition, ByVal Values As ValuesDefinition)
-        If [ReadOnly] Then Throw New ExceptionTranslated(Translation.Message.eKey_ReadOnlyData)
-        sData.Updates(Filtre, Values)
     End Sub
 
     '-------------------------------------------------------------------------------------
@@ -568,28 +552,6 @@ Public Class ContractorsDefinition
     '-------------------------------------------------------------------------------------
     ' Other Actions
     '-------------------------------------------------------------------------------------
-
-    Public Function ShowContractor(ByVal Code As String) As String
-        ' Opens the property dialog for an existing code. On OK it returns the code from the
-        ' dialog's text box, which may be a new code. On cancel, an unknown code or an error,
-        ' the input code comes back. Errors are shown in a message box, not thrown.
-        Try
-            Using Item As ContractorDefinition = Me(Code)
-                If Not Item Is Nothing Then
-                    Using frm As New frmContractor(mParent, frmIProperty.enMode.Modify, Item.IsFolder)
-                        frm.SetValues(Item, False)
-                        If frm.ShowDialog() = DialogResult.OK Then
-                            Code = frm.txtCode.Text
-                        End If
-                        frm.Close()
-                    End Using
-                End If
-            End Using
-        Catch ex As Exception
-            SendMessageBox(mParent, MsgBoxStyle.Exclamation, ex)
-        End Try
-        Return Code
-    End Function
 
     ''' <summary>
     ''' Opens a dialog to create a contractor. The proposed code is the next code after "0" at

@@ -63,10 +63,6 @@ Public Class DimensionDefinition
     End Sub
 
 
-    Public Function ToObject() As Object
-        Return Me
-    End Function
-
 
     Public ReadOnly Property Code() As String Implements ObvaNex.Library.IElementCode.Code
         Get

@@ -57,10 +57,6 @@ Partial Public Class TechnicalSpecificationDefinition
         If Row.ContainsKey("Hidden") = False Then Me.Row.Add4("Hidden", False)
         If Row.ContainsKey("HiddenCode") = False Then Me.Row.Add4("HiddenCode", False)
     End Sub
-    Public Function ToObject() As Object
-        Return Me
-    End Function
-
     Public ReadOnly Property Code As String Implements ObvaNex.Library.IElementCode.Code
         Get
             Return Me.Row("Code")

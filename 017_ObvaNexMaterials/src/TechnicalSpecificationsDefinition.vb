@@ -123,12 +123,6 @@ Public Class TechnicalSpecificationsDefinition
         End Get
     End Property
 
-    Public ReadOnly Property Parent() As Materials_Class
-        Get
-            Return mParent
-        End Get
-    End Property
-
     Public ReadOnly Property [ReadOnly]() As Boolean Implements ObvaNex.Library.IElements(Of TechnicalSpecificationDefinition).[ReadOnly]
         Get
             Return sData.ReadOnly
@@ -238,16 +232,6 @@ Public Class TechnicalSpecificationsDefinition
     Friend Overloads Sub Update(ByVal Code As String, ByVal NameOfColumn As String, ByVal Value As Object)
         If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
         sData.Update(Code, NameOfColumn, Value)
-    End Sub
-
-    Friend Overloads Sub Update(ByVal Code As String, ByRef Value As ValuesDefinition)
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
-        sData.Update(Code, Value)
-    End Sub
-
-    Friend Sub Updates(ByRef Filtre As FiltersDefinition, ByVal Values As ValuesDefinition)
-        If sData.ReadOnly Then Throw New ExceptionTranslated(Translation.Message.Attention_4_est_en_cours_lecture_seule)
-        sData.Updates(Filtre, Values)
     End Sub
 
     Public Sub ChangeCode(ByVal Code As String, ByVal ToCode As String) Implements IElements(Of TechnicalSpecificationDefinition).ChangeCode
@@ -383,72 +367,6 @@ Public Class TechnicalSpecificationsDefinition
             End Using
         End If
     End Sub
-
-    ''' <summary>
-    ''' On OK, the code typed in the dialog is returned so that a renamed specification can be
-    ''' found again. When Code is unknown, or an error is shown, the input code comes back
-    ''' unchanged.
-    ''' </summary>
-    Public Function ShowTechnicalSpecification(ByVal Code As String) As String
-        Try
-            Using ThisTechnicalSpecification As TechnicalSpecificationDefinition = Item(Code)
-                If ThisTechnicalSpecification IsNot Nothing Then
-                    Using FormTechnicalSpecification As New frmTechnicalSpecification(mParent, Library.frmIProperty.enMode.Modify, ThisTechnicalSpecification.IsFolder)
-                        FormTechnicalSpecification.SetValues(ThisTechnicalSpecification, False)
-                        If FormTechnicalSpecification.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                            Code = FormTechnicalSpecification.txtCode.Text
-                        End If
-                        FormTechnicalSpecification.Close()
-                    End Using
-                End If
-            End Using
-        Catch ex As Exception
-            GeneralsMat.SendMessageBox(mParent, MsgBoxStyle.Exclamation, ex)
-        End Try
-        Return Code
-    End Function
-
-    Public Function ShowCreateTechnicalSpecification(ByVal CodeParent As String) As String
-        Dim Code As String = ""
-        Try
-            Dim CodeTechnicalSpecification As String = ""
-
-            ' With an empty list, CodeParent is ignored and numbering starts at the top level.
-            If Count = 0 Then
-                CodeTechnicalSpecification = Generals.GetNextCode("0", CodeDelimitation, CodeFormat, AutoResizeCodeFormat, True)
-            Else
-                If CodeParent.Length > 0 Then
-                    ' Appending the delimiter and "0" asks for the first free child code under
-                    ' CodeParent.
-                    CodeTechnicalSpecification = Generals.GetNextCode(CodeParent & CodeDelimitation & "0", CodeDelimitation, CodeFormat, AutoResizeCodeFormat, True)
-                Else
-                    CodeTechnicalSpecification = Generals.GetNextCode("0", CodeDelimitation, CodeFormat, AutoResizeCodeFormat, True)
-                End If
-            End If
-            Dim Keys As String() = Me.Keys
-            If Keys IsNot Nothing Then
-                ' The proposed code is bumped until it matches no existing key.
-                Do While Array.IndexOf(Keys, CodeTechnicalSpecification) >= 0
-                    CodeTechnicalSpecification = Generals.GetNextCode(CodeTechnicalSpecification, CodeDelimitation, CodeFormat, AutoResizeCodeFormat, True)
-                Loop
-            End If
-
-            Using mTechnicalSpecification As New TechnicalSpecificationDefinition(mParent, CodeTechnicalSpecification, Nothing)
-                If mTechnicalSpecification Is Nothing Then Throw New ExceptionTranslated(Translation.Message.Erreur_interne_1)
-                Using IHM_TechnicalSpecification As New frmTechnicalSpecification(mParent, Library.frmIProperty.enMode.Create, False)
-                    IHM_TechnicalSpecification.SetValues(mTechnicalSpecification, False)
-                    If IHM_TechnicalSpecification.ShowDialog = Windows.Forms.DialogResult.OK Then
-                        Code = mTechnicalSpecification.Code
-                    End If
-                    IHM_TechnicalSpecification.Close()
-                End Using
-            End Using
-        Catch ex As Exception
-            GeneralsMat.SendMessageBox(mParent, MsgBoxStyle.Critical, ex)
-        End Try
-        ' Returns "" when the dialog is cancelled or an error occurs.
-        Return Code
-    End Function
 
     Public Function GetLayout() As ViewStyle Implements IElements(Of TechnicalSpecificationDefinition).GetLayout
         Dim vStyle As ViewStyle = sData.Layout.Clone

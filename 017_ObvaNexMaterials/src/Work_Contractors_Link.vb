@@ -7,16 +7,12 @@ Public Class Work_Contractors_Link
     Implements IDisposable
 
     Private Row As Row
-    Private mParent As Work_Contractors_Links
-    Friend ReadOnly mMaterials As Materials_Class
 
     Public Sub New(ByRef Parent As Work_Contractors_Links, ByRef Row As Row)
         If Parent Is Nothing Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "Parent")
         If Row Is Nothing Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "Row")
         If Len(Row.Item("Code")) = 0 Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "Code")
         If Len(Row.Item("CodeContractor")) = 0 Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "CodeContractor")
-        mParent = Parent
-        mMaterials = mParent.Parent.Parent.Parent
         Me.Row = Row
         CheckRow()
     End Sub
@@ -27,8 +23,6 @@ Public Class Work_Contractors_Link
         If Len(Code) = 0 Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "Code")
         If Len(CodeContractor) = 0 Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "CodeContractor")
         If Materials Is Nothing Then Throw New ExceptionTranslated(Translation.Message.InvArgument, "Materials")
-        mMaterials = Materials
-        mParent = Nothing
         Row = New Row
         Row.Add1("Code", Code)
         Row.Add1("CodeContractor", CodeContractor)
@@ -39,7 +33,6 @@ Public Class Work_Contractors_Link
             Row.Dispose()
             Row = Nothing
         End If
-        mParent = Nothing
         GC.SuppressFinalize(Me)
     End Sub
     ''' <summary>
@@ -54,11 +47,6 @@ Public Class Work_Contractors_Link
         If Not Row.ContainsKey("Price_RateDiscount2") Then Row.Add3("Price_RateDiscount2", 0.0)
         If Not Row.ContainsKey("Price_Purchase") Then Row.Add3("Price_Purchase", 0.0)
     End Sub
-    Public ReadOnly Property Parent() As Work_Contractors_Links
-        Get
-            Return mParent
-        End Get
-    End Property
     Public Function GetRow() As Row
         Return Row
     End Function
