@@ -18,7 +18,6 @@ Public Class DefinePlugin
     Private ReadOnly NameOfAssembly As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name & "_" & System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
 
     Public Dimensions As Dimensions = Nothing
-    Public IsOpened As Boolean = False
 
     Public Event SendError(ByVal Name As String, ByVal Message As String) Implements IDefinePlugin.SendError
     Public Event SendErrorEx(ByVal Name As String, ByRef Ex As System.Exception) Implements IDefinePlugin.SendErrorEx
@@ -192,7 +191,6 @@ Public Class DefinePlugin
     ''' Checks that the file can be read; Works reads it when it is initialised.
     ''' </summary>
     Public Sub SetConnexion() Implements IDefinePluginLibrary.SetConnexion
-        IsOpened = False
         Try
             Using F As New IO.StreamReader(mFileName, True)
                 F.Close()
@@ -201,7 +199,6 @@ Public Class DefinePlugin
             mArroundQuantity = 2
             mArroundRate = 6
             mSymbolePrice = "€"
-            IsOpened = True
         Catch ex As Exception
             SendErr(ex)
             Throw
@@ -230,7 +227,6 @@ Public Class DefinePlugin
     Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
     End Sub
     Public Sub Close() Implements IDefinePlugin.Close
-        IsOpened = False
     End Sub
     Public Sub CreateNewDatabase() Implements IDefinePluginLibrary.CreateNewDatabase
     End Sub

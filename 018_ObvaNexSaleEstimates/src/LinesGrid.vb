@@ -150,8 +150,6 @@ Public Class ArticlesFromWork
     Public Event Quantity_Changed()
     Public Event FG_Changed()
 
-    Private mArroundQuantity As Object
-
     Public Sub New()
         MyBase.New("Code", "Title", "Quantity*", "Unit", "QuantityWork", "UnitWork", "Purchase", "Fg*")
     End Sub
@@ -161,7 +159,6 @@ Public Class ArticlesFromWork
     ''' shown with ShowWork, and the grid is read-only with IsReadOnly.
     ''' </summary>
     Public Sub Initialize(ByVal ArroundQuantity As Object, ByVal ArroundPrice As Object, ByVal ArroundRate As Object, ByVal Dimensions As DimensionsDefinition, ByVal IsReadOnly As Boolean, ByVal ShowWork As Boolean, ByVal ShowPurchase As Boolean, ByVal ShowFg As Boolean)
-        mArroundQuantity = ArroundQuantity
         dgvLines.ReadOnly = IsReadOnly
         dgvLines.Columns("QuantityWork").Visible = ShowWork
         dgvLines.Columns("UnitWork").Visible = ShowWork

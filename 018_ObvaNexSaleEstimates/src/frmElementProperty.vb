@@ -214,14 +214,6 @@ Friend Class frmQuantity
     Protected Overrides Sub AddElement()
         Sale.Quantitative.Add(CType(mElement, QuantityDefinition))
     End Sub
-    ''' <summary>
-    ''' The code of the quantity once the dialog is closed.
-    ''' </summary>
-    Public ReadOnly Property NewCode() As String
-        Get
-            Return txtCode.Text
-        End Get
-    End Property
 End Class
 
 Friend Class frmLocation
