@@ -140,6 +140,10 @@ Public Class TableViewStyle
             cmbMainData.DropDownStyle = ComboBoxStyle.DropDownList
             cmbSecondaryData.DropDownStyle = ComboBoxStyle.DropDownList
             chkBreakByLevel0.Text = "Break by level 0"
+            chkBreakByLevel0.AutoSize = True
+            cmbMainData.Width = 360
+            cmbSecondaryData.Width = 360
+            lstColumns.Width = 360
             Dim Panel As New FlowLayoutPanel
             Panel.Dock = DockStyle.Top
             Panel.Height = 290
