@@ -5,7 +5,7 @@ Imports ObvaNex.Library
 Public Class ControlsTests
 
     ''' <summary>A table of works in memory: two folders, two works under the first.</summary>
-    Private Class WorksInMemory
+    Friend Class WorksInMemory
         Inherits Plugin_DB_Memory
         Public Sub New()
             mReadOnly = False

@@ -200,23 +200,9 @@ Public Class FormsTests
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ObvaNex.Tests\FormsTests", False)
     End Sub
 
-    ''' <summary>Works of a library in memory: a folder with two works, and a second work.</summary>
-    Private Class LibraryWorks
-        Inherits Plugin_DB_Memory
-        Public Sub New()
-            mReadOnly = False
-            Initializes(Nothing)
-            For Each Item As String() In New String()() {New String() {"01", "Walls"}, New String() {"01.01", "Brick"}, New String() {"01.02", "Block"}, New String() {"02", "Roof"}}
-                Dim Row As New Row
-                Row.Add("Title", Item(1))
-                Add(Item(0), Row)
-            Next
-        End Sub
-    End Class
-
     <Fact>
     Public Sub SelectionInTreeReturnsTheRowPickedOrAsksForAnother()
-        Dim Works As New LibraryWorks
+        Dim Works As New ControlsTests.WorksInMemory
         Using F As New frmSelectionInTree With {.FolderIsSelectable = False}
             F.LibraryView.Initialize(Works, Nothing, Nothing, Nothing, New SelectionsDefinition(Works))
             F.SelectedCode = "01.02"
