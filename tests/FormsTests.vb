@@ -195,4 +195,20 @@ Public Class FormsTests
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ObvaNex.Tests\FormsTests", False)
     End Sub
 
+    <Fact>
+    Public Sub SelectionInTreeReturnsTheRowPickedOrAsksForAnother()
+        Dim Works As New ControlsTests.WorksInMemory
+        Using F As New frmSelectionInTree With {.FolderIsSelectable = False}
+            F.LibraryView.Initialize(Works, Nothing, Nothing, Nothing, New SelectionsDefinition(Works))
+            F.SelectedCode = "01.02"
+            Assert.Equal(DialogResult.OK, ShowAndPress(F, Sub() CType(F.AcceptButton, Button).PerformClick()))
+            Assert.Equal("01.02", F.SelectedCode)
+        End Using
+        Using F As New frmSelectionInTree
+            F.LibraryView.Initialize(Works, Nothing, Nothing, Nothing, New SelectionsDefinition(Works))
+            AddHandler F.Shown, Sub(s, e) F.BeginInvoke(Sub() CType(F.Controls.Find("btOther", True)(0), Button).PerformClick())
+            Assert.Equal(DialogResult.Retry, F.ShowDialog(True))
+        End Using
+    End Sub
+
 End Class
