@@ -534,4 +534,58 @@ Public Class SaleEstimatesJobsTests
         IO.Directory.Delete(Folder, True)
     End Sub
 
+    ''' <summary>Reads a PDF form's mapping on a thread of its own; what it gives (the mapping or its error) goes in Job(1).</summary>
+    Private Shared Sub ReadMapping(ByVal Job As Object)
+        Try
+            Job(1) = New SaleEstimates.CreatePDF_Define(CStr(Job(0)))
+        Catch ex As Exception
+            Job(1) = ex
+        End Try
+    End Sub
+
+    ''' <summary>The mapping of the PDF form given, read as the editor's PDF Form menu reads it; a read that never ends fails.</summary>
+    Private Shared Function OpenMapping(ByVal PdfFile As String) As SaleEstimates.CreatePDF_Define
+        Dim Job As Object() = {PdfFile, Nothing}
+        Dim Reading As New Threading.Thread(AddressOf ReadMapping)
+        Reading.IsBackground = True
+        Reading.Start(Job)
+        Xunit.Assert.True(Reading.Join(20000), "the mapping is still being read")
+        Return Xunit.Assert.IsType(Of SaleEstimates.CreatePDF_Define)(Job(1))
+    End Function
+
+    <Xunit.Fact>
+    Public Sub CreatePDF_Define_ReadsBackTheMappingItSaved()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(Folder)
+        ' A PDF form of one text field, "Client".
+        Dim Pdf As New PdfSharp.Pdf.PdfDocument
+        Dim Field As New PdfSharp.Pdf.PdfDictionary(Pdf)
+        Field.Elements.SetName("/Type", "/Annot")
+        Field.Elements.SetName("/Subtype", "/Widget")
+        Field.Elements.SetName("/FT", "/Tx")
+        Field.Elements("/T") = New PdfSharp.Pdf.PdfString("Client")
+        Field.Elements("/Rect") = New PdfSharp.Pdf.PdfArray(Pdf, New PdfSharp.Pdf.PdfReal(50), New PdfSharp.Pdf.PdfReal(700), New PdfSharp.Pdf.PdfReal(250), New PdfSharp.Pdf.PdfReal(720))
+        Pdf.Internals.AddObject(Field)
+        Pdf.AddPage.Elements("/Annots") = New PdfSharp.Pdf.PdfArray(Pdf, Field.Reference)
+        Dim Form As New PdfSharp.Pdf.PdfDictionary(Pdf)
+        Form.Elements("/Fields") = New PdfSharp.Pdf.PdfArray(Pdf, Field.Reference)
+        Pdf.Internals.Catalog.Elements("/AcroForm") = Form
+        Dim PdfFile As String = IO.Path.Combine(Folder, "Order.pdf")
+        Pdf.Save(PdfFile)
+
+        ' The first read makes the mapping beside the form; the field is mapped and saved.
+        Using Mapping As SaleEstimates.CreatePDF_Define = OpenMapping(PdfFile)
+            Mapping.Parameters("Client").Value = "Project_Name"
+            Mapping.Parameters("Client").IsFormula = True
+            Mapping.Save()
+        End Using
+        Using Mapping As SaleEstimates.CreatePDF_Define = OpenMapping(PdfFile)
+            Xunit.Assert.Equal(New String() {"Client"}, Mapping.Parameters.ToKeysArray)
+            Xunit.Assert.Equal("Project_Name", Mapping.Parameters("Client").Value)
+            Xunit.Assert.Equal(SaleEstimates.CreatePDF_Define.FIELD_TYPE.Text, Mapping.Parameters("Client").Type)
+            Xunit.Assert.True(Mapping.Parameters("Client").IsFormula)
+        End Using
+        IO.Directory.Delete(Folder, True)
+    End Sub
+
 End Class

@@ -1,5 +1,7 @@
 ''' <summary>
 ''' A dictionary that XmlSerializer can write and read (as item elements holding a key and a value).
+''' A value that is IXmlSerializable writes and reads its own element (as CreatePDF_Define.Value_Define),
+''' so it is given the writer and reader itself, without a serializer's wrapper.
 ''' </summary>
 <Serializable()> _
 Public Class SerializableDictionary(Of TKey, TValue)
@@ -19,6 +21,10 @@ Public Class SerializableDictionary(Of TKey, TValue)
         Return New List(Of TValue)(Values).ToArray
     End Function
 
+    Private Shared Function ValueWritesItsElement() As Boolean
+        Return GetType(Xml.Serialization.IXmlSerializable).IsAssignableFrom(GetType(TValue))
+    End Function
+
     Public Function GetSchema() As Xml.Schema.XmlSchema Implements Xml.Serialization.IXmlSerializable.GetSchema
         Return Nothing
     End Function
@@ -35,7 +41,14 @@ Public Class SerializableDictionary(Of TKey, TValue)
             Dim Key As TKey = CType(KeySerializer.Deserialize(Reader), TKey)
             Reader.ReadEndElement()
             Reader.ReadStartElement("value")
-            Dim Value As TValue = CType(ValueSerializer.Deserialize(Reader), TValue)
+            Dim Value As TValue
+            If ValueWritesItsElement() Then
+                Value = CType(Activator.CreateInstance(GetType(TValue)), TValue)
+                Reader.MoveToContent()
+                CType(Value, Xml.Serialization.IXmlSerializable).ReadXml(Reader)
+            Else
+                Value = CType(ValueSerializer.Deserialize(Reader), TValue)
+            End If
             Reader.ReadEndElement()
             Add(Key, Value)
             Reader.ReadEndElement()
@@ -53,7 +66,11 @@ Public Class SerializableDictionary(Of TKey, TValue)
             KeySerializer.Serialize(Writer, Key)
             Writer.WriteEndElement()
             Writer.WriteStartElement("value")
-            ValueSerializer.Serialize(Writer, Item(Key))
+            If ValueWritesItsElement() Then
+                CType(Item(Key), Xml.Serialization.IXmlSerializable).WriteXml(Writer)
+            Else
+                ValueSerializer.Serialize(Writer, Item(Key))
+            End If
             Writer.WriteEndElement()
             Writer.WriteEndElement()
         Next
