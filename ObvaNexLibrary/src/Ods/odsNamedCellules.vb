@@ -22,7 +22,10 @@ Public Class odsNamedCellules
 
     Private Function Find(ByVal Name As String) As System.Xml.XmlElement
         SyncLock mDocument.Lock
-            Return Ranges(mDocument).Find(Function(R) R.GetAttribute("name", NsTable) = Name)
+            For Each Range As System.Xml.XmlElement In Ranges(mDocument)
+                If Range.GetAttribute("name", NsTable) = Name Then Return Range
+            Next
+            Return Nothing
         End SyncLock
     End Function
 
@@ -30,7 +33,11 @@ Public Class odsNamedCellules
     Public ReadOnly Property Keys() As String()
         Get
             SyncLock mDocument.Lock
-                Return Ranges(mDocument).ConvertAll(Function(R) R.GetAttribute("name", NsTable)).ToArray
+                Dim Result As New List(Of String)
+                For Each Range As System.Xml.XmlElement In Ranges(mDocument)
+                    Result.Add(Range.GetAttribute("name", NsTable))
+                Next
+                Return Result.ToArray
             End SyncLock
         End Get
     End Property

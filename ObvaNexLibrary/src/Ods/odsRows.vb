@@ -128,7 +128,11 @@ Public Class odsRows
     ''' <summary> Every row of the sheet, a repeated row once. </summary>
     Public Function ToArray() As odsRow()
         SyncLock mSheet.Document.Lock
-            Return RowElements(mSheet.Element).ConvertAll(Function(E) New odsRow(mSheet, E)).ToArray
+            Dim Result As New List(Of odsRow)
+            For Each Element As System.Xml.XmlElement In RowElements(mSheet.Element)
+                Result.Add(New odsRow(mSheet, Element))
+            Next
+            Return Result.ToArray
         End SyncLock
     End Function
 

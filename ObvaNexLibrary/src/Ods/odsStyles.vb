@@ -19,7 +19,10 @@ Public Class odsStyles
 
     ''' <summary> The named cell style whose internal name (style:name) is Name, or Nothing. </summary>
     Friend Function Find(ByVal Name As String) As System.Xml.XmlElement
-        Return CellStyles.Find(Function(S) S.GetAttribute("name", NsStyle) = Name)
+        For Each Style As System.Xml.XmlElement In CellStyles
+            If Style.GetAttribute("name", NsStyle) = Name Then Return Style
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -28,9 +31,10 @@ Public Class odsStyles
     Public ReadOnly Property CelluleStyles(ByVal Name As String) As odsStyle
         Get
             SyncLock mDocument.Lock
-                Dim Style As System.Xml.XmlElement = CellStyles.Find(Function(S) odsStyle.ShownName(S) = Name)
-                If Style Is Nothing Then Return Nothing
-                Return New odsStyle(mDocument, Style)
+                For Each Style As System.Xml.XmlElement In CellStyles
+                    If odsStyle.ShownName(Style) = Name Then Return New odsStyle(mDocument, Style)
+                Next
+                Return Nothing
             End SyncLock
         End Get
     End Property

@@ -72,7 +72,10 @@ Public Class Columns
     End Function
 
     Public Function IndexOf(ByVal Name As String) As Integer
-        Return mList.FindIndex(Function(c) String.Compare(c.Name, Name, StringComparison.OrdinalIgnoreCase) = 0)
+        For i As Integer = 0 To mList.Count - 1
+            If String.Compare(mList(i).Name, Name, StringComparison.OrdinalIgnoreCase) = 0 Then Return i
+        Next
+        Return -1
     End Function
     Public Function ContainsKey(ByVal Name As String) As Boolean
         Return IndexOf(Name) >= 0
@@ -102,7 +105,11 @@ Public Class Columns
     ''' </summary>
     Public ReadOnly Property KeysAll() As String()
         Get
-            Return mList.ConvertAll(Function(c) c.Name).ToArray
+            Dim Result As New List(Of String)
+            For Each ThisColumn As Column In mList
+                Result.Add(ThisColumn.Name)
+            Next
+            Return Result.ToArray
         End Get
     End Property
     Public ReadOnly Property Keys() As String()

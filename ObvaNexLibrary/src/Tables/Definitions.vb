@@ -67,7 +67,10 @@ Public Class ValuesDefinition
     End Sub
 
     Public Function IndexOf(ByVal NameOfColumn As String) As Integer
-        Return mList.FindIndex(Function(v) String.Compare(v.NameOfColumn, NameOfColumn, StringComparison.OrdinalIgnoreCase) = 0)
+        For i As Integer = 0 To mList.Count - 1
+            If String.Compare(mList(i).NameOfColumn, NameOfColumn, StringComparison.OrdinalIgnoreCase) = 0 Then Return i
+        Next
+        Return -1
     End Function
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As ValueDefinition
@@ -88,7 +91,11 @@ Public Class ValuesDefinition
     End Property
     Public ReadOnly Property Keys() As String()
         Get
-            Return mList.ConvertAll(Function(v) v.NameOfColumn).ToArray
+            Dim Result As New List(Of String)
+            For Each Value As ValueDefinition In mList
+                Result.Add(Value.NameOfColumn)
+            Next
+            Return Result.ToArray
         End Get
     End Property
 
@@ -248,7 +255,10 @@ Public Class FiltersDefinition
     ''' Position of the first condition on that column, or -1.
     ''' </summary>
     Public Function IndexOf(ByVal NameOfColumn As String) As Integer
-        Return mList.FindIndex(Function(f) String.Compare(f.NameOfColumn, NameOfColumn, StringComparison.OrdinalIgnoreCase) = 0)
+        For i As Integer = 0 To mList.Count - 1
+            If String.Compare(mList(i).NameOfColumn, NameOfColumn, StringComparison.OrdinalIgnoreCase) = 0 Then Return i
+        Next
+        Return -1
     End Function
 
     Private Shared Function IsOr(ByVal Filter As FilterDefinition) As Boolean
@@ -303,7 +313,10 @@ Public Class FiltersDefinition
         Dim Tables As New List(Of String)
         CollectTables(Tables)
         If Tables.Count = 0 AndAlso mColumns IsNot Nothing Then Tables.Add(mColumns.NameOfTable)
-        Dim Result As String = String.Join(", ", Tables.ConvertAll(Function(t) "[" & t & "]"))
+        For i As Integer = 0 To Tables.Count - 1
+            Tables(i) = "[" & Tables(i) & "]"
+        Next
+        Dim Result As String = String.Join(", ", Tables)
         If Len(Joined) > 0 Then Result &= If(Result.Length > 0, ", ", "") & Joined
         Return Result
     End Function
@@ -349,7 +362,11 @@ Public Class SelectionsDefinition
         Dim Table As ITable1 = TryCast(mData, ITable1)
         If Table Is Nothing OrElse Table.Keys Is Nothing OrElse Len(Table.CodeDelimitation) = 0 Then Return New String() {}
         Dim Prefix As String = Code & Table.CodeDelimitation
-        Return Array.FindAll(Table.Keys, Function(k) k.StartsWith(Prefix, StringComparison.Ordinal))
+        Dim Result As New List(Of String)
+        For Each Key As String In Table.Keys
+            If Key.StartsWith(Prefix, StringComparison.Ordinal) Then Result.Add(Key)
+        Next
+        Return Result.ToArray
     End Function
 
     Public Sub Add(ByVal Code As String)
@@ -464,7 +481,11 @@ Public Class CopyDefinition
     ''' The codes copied to, in the order of Keys.
     ''' </summary>
     Public Function ToArray() As String()
-        Return mKeys.ConvertAll(Function(k) mValues.Item(k)).ToArray
+        Dim Result As New List(Of String)
+        For Each Code As String In mKeys
+            Result.Add(mValues.Item(Code))
+        Next
+        Return Result.ToArray
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose
         mKeys.Clear()

@@ -118,7 +118,7 @@ Public Class Plugin_DB
                     End If
                     Dim NewColumn As Column = Result.Add(Name, NameInDB, NameOfTable)
                     NewColumn.Type = ColumnType(Reader.GetFieldType(i))
-                    If Array.Exists(Codes, Function(c) String.Compare(c, Name, StringComparison.OrdinalIgnoreCase) = 0) Then
+                    If HasName(Codes, Name) Then
                         NewColumn.IsPrimaryKey = True
                         NewColumn.Unique = Codes.Length = 1
                     End If
@@ -126,6 +126,13 @@ Public Class Plugin_DB
             End Using
         End Using
         Return Result
+    End Function
+    ''' <summary>Whether Names holds Name, in any case.</summary>
+    Friend Shared Function HasName(ByVal Names() As String, ByVal Name As String) As Boolean
+        For Each Other As String In Names
+            If String.Compare(Other, Name, StringComparison.OrdinalIgnoreCase) = 0 Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>

@@ -101,7 +101,11 @@ Public MustInherit Class Plugin_DBLink
         Return Result.ToArray
     End Function
     Private Function OrderSQL() As String
-        Return String.Join(", ", Array.ConvertAll(CodeColumns, Function(c) "[" & c & "]"))
+        Dim Parts As New List(Of String)
+        For Each NameColumn As String In CodeColumns
+            Parts.Add("[" & NameColumn & "]")
+        Next
+        Return String.Join(", ", Parts)
     End Function
 #End Region
 
@@ -124,7 +128,11 @@ Public MustInherit Class Plugin_DBLink
     ''' The codes of the rows whose code column Index holds Code.
     ''' </summary>
     Protected Function KeysWhere(ByVal Index As Integer, ByVal Code As String) As List(Of String())
-        Return mKeysAll.FindAll(Function(k) k(Index) = Code)
+        Dim Result As New List(Of String())
+        For Each Codes As String() In mKeysAll
+            If Codes(Index) = Code Then Result.Add(Codes)
+        Next
+        Return Result
     End Function
 
     ''' <summary>
@@ -167,7 +175,7 @@ Public MustInherit Class Plugin_DBLink
         Next
         If Row IsNot Nothing Then
             For Each Key As String In Row.Keys
-                If Array.Exists(CodeColumns, Function(c) String.Compare(c, Key, StringComparison.OrdinalIgnoreCase) = 0) OrElse mColumns.IndexOf(Key) < 0 Then Continue For
+                If Plugin_DB.HasName(CodeColumns, Key) OrElse mColumns.IndexOf(Key) < 0 Then Continue For
                 Names.Add("[" & mColumns(Key).NameInDB & "]")
                 Parameters.Add(Row.Item(Key))
             Next
@@ -190,11 +198,18 @@ Public MustInherit Class Plugin_DBLink
             For Each Source As String() In KeysWhere(Index, Key)
                 Dim Target() As String = CType(Source.Clone, String())
                 Target(Index) = Codes(Key)
-                If mKeysAll.Exists(Function(k) String.Join(vbNullChar, k) = String.Join(vbNullChar, Target)) Then Continue For
+                If HasKey(Target) Then Continue For
                 AddRow(Target, ReadRow(Source))
             Next
         Next
     End Sub
+
+    Private Function HasKey(ByVal Codes() As String) As Boolean
+        For Each Other As String() In mKeysAll
+            If String.Join(vbNullChar, Other) = String.Join(vbNullChar, Codes) Then Return True
+        Next
+        Return False
+    End Function
 
     Protected Sub UpdateRow(ByVal Codes() As String, ByVal Values As ValuesDefinition)
         CheckWritable()
@@ -356,6 +371,14 @@ Public Class Plugin_DBLink2
     Private Shared Function ToKey(ByVal Codes() As String) As KeyDefinition2
         Return New KeyDefinition2(Codes(0), Codes(1))
     End Function
+    ''' <summary>The code at Index of each of Keys.</summary>
+    Private Shared Function CodesAt(ByVal Keys As List(Of String()), ByVal Index As Integer) As String()
+        Dim Result As New List(Of String)
+        For Each Codes As String() In Keys
+            Result.Add(Codes(Index))
+        Next
+        Return Result.ToArray
+    End Function
 
     Public ReadOnly Property Keys() As KeyDefinition2() Implements ITable2.Keys
         Get
@@ -365,19 +388,23 @@ Public Class Plugin_DBLink2
     ''' <summary>The second codes linked to a code.</summary>
     Public ReadOnly Property Keys(ByVal Code As String) As String() Implements ITable2.Keys
         Get
-            Return KeysWhere(0, Code).ConvertAll(Function(k) k(1)).ToArray
+            Return CodesAt(KeysWhere(0, Code), 1)
         End Get
     End Property
     ''' <summary>The codes linked to a second code.</summary>
     Public ReadOnly Property Keys2(ByVal Code2 As String) As String() Implements ITable2.Keys2
         Get
-            Return KeysWhere(1, Code2).ConvertAll(Function(k) k(0)).ToArray
+            Return CodesAt(KeysWhere(1, Code2), 0)
         End Get
     End Property
     ''' <summary>Each key as one text: code, separator, second code.</summary>
     Public ReadOnly Property KeysBySeparator(ByVal UseSeparator As String) As String() Implements ITable2.KeysBySeparator
         Get
-            Return mKeysAll.ConvertAll(Function(k) k(0) & UseSeparator & k(1)).ToArray
+            Dim Result As New List(Of String)
+            For Each Codes As String() In mKeysAll
+                Result.Add(Codes(0) & UseSeparator & Codes(1))
+            Next
+            Return Result.ToArray
         End Get
     End Property
     Public Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition2() Implements ITable2.GetKeys
@@ -474,31 +501,43 @@ Public Class Plugin_DBLink3
         End Get
     End Property
 
+    Private Shared Function ToKey(ByVal Codes() As String) As KeyDefinition3
+        Return New KeyDefinition3(Codes(0), Codes(1), Codes(2))
+    End Function
+    ''' <summary>The codes at First and Second of each of Keys.</summary>
+    Private Shared Function Pairs(ByVal Keys As List(Of String()), ByVal First As Integer, ByVal Second As Integer) As KeyDefinition2()
+        Dim Result As New List(Of KeyDefinition2)
+        For Each Codes As String() In Keys
+            Result.Add(New KeyDefinition2(Codes(First), Codes(Second)))
+        Next
+        Return Result.ToArray
+    End Function
+
     Public ReadOnly Property Keys() As KeyDefinition3() Implements ITable3.Keys
         Get
-            Return mKeysAll.ConvertAll(Function(k) New KeyDefinition3(k(0), k(1), k(2))).ToArray
+            Return mKeysAll.ConvertAll(AddressOf ToKey).ToArray
         End Get
     End Property
     ''' <summary>The pairs (Code2, Code3) linked to a code.</summary>
     Public ReadOnly Property Keys(ByVal Code As String) As KeyDefinition2() Implements ITable3.Keys
         Get
-            Return KeysWhere(0, Code).ConvertAll(Function(k) New KeyDefinition2(k(1), k(2))).ToArray
+            Return Pairs(KeysWhere(0, Code), 1, 2)
         End Get
     End Property
     ''' <summary>The pairs (Code, Code3) linked to a second code.</summary>
     Public ReadOnly Property Keys2(ByVal Code2 As String) As KeyDefinition2() Implements ITable3.Keys2
         Get
-            Return KeysWhere(1, Code2).ConvertAll(Function(k) New KeyDefinition2(k(0), k(2))).ToArray
+            Return Pairs(KeysWhere(1, Code2), 0, 2)
         End Get
     End Property
     ''' <summary>The pairs (Code, Code2) linked to a third code.</summary>
     Public ReadOnly Property Keys3(ByVal Code3 As String) As KeyDefinition2() Implements ITable3.Keys3
         Get
-            Return KeysWhere(2, Code3).ConvertAll(Function(k) New KeyDefinition2(k(0), k(1))).ToArray
+            Return Pairs(KeysWhere(2, Code3), 0, 1)
         End Get
     End Property
     Public Function GetKeys(ByRef Filter As FiltersDefinition) As KeyDefinition3() Implements ITable3.GetKeys
-        Return KeysFiltered(Filter).ConvertAll(Function(k) New KeyDefinition3(k(0), k(1), k(2))).ToArray
+        Return KeysFiltered(Filter).ConvertAll(AddressOf ToKey).ToArray
     End Function
 
     Default Public ReadOnly Property Rows(ByVal Code As String, ByVal Code2 As String, ByVal Code3 As String) As Row Implements ITable3.Rows

@@ -48,12 +48,15 @@ Public MustInherit Class Plugin_Table
     Protected Function SortKeys(ByVal Keys As IEnumerable(Of String)) As String()
         Dim Result As New List(Of String)(Keys)
         If mTypeSortKey = eTypeSort.eNumerical Then
-            Result.Sort(Function(a, b) Val(a).CompareTo(Val(b)))
+            Result.Sort(AddressOf CompareNumerical)
         Else
             Result.Sort(StringComparer.Ordinal)
         End If
         If Result.Count = 0 Then Return Nothing
         Return Result.ToArray
+    End Function
+    Private Shared Function CompareNumerical(ByVal a As String, ByVal b As String) As Integer
+        Return Val(a).CompareTo(Val(b))
     End Function
 
 #Region "Code rules"

@@ -141,7 +141,10 @@ Public Class Row
         Return mValues.ContainsKey(Key)
     End Function
     Public Function IndexOfKey(ByVal Key As String) As Integer
-        Return mKeys.FindIndex(Function(k) String.Compare(k, Key, StringComparison.OrdinalIgnoreCase) = 0)
+        For i As Integer = 0 To mKeys.Count - 1
+            If String.Compare(mKeys(i), Key, StringComparison.OrdinalIgnoreCase) = 0 Then Return i
+        Next
+        Return -1
     End Function
     Public Function IndexOf(ByVal Key As String) As Integer
         Return IndexOfKey(Key)
