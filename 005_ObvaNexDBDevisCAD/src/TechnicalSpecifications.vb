@@ -74,7 +74,10 @@ Public Class TechnicalSpecifications
             Using cmd As DbCommand = Me.GetCommand("SELECT COUNT([Code]) FROM [" & mNameTable & "];", mConnexion)
                 If cmd.ExecuteScalar() > 0 Then Throw New ExceptionTranslated(52700)
             End Using
-            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=" & GetStringForDB(value) & " WHERE [Id]='DelimitationCodeTechnicalSpecification';", mConnexion)
+            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=? WHERE [Id]='DelimitationCodeTechnicalSpecification';", mConnexion)
+
+                AddParameter(cmd, "Value", value)
+
                 If cmd.ExecuteNonQuery = 0 Then Throw New ExceptionTranslated(52701)
             End Using
 
@@ -92,7 +95,10 @@ Public Class TechnicalSpecifications
             Using cmd As DbCommand = Me.GetCommand("SELECT COUNT([Code]) FROM [" & mNameTable & "];", mConnexion)
                 If cmd.ExecuteScalar() > 0 Then Throw New ExceptionTranslated(52700)
             End Using
-            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=" & GetStringForDB(value) & " WHERE [Id]='FormatCodeTechnicalSpecification';", mConnexion)
+            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=? WHERE [Id]='FormatCodeTechnicalSpecification';", mConnexion)
+
+                AddParameter(cmd, "Value", value)
+
                 If cmd.ExecuteNonQuery = 0 Then Throw New ExceptionTranslated(52702)
             End Using
 
@@ -110,7 +116,10 @@ Public Class TechnicalSpecifications
             Using cmd As DbCommand = Me.GetCommand("SELECT COUNT([Code]) FROM [" & mNameTable & "];", mConnexion)
                 If cmd.ExecuteScalar() > 0 Then Throw New ExceptionTranslated(52700)
             End Using
-            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=" & GetStringForDB(value) & " WHERE [Id]='AutoResizeFormatCodeTechnicalSpecification';", mConnexion)
+            Using cmd As DbCommand = Me.GetCommand("UPDATE [Parameters] SET [Value]=? WHERE [Id]='AutoResizeFormatCodeTechnicalSpecification';", mConnexion)
+
+                AddParameter(cmd, "Value", CStr(value))
+
                 If cmd.ExecuteNonQuery = 0 Then Throw New ExceptionTranslated(52702)
             End Using
 

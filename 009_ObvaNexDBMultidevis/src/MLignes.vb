@@ -52,13 +52,17 @@ Public Class MLignes
         Return Line
     End Function
 
+    Private Shared Function CompareLongestFirst(ByVal a As String, ByVal b As String) As Integer
+        Return b.Length.CompareTo(a.Length)
+    End Function
+
     ''' <summary>
     ''' Gives each chapter, deepest first, the totals of the lines under it (unit values times
     ''' quantity) as its unit values, and writes them into its [Etude] row.
     ''' </summary>
     Public Sub UpdatePrice()
         Dim Codes As New List(Of String)(mLines.Keys)
-        Codes.Sort(Function(a, b) b.Length.CompareTo(a.Length))
+        Codes.Sort(AddressOf CompareLongestFirst)
         For Each Code As String In Codes
             Dim Chapter As MLigne = Nothing
             For Each Other As KeyValuePair(Of String, MLigne) In mLines

@@ -69,7 +69,11 @@ Public MustInherit Class PreviewElement
     Protected Sub AddLinks(ByVal Links As List(Of LinkItem), ByVal Kind As String, ByVal Codes As IEnumerable(Of String))
         If Codes Is Nothing Then Exit Sub
         For Each Code As String In Codes
-            If Not Links.Exists(Function(L As LinkItem) L.Kind = Kind AndAlso L.Code = Code) Then Links.Add(New LinkItem With {.Kind = Kind, .Code = Code})
+            Dim Found As Boolean = False
+            For Each L As LinkItem In Links
+                If L.Kind = Kind AndAlso L.Code = Code Then Found = True : Exit For
+            Next
+            If Not Found Then Links.Add(New LinkItem With {.Kind = Kind, .Code = Code})
         Next
     End Sub
 

@@ -10,21 +10,24 @@ Partial Public Class SaleInterface
         If View Is Nothing Then View = gdDetails
         Using Image As New Bitmap(Math.Max(View.Width, 1), Math.Max(View.Height, 1))
             View.DrawToBitmap(Image, New Rectangle(0, 0, Image.Width, Image.Height))
-            Dim PrintPage As System.Drawing.Printing.PrintPageEventHandler =
-                Sub(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
-                    Dim Scale As Double = Math.Min(1.0, Math.Min(e.MarginBounds.Width / Image.Width, e.MarginBounds.Height / Image.Height))
-                    e.Graphics.DrawImage(Image, e.MarginBounds.Left, e.MarginBounds.Top, CInt(Image.Width * Scale), CInt(Image.Height * Scale))
-                    e.HasMorePages = False
-                End Sub
+            mPrintImage = Image
             With mSaleEstimates.Printer.Document
-                AddHandler .PrintPage, PrintPage
+                AddHandler .PrintPage, AddressOf Print_PrintPage
                 Try
                     .Print()
                 Finally
-                    RemoveHandler .PrintPage, PrintPage
+                    RemoveHandler .PrintPage, AddressOf Print_PrintPage
                 End Try
             End With
         End Using
+    End Sub
+
+    Private mPrintImage As Bitmap
+    Private Sub Print_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
+        Dim Image As Bitmap = mPrintImage
+        Dim Scale As Double = Math.Min(1.0, Math.Min(e.MarginBounds.Width / Image.Width, e.MarginBounds.Height / Image.Height))
+        e.Graphics.DrawImage(Image, e.MarginBounds.Left, e.MarginBounds.Top, CInt(Image.Width * Scale), CInt(Image.Height * Scale))
+        e.HasMorePages = False
     End Sub
 
     Private Sub mnuBuildingContractDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuildingContractDuplicate.Click

@@ -26,23 +26,16 @@ Partial Friend Class RPCommon
       Dim Worker As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
       Dim Batch As New RPBatch(Me.Generalities, Me.Estimate, Me.VATs, Me.BuildingContract, Keys, Worker)
       Me.Items.Add(Keys(0), Batch)
-      AddHandler Worker.DoWork, Sub(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
-                                  Try
-                                    Batch.Calcul(sender, e)
-                                  Finally
-                                    BatchesDone.Signal()
-                                  End Try
-                                End Sub
+      Batch.BatchesDone = BatchesDone
+      AddHandler Worker.DoWork, AddressOf Batch.CalculThenSignal
       Progress.Add(Worker, Keys(0) & " " & Me.Estimate.GetStringValue(Keys(0), "Title"))
     Next
     For Each Keys As String() In GetBatches(Me.Articles.Keys, Me.Articles.CodeDelimitation)
       Dim Worker As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
       Dim Article As New RPArticles(Me.Generalities, Me.Estimate, Me.Articles, Keys, Worker)
       Me.ItemsArticles.Add(Keys(0), Article)
-      AddHandler Worker.DoWork, Sub(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
-                                  BatchesDone.Wait()
-                                  Article.Calcul(sender, e)
-                                End Sub
+      Article.BatchesDone = BatchesDone
+      AddHandler Worker.DoWork, AddressOf Article.WaitThenCalcul
       Progress.Add(Worker, Keys(0) & " " & Me.Articles.GetStringValue(Keys(0), "Title"))
     Next
     If Me.Items.Count = 0 AndAlso Me.ItemsArticles.Count = 0 Then Exit Sub
@@ -78,11 +71,28 @@ Partial Friend Class RPBatch
   Public ReadOnly Estimate As EstimatedSpecificationsDefinition
   Public ReadOnly VATs As VATsDefinition
   Public ReadOnly BuildContract As BuildingContractDefinition
+  Public BatchesDone As System.Threading.CountdownEvent
+  '
+  ''' <summary>The DoWork of the batch's worker: Calcul, then signals BatchesDone, even on error.</summary>
+  Public Sub CalculThenSignal(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Try
+      Me.Calcul(sender, e)
+    Finally
+      Me.BatchesDone.Signal()
+    End Try
+  End Sub
 End Class
 '
 Partial Friend Class RPArticles
   Public ReadOnly Estimate As EstimatedSpecificationsDefinition
   Public ReadOnly Articles As ArticlesDefinition
+  Public BatchesDone As System.Threading.CountdownEvent
+  '
+  ''' <summary>The DoWork of the article's worker: waits until every batch is done, then Calcul.</summary>
+  Public Sub WaitThenCalcul(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+    Me.BatchesDone.Wait()
+    Me.Calcul(sender, e)
+  End Sub
 End Class
 '
 Partial Friend MustInherit Class RPItem

@@ -309,7 +309,7 @@ Public Class CollectorView
                 Right -= Column.Width
             Next
             If Columns.Length > 0 Then
-                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, Function(Column) Column.Caption)
+                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, True, Nothing)
                 Y += LineHeight
             End If
             Dim First As Boolean = True
@@ -318,7 +318,7 @@ Public Class CollectorView
                 Dim Level As Integer = GetLevelCode(Code, mTree.Data.CodeDelimitation)
                 If Not First AndAlso Level = 0 AndAlso mTree.Data.Layout IsNot Nothing AndAlso mTree.Data.Layout.Data.Grid.BreakByLevel0 Then Exit Do
                 First = False
-                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, Function(Column) mTree.GetColumnText(Code, Column))
+                PrintColumns(e.Graphics, Font, Columns, Y, LineHeight, e.MarginBounds.Right, False, Code)
                 Dim Text As String = mTree.GetNodeText(Code)
                 Dim X As Single = e.MarginBounds.Left + 15 * Level
                 e.Graphics.DrawString(Text, Font, Brushes.Black, New RectangleF(X, Y, Math.Max(Right - X, 1), LineHeight))
@@ -329,13 +329,13 @@ Public Class CollectorView
         e.HasMorePages = mPrintIndex < Keys.Length
     End Sub
 
-    ''' <summary>One line of the grid columns, right-aligned, the last ending at Right.</summary>
-    Private Shared Sub PrintColumns(ByVal Graphics As Graphics, ByVal Font As Font, ByVal Columns As TableViewStyle.GridElement(), ByVal Y As Single, ByVal LineHeight As Single, ByVal Right As Single, ByVal Text As Func(Of TableViewStyle.GridElement, String))
+    ''' <summary>One line of the grid columns (their captions with Header, else their texts for Code), right-aligned, the last ending at Right.</summary>
+    Private Sub PrintColumns(ByVal Graphics As Graphics, ByVal Font As Font, ByVal Columns As TableViewStyle.GridElement(), ByVal Y As Single, ByVal LineHeight As Single, ByVal Right As Single, ByVal Header As Boolean, ByVal Code As String)
         Using Format As New StringFormat
             Format.Alignment = StringAlignment.Far
             For Index As Integer = Columns.Length - 1 To 0 Step -1
                 Right -= Columns(Index).Width
-                Graphics.DrawString(Text(Columns(Index)), Font, Brushes.Black, New RectangleF(Right, Y, Columns(Index).Width - 4, LineHeight), Format)
+                Graphics.DrawString(If(Header, Columns(Index).Caption, mTree.GetColumnText(Code, Columns(Index))), Font, Brushes.Black, New RectangleF(Right, Y, Columns(Index).Width - 4, LineHeight), Format)
             Next
         End Using
     End Sub

@@ -45,11 +45,17 @@ Public Class ListCitiesBox
 
     ''' <summary>The index of the first city whose code starts with Text, -1 for none.</summary>
     Public Function IndexOfCodeStartWith(ByVal Text As String) As Integer
-        Return IndexOfStart(Text, Function(City) City.Code)
+        Return IndexOfStart(Text, AddressOf CodeOf)
     End Function
     ''' <summary>The index of the first city whose name starts with Text (any case), -1 for none.</summary>
     Public Function IndexOfNameStartWith(ByVal Text As String) As Integer
-        Return IndexOfStart(Text, Function(City) City.Name)
+        Return IndexOfStart(Text, AddressOf NameOfCity)
+    End Function
+    Private Shared Function CodeOf(ByVal City As CitiesItem) As String
+        Return City.Code
+    End Function
+    Private Shared Function NameOfCity(ByVal City As CitiesItem) As String
+        Return City.Name
     End Function
     Private Function IndexOfStart(ByVal Text As String, ByVal Field As Func(Of CitiesItem, String)) As Integer
         If String.IsNullOrEmpty(Text) Then Return -1

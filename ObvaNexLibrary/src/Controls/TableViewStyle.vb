@@ -190,7 +190,7 @@ Public Class TableViewStyle
             If DataColumns IsNot Nothing Then
                 For Index As Integer = 0 To DataColumns.Count - 1
                     Dim Name As String = DataColumns.Item(Index).Name
-                    lstColumns.Items.Add(Name, mLayout.Data.Grid.Columns.Exists(Function(c) c.Name = Name))
+                    lstColumns.Items.Add(Name, HasColumn(Name))
                 Next
             End If
             mSourceChanged(Me, cmbMainData.SelectedIndex, cmbSecondaryData.SelectedIndex)
@@ -206,9 +206,9 @@ Public Class TableViewStyle
                 .MainData = cmbMainData.SelectedIndex
                 .SecondaryData = cmbSecondaryData.SelectedIndex
                 .BreakByLevel0 = chkBreakByLevel0.Checked
-                .Columns.RemoveAll(Function(c) Not lstColumns.CheckedItems.Contains(c.Name))
+                .Columns.RemoveAll(AddressOf IsUnchecked)
                 For Each Name As String In lstColumns.CheckedItems
-                    If Not .Columns.Exists(Function(c) c.Name = Name) Then
+                    If Not HasColumn(Name) Then
                         Dim Element As New GridElement
                         Element.Name = Name
                         Element.Caption = Name
@@ -217,6 +217,15 @@ Public Class TableViewStyle
                 Next
             End With
         End Sub
+        Private Function IsUnchecked(ByVal c As GridElement) As Boolean
+            Return Not lstColumns.CheckedItems.Contains(c.Name)
+        End Function
+        Private Function HasColumn(ByVal Name As String) As Boolean
+            For Each c As GridElement In mLayout.Data.Grid.Columns
+                If c.Name = Name Then Return True
+            Next
+            Return False
+        End Function
     End Class
 
 End Class

@@ -116,9 +116,15 @@ Public Class TreeView
         If mData Is Nothing Then Return New String() {}
         Dim Keys As String() = mData.Keys
         If Keys Is Nothing Then Return New String() {}
-        If mActiveFilter AndAlso mSelections IsNot Nothing Then Keys = Array.FindAll(Keys, Function(Code) mSelections.ContainsKey(Code))
+        If mActiveFilter AndAlso mSelections IsNot Nothing Then Keys = Array.FindAll(Keys, AddressOf IsSelected)
         If mShowHidden Then Return Keys
-        Return Array.FindAll(Keys, Function(Code) Not IsTrue(mData.Rows(Code), "Hidden"))
+        Return Array.FindAll(Keys, AddressOf IsShown)
+    End Function
+    Private Function IsSelected(ByVal Code As String) As Boolean
+        Return mSelections.ContainsKey(Code)
+    End Function
+    Private Function IsShown(ByVal Code As String) As Boolean
+        Return Not IsTrue(mData.Rows(Code), "Hidden")
     End Function
 
     Private Sub InvalidateView() Implements ControlToView.Invalidate

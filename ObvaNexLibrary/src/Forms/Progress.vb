@@ -92,13 +92,17 @@ Public Class Progress
         End Get
         Set(ByVal value As String)
             If InvokeRequired Then
-                Invoke(New Action(Of String)(Sub(v As String) Me.Title = v), value)
+                Invoke(New Action(Of String)(AddressOf SetTitle), value)
             Else
                 lblTitle.Text = value
                 Text = value
             End If
         End Set
     End Property
+
+    Private Sub SetTitle(ByVal v As String)
+        Me.Title = v
+    End Sub
 
     ''' <summary>How the run ended; Nothing until a worker completed.</summary>
     Public ReadOnly Property Response() As RunWorkerCompletedEventArgs
@@ -162,7 +166,18 @@ Public Class Progress
     End Sub
 
     Private Function ItemOf(ByVal Worker As Object) As WorkItem
-        Return mItems.Find(Function(i As WorkItem) i.Worker Is Worker)
+        For Each i As WorkItem In mItems
+            If i.Worker Is Worker Then Return i
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function IsDone(ByVal i As WorkItem) As Boolean
+        Return i.Done
+    End Function
+
+    Private Shared Function IsBusy(ByVal i As WorkItem) As Boolean
+        Return i.Worker.IsBusy
     End Function
 
     Private Sub Worker_ProgressChanged(ByVal sender As Object, ByVal e As ProgressChangedEventArgs)
@@ -187,7 +202,7 @@ Public Class Progress
         End If
         ' Without threads the loop of Progress_Shown goes on and ends the run.
         If Not mMultiThread Then Return
-        If Not mItems.TrueForAll(Function(i As WorkItem) i.Done) Then
+        If Not mItems.TrueForAll(AddressOf IsDone) Then
             If Not mParallel AndAlso e.Error Is Nothing AndAlso Not e.Cancelled AndAlso Not mCancelRequested Then
                 mItems(mItems.IndexOf(Item) + 1).Worker.RunWorkerAsync()
             ElseIf Not mParallel Then
@@ -195,7 +210,7 @@ Public Class Progress
                 For Each Other As WorkItem In mItems
                     If Not Other.Worker.IsBusy Then Other.Done = True
                 Next
-                If mItems.TrueForAll(Function(i As WorkItem) i.Done) Then Finish()
+                If mItems.TrueForAll(AddressOf IsDone) Then Finish()
             End If
             Return
         End If
@@ -232,7 +247,7 @@ Public Class Progress
         For Each Item As WorkItem In mItems
             If Item.Worker.IsBusy Then Item.Worker.CancelAsync()
         Next
-        If mStarted AndAlso mMultiThread AndAlso Not mItems.Exists(Function(i As WorkItem) i.Worker.IsBusy) Then
+        If mStarted AndAlso mMultiThread AndAlso Not mItems.Exists(AddressOf IsBusy) Then
             For Each Item As WorkItem In mItems
                 Item.Done = True
             Next
@@ -242,7 +257,7 @@ Public Class Progress
 
     Private Sub Progress_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' The window stays while a worker runs; closing it asks them to stop when allowed.
-        If mItems.Exists(Function(i As WorkItem) i.Worker.IsBusy) Then
+        If mItems.Exists(AddressOf IsBusy) Then
             CancelWorks()
             e.Cancel = True
         End If

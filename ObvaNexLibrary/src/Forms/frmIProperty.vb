@@ -224,7 +224,7 @@ Public Class frmIProperty
             Dim Linked As New List(Of String)
             Dim LinkedKeys As String() = Table.Keys(Key)
             If LinkedKeys IsNot Nothing Then Linked.AddRange(LinkedKeys)
-            If Selection_Match(Linked.Count, AnyOf, Codes.Count, Function(i As Integer) Linked.Contains(Codes(i))) Then Result.Add(Key)
+            If Selection_Match(Linked, AnyOf, Codes) Then Result.Add(Key)
         Next
         Return Result
     End Function
@@ -239,16 +239,27 @@ Public Class frmIProperty
         For Each Key As String In AllKeys
             Dim Linked As KeyDefinition2() = Table.Keys(Key)
             If Linked Is Nothing Then Linked = New KeyDefinition2() {}
-            If Selection_Match(Linked.Length, AnyOf, Codes.Count, _
-                Function(i As Integer) Array.Exists(Linked, Function(k As KeyDefinition2) k.Code = Codes(i).Code AndAlso (Use <> TypeUseCode.Key OrElse k.Code2 = Codes(i).Code2))) Then Result.Add(Key)
+            If Selection_Match(Linked, Use, AnyOf, Codes) Then Result.Add(Key)
         Next
         Return Result
     End Function
 
-    Private Shared Function Selection_Match(ByVal LinkedCount As Integer, ByVal AnyOf As Boolean, ByVal CodesCount As Integer, ByVal IsLinked As Func(Of Integer, Boolean)) As Boolean
-        If CodesCount = 0 Then Return LinkedCount = 0
-        For i As Integer = 0 To CodesCount - 1
-            If IsLinked(i) = AnyOf Then Return AnyOf
+    Private Shared Function Selection_Match(ByVal Linked As List(Of String), ByVal AnyOf As Boolean, ByVal Codes As List(Of String)) As Boolean
+        If Codes.Count = 0 Then Return Linked.Count = 0
+        For i As Integer = 0 To Codes.Count - 1
+            If Linked.Contains(Codes(i)) = AnyOf Then Return AnyOf
+        Next
+        Return Not AnyOf
+    End Function
+
+    Private Shared Function Selection_Match(ByVal Linked As KeyDefinition2(), ByVal Use As TypeUseCode, ByVal AnyOf As Boolean, ByVal Codes As List(Of KeyDefinition2)) As Boolean
+        If Codes.Count = 0 Then Return Linked.Length = 0
+        For i As Integer = 0 To Codes.Count - 1
+            Dim IsLinked As Boolean = False
+            For Each k As KeyDefinition2 In Linked
+                If k.Code = Codes(i).Code AndAlso (Use <> TypeUseCode.Key OrElse k.Code2 = Codes(i).Code2) Then IsLinked = True : Exit For
+            Next
+            If IsLinked = AnyOf Then Return AnyOf
         Next
         Return Not AnyOf
     End Function
@@ -275,7 +286,11 @@ Public Class frmIProperty
         If rbOptionAll.Checked Then Return
         Dim Delimitation As String = GetCodeDelimitation()
         Dim FolderOnly As Boolean = rbOptionFolderOnly.Checked
-        Codes = Codes.FindAll(Function(Code As String) Generals.IsFolder(AllKeys, Code, Delimitation) = FolderOnly)
+        Dim Found As New List(Of String)
+        For Each Code As String In Codes
+            If Generals.IsFolder(AllKeys, Code, Delimitation) = FolderOnly Then Found.Add(Code)
+        Next
+        Codes = Found
     End Sub
 #End Region
 
