@@ -42,4 +42,18 @@ Public Class DongleTests
         Xunit.Assert.Equal("Invalid code.", Dongle_6.General.fDongle.lblMessage.Text)
     End Sub
 
+    <Xunit.Fact>
+    Public Sub ProgrammingFromTheLicenceServerIsRefused()
+        Dim Dng As New Dongle_6.HardDongle.DongleDef("5510000042", Dongle_6.HardDongle.TypeDongle.Sentinel)
+        Dim Message As String = ""
+
+        Try
+            Dongle_6.General.Dongles.ApplyCode(Dng)
+        Catch ex As Exception
+            Message = ex.Message
+        End Try
+
+        Xunit.Assert.Equal("There is no codes", Message)
+    End Sub
+
 End Class

@@ -203,14 +203,14 @@ Partial Friend Class HardDongle
 
     ''' <summary>
     ''' The value of a code function on a Sentinel key, read from its cells as the Actikey versions
-    ''' read theirs: "0001" gives 999, a product's version or module its cell, a date the sum of its
-    ''' cells (2100 once the year reaches 2100), the rent time its two cells between 1 and 65529.
-    ''' Any other function, or a key not found, gives 0.
+    ''' read theirs: "0001" gives 999 once the key is read, a product's version or module its cell,
+    ''' a date the sum of its cells (2100 once the year reaches 2100), the rent time its two cells
+    ''' between 1 and 65529. Any other function, or a key not found, gives 0.
     ''' </summary>
     Private Function ChecksumDongleUSB(ByVal Serial As String, ByVal Index As String) As Integer
         Dim Cells() As Integer
         Select Case Index
-            Case "0001" : Return 999
+            Case "0001" : Cells = Nothing
             Case "4710", "6920" : Cells = New Integer() {15}
             Case "2011", "4529" : Cells = New Integer() {16}
             Case "3112", "1222" : Cells = New Integer() {17}
@@ -232,6 +232,7 @@ Partial Friend Class HardDongle
 
         Dim Reg() As String = ReadRegistreUSB(Serial)
         If Reg Is Nothing Then Return 0
+        If Index = "0001" Then Return 999
         If Index = "8814" Then
             For Each Cell As Integer In Cells
                 If CInt(Reg(Cell)) > 0 AndAlso CInt(Reg(Cell)) < 65530 Then ChecksumDongleUSB += CInt(Reg(Cell))

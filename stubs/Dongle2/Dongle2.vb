@@ -5,7 +5,13 @@
 Namespace Dongle2
 
     Public Class Dongle2
-        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+        Implements System.IDisposable
+
+        Public Property Credentials As System.Net.ICredentials
+        Public Property Proxy As System.Net.IWebProxy
+
+        Public Sub Dispose() Implements System.IDisposable.Dispose
+        End Sub
 
         Public Function ReadDongle(ByVal Serial As String) As Byte()
             Throw Refused()
