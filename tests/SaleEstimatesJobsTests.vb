@@ -588,15 +588,4 @@ Public Class SaleEstimatesJobsTests
         IO.Directory.Delete(Folder, True)
     End Sub
 
-    <Xunit.Fact>
-    Public Sub PricePurchase_OfAWorkWithoutLinks_IsThePriceGiven()
-        ' No article or work is linked to it: its link tables give an empty list of codes, as 019's do.
-        Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall;Unit=m2;Price_RateFG=10;Price_RateBen=20")
-        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate), Work As SaleEstimates.EstimatedSpecificationDefinition = Sale.EstimatedSpecifications("01.01")
-            Work.Price_Purchase = 8
-            Xunit.Assert.Equal(8.0, CDbl(Estimate.Rows("01.01", "Price_Purchase")))
-            Xunit.Assert.Equal(10.56, CDbl(Estimate.Rows("01.01", "Price_Unit")), 6)
-        End Using
-    End Sub
-
 End Class

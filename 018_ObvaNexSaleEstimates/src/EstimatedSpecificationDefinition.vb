@@ -803,7 +803,7 @@ Imports ObvaNex.Library
 
                 ' A line with article or work links ignores the given Value. Its purchase price is
                 ' rebuilt from the links instead, so manual entry is overridden.
-                If (ArticlesKeys IsNot Nothing AndAlso ArticlesKeys.Length > 0) OrElse (WorksKeys IsNot Nothing AndAlso WorksKeys.Length > 0) Then
+                If ArticlesKeys IsNot Nothing OrElse WorksKeys IsNot Nothing Then
                     Total_Purchase = 0
                     Total_Production = 0
 
@@ -982,7 +982,7 @@ Imports ObvaNex.Library
             Dim WorksKeys() As String = Nothing
             If mWorksLink IsNot Nothing Then WorksKeys = mWorksLink.Keys()
 
-            If (ArticlesKeys IsNot Nothing AndAlso ArticlesKeys.Length > 0) OrElse (WorksKeys IsNot Nothing AndAlso WorksKeys.Length > 0) Then
+            If ArticlesKeys IsNot Nothing OrElse WorksKeys IsNot Nothing Then
                 ' Assigning the property to itself forces the purchase to be rebuilt from the
                 ' article and work links.
                 Price_PurchaseNotUpdateByContractor = Price_PurchaseNotUpdateByContractor
