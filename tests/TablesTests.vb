@@ -256,6 +256,8 @@ Public Class TablesTests
             Xunit.Assert.True(Links.Initializes(Plugin))
             Xunit.Assert.Equal(New String() {"A1", "A2"}, Links.Keys("W1"))
             Xunit.Assert.Equal(New String() {"W1", "W2"}, Links.Keys2("A1"))
+            ' A code without links gives Nothing: the callers read that as "no links" (018 keeps a line's price then).
+            Xunit.Assert.Null(Links.Keys("W9"))
             Xunit.Assert.Equal(4.0, CDbl(Links.Rows("W2", "A1", "Quantity")))
 
             Dim Copy As New Library.CopyDefinition

@@ -371,8 +371,9 @@ Public Class Plugin_DBLink2
     Private Shared Function ToKey(ByVal Codes() As String) As KeyDefinition2
         Return New KeyDefinition2(Codes(0), Codes(1))
     End Function
-    ''' <summary>The code at Index of each of Keys.</summary>
+    ''' <summary>The code at Index of each of Keys; Nothing when there is none (a code without links).</summary>
     Private Shared Function CodesAt(ByVal Keys As List(Of String()), ByVal Index As Integer) As String()
+        If Keys.Count = 0 Then Return Nothing
         Dim Result As New List(Of String)
         For Each Codes As String() In Keys
             Result.Add(Codes(Index))
@@ -504,8 +505,9 @@ Public Class Plugin_DBLink3
     Private Shared Function ToKey(ByVal Codes() As String) As KeyDefinition3
         Return New KeyDefinition3(Codes(0), Codes(1), Codes(2))
     End Function
-    ''' <summary>The codes at First and Second of each of Keys.</summary>
+    ''' <summary>The codes at First and Second of each of Keys; Nothing when there is none (a code without links).</summary>
     Private Shared Function Pairs(ByVal Keys As List(Of String()), ByVal First As Integer, ByVal Second As Integer) As KeyDefinition2()
+        If Keys.Count = 0 Then Return Nothing
         Dim Result As New List(Of KeyDefinition2)
         For Each Codes As String() In Keys
             Result.Add(New KeyDefinition2(Codes(First), Codes(Second)))
