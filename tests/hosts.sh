@@ -7,11 +7,13 @@
 # - Hercule (015) connects to a Firebird server: Debian's firebird3.0-server, started here on
 #   localhost:3050; SYSDBA's password is set to the one the plug-in logs in with when it is given
 #   no user (masterkey).
+# - Printing (017's and 018's windows): Debian's cups with printer-driver-cups-pdf, cupsd started
+#   here, and a queue PDF, the default printer, that writes each print as a PDF under ~/PDF.
 set -e
 ROOT="$(cd "$(dirname "$0")/.." && pwd)"
 
 Missing=""
-for Package in unixodbc libsqliteodbc sqlite3 firebird3.0-server; do
+for Package in unixodbc libsqliteodbc sqlite3 firebird3.0-server cups printer-driver-cups-pdf; do
     dpkg -s "$Package" >/dev/null 2>&1 || Missing="$Missing $Package"
 done
 if [ -n "$Missing" ]; then
@@ -41,3 +43,12 @@ if ! printf "CREATE DATABASE 'localhost:%s' USER 'SYSDBA' PASSWORD 'masterkey';\
     printf "CREATE DATABASE 'localhost:%s' USER 'SYSDBA' PASSWORD '%s';\nALTER USER SYSDBA PASSWORD 'masterkey';\nCOMMIT;\n" "$Probe" "$ISC_PASSWORD" | isql-fb -q
 fi
 printf "DROP DATABASE;\n" | isql-fb -q -user SYSDBA -password masterkey "localhost:$Probe"
+
+# Printing
+service cups start >/dev/null
+for i in $(seq 1 30); do
+    lpstat -r 2>/dev/null | grep -qx "scheduler is running" && break
+    sleep 1
+done
+lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_noopt.ppd -E
+lpadmin -d PDF

@@ -36,9 +36,12 @@ Partial Friend Class frmInterface
     Private Sub mnuPrintView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPrintView.Click
         Try
             mMaterials.Printer.Document.DocumentName = Text
+            Dim Controller As Printing.PrintController = mMaterials.Printer.Document.PrintController
             Using Preview As New PrintPreviewDialog With {.Document = mMaterials.Printer.Document}
                 Preview.ShowDialog(Me)
             End Using
+            ' Mono's preview leaves its own controller on the document, which mnuPrint would then print to.
+            mMaterials.Printer.Document.PrintController = Controller
         Catch ex As Exception
             GeneralsMat.SendMessageBox(mMaterials, MsgBoxStyle.Exclamation, ex)
         End Try
