@@ -45,9 +45,21 @@ Namespace MaterialsCatalogue
                 Return Generals.PathInRegistry & "\Tests"
             End Get
         End Property
+        ''' <summary>The link tables of the works, as DevisCAD keeps them: a SQLite database in memory, through ODBC.</summary>
+        Private mLinks As OdbcConnection
         Public ReadOnly Property Connexion(ByVal Index As Integer) As Object Implements IDefinePlugin.Connexion
             Get
-                Return Nothing
+                If mLinks Is Nothing Then
+                    mLinks = New OdbcConnection("Driver=SQLite3;Database=:memory:;")
+                    mLinks.Open()
+                    For Each Sql As String In New String() {"CREATE TABLE [Work_Works_Links] ([Code] TEXT, [CodeWork] TEXT, [Quantity] DOUBLE, [Price_RateFG_FromWork] BIT, [Price_RateFG] DOUBLE)",
+                                                            "CREATE TABLE [Work_Contractors_Links] ([Code] TEXT, [CodeContractor] TEXT, [Reference] TEXT, [Title] TEXT, [Selected] BIT, [Price_Initial] DOUBLE, [Price_RateDiscount1] DOUBLE, [Price_RateDiscount2] DOUBLE, [Price_Purchase] DOUBLE)"}
+                        Using Command As New OdbcCommand(Sql, mLinks)
+                            Command.ExecuteNonQuery()
+                        End Using
+                    Next
+                End If
+                Return mLinks
             End Get
         End Property
         Public ReadOnly Property ArroundPrice As Integer Implements IDefinePlugin.ArroundPrice
@@ -128,6 +140,7 @@ Namespace MaterialsCatalogue
         Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
         End Sub
         Public Sub Close() Implements IDefinePlugin.Close
+            If mLinks IsNot Nothing Then mLinks.Dispose() : mLinks = Nothing
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
@@ -144,18 +157,39 @@ Namespace MaterialsCatalogue
         End Sub
     End Class
 
-    ''' <summary>The works of the catalogue in memory; it starts empty.</summary>
+    ''' <summary>The works of the catalogue in memory, with the columns of DevisCAD's (005) Works; it starts empty.</summary>
     Public Class Works
         Inherits Plugin_DB_Memory
         Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
             MyBase.Initializes(MyDefPlugin)
-            For Each Name As String In New String() {"Title", "Description", "Unit", "Reference"}
+            For Each Name As String In New String() {"Reference", "Title", "Description", "Unit", "BuildingContract_CodeAffected", "BuildingContract_CodeEnd", "BuildingContract_Title", "BuildingContract_Description"}
                 mColumns.Add(Name, Name, mNameTable)
             Next
+            For Each Name As String In New String() {"Hidden", "HiddenCode", "HiddenPrice", "HiddenQty", "BuildingContract_Hidden", "BuildingContract_HiddenCode", "BuildingContract_HiddenPrice", "BuildingContract_HiddenQty", "BuildingContract_ClosesCovered", "BuildingContract_Reserved"}
+                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Boolean
+            Next
+            For Each Name As String In New String() {"Price_Purchase", "Price_RateFG", "Price_Production", "Price_RateBen", "Price_Unit", "Price_UnitVAT", "Price_UnitTTC", "Quantity_Multiple", "BuildingContract_Weighting"}
+                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Double
+            Next
+            mColumns.Add("Price_CodeVAT", "Price_CodeVAT", mNameTable).Type = ColumnTypeDefinition.Integer
             mReadOnly = False
             MakeKeys()
             Return True
         End Function
+    End Class
+
+    ''' <summary>The links between works, and between works and contractors; they start empty.</summary>
+    Public Class Work_Works_Links
+        Inherits Plugin_DBLink2
+        Public Sub New()
+            mNameTable = "Work_Works_Links" : mNameColumnOfCode2 = "CodeWork"
+        End Sub
+    End Class
+    Public Class Work_Contractors_Links
+        Inherits Plugin_DBLink2
+        Public Sub New()
+            mNameTable = "Work_Contractors_Links" : mNameColumnOfCode2 = "CodeContractor"
+        End Sub
     End Class
 
     ''' <summary>The VAT rates of the catalogue in memory; it starts empty.</summary>
@@ -205,6 +239,14 @@ Public Class MaterialsTests
         File.WriteAllLines(FileName, New String() {"""A1"",""Brick wall"",""m2"",""12.50""", """A2"",""Roof"",""m2"",""30"""})
         Dim Materials As Materials_Class = NewMaterials()
         Materials.InitializeParameters(FileName, "ARTPRO" & vbTab & FileName)
+        Materials.Open()
+        Return Materials
+    End Function
+
+    ''' <summary>The writable catalogue in memory (MaterialsCatalogue), empty.</summary>
+    Private Shared Function OpenCatalogue() As Materials_Class
+        Dim Materials As Materials_Class = NewMaterials()
+        Materials.Initialize(MaterialsCatalogue.DefinePlugin.PluginName, "")
         Materials.Open()
         Return Materials
     End Function
@@ -305,10 +347,19 @@ Public Class MaterialsTests
         AddHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
     End Sub
 
+    ''' <summary>Title, reference and purchase price typed, in turn, into the work dialogs accepted.</summary>
+    Private Shared Typed As New Queue(Of String())
+
     ''' <summary>Presses OK on the first dialog that offers one.</summary>
     Private Shared Sub AcceptDialog(ByVal sender As Object, ByVal e As EventArgs)
         For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
             If Form.Modal AndAlso Form.AcceptButton IsNot Nothing AndAlso Form.Visible Then
+                If Typed.Count > 0 AndAlso Form.Controls.ContainsKey("fldTitle") Then
+                    Dim Values As String() = Typed.Dequeue
+                    Form.Controls("fldTitle").Text = Values(0)
+                    Form.Controls("fldReference").Text = Values(1)
+                    CType(Form.Controls("fldPrice_Purchase"), Windows.Forms.NumericUpDown).Value = Decimal.Parse(Values(2), CultureInfo.InvariantCulture)
+                End If
                 Form.AcceptButton.PerformClick()
                 Return
             End If
@@ -354,6 +405,84 @@ Public Class MaterialsTests
             End Using
             Assert.Equal(New String() {"A2"}, Materials.Works.Selections.Keys)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Works_ExportedToText_AreImportedBackWithTheirTitlesAndUnits()
+        Dim Folder As String = NewFolder()
+        Dim TxtFile As String = Path.Combine(Folder, "works.txt")
+        Dim Unit As String
+        AcceptDialogs()
+        Try
+            Using Materials As Materials_Class = OpenArtpro(Folder)
+                Unit = Materials.Works.GetStringValue("A1", "Unit")
+                Materials.TXT_ExportLibrary(TxtFile, False)
+            End Using
+            Using Target As Materials_Class = OpenCatalogue()
+                Target.TXT_ImportLibrary(TxtFile)
+                Assert.Equal("Brick wall", Target.Works.GetStringValue("A1", "Title"))
+                Assert.Equal(Unit, Target.Works.GetStringValue("A1", "Unit"))
+            End Using
+        Finally
+            RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Window_WorkModifiedWithANewTitleReferenceAndPrice_ComesBackChanged()
+        Using Materials As Materials_Class = OpenCatalogue()
+            Materials.Show()
+            AcceptDialogs()
+            Try
+                Dim Window As Windows.Forms.Form = Nothing
+                For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                    If Form.GetType.Name = "frmInterface" Then Window = Form
+                Next
+                Windows.Forms.Application.DoEvents()
+                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+                Dim btAdd As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btAddSameLevel", Flags).GetValue(Window), Windows.Forms.ToolStripButton)
+                Typed.Enqueue(New String() {"Wall", "W1", "10"})
+                Typed.Enqueue(New String() {"Roof", "R1", "20"})
+                btAdd.PerformClick()
+                btAdd.PerformClick()
+                CType(Window.GetType.GetProperty("cvWorks", Flags).GetValue(Window), CollectorView).SelectedNode = "1"
+                Typed.Enqueue(New String() {"Brick wall", "B1", "12.5"})
+                CType(Window.GetType.GetProperty("btModify", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
+                Using Work As WorkDefinition = Materials.Works("1")
+                    Assert.Equal(New Object() {"Brick wall", "B1", 12.5}, New Object() {Work.Title, Work.Reference, Work.Price_Purchase})
+                End Using
+                Assert.Equal("Roof", Materials.Works.GetStringValue("2", "Title"))
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+                Typed.Clear()
+                Materials.Hidden()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Works_ExportedToXmlAndOds_AreImportedIntoACatalogueWithTheColumnsOfDevisCAD()
+        Dim Folder As String = NewFolder()
+        Dim XmlFile As String = Path.Combine(Folder, "works.materials")
+        Dim OdsFile As String = Path.Combine(Folder, "works.ods")
+        Using Materials As Materials_Class = OpenArtpro(Folder)
+            Materials.XML_ExportLibrary(XmlFile)
+            Materials.ODS_ExportLibrary(OdsFile, False)
+        End Using
+        AcceptDialogs()
+        Try
+            For Each FileName As String In New String() {XmlFile, OdsFile}
+                Using Target As Materials_Class = OpenCatalogue()
+                    If FileName = XmlFile Then Target.XML_ImportLibrary(FileName) Else Target.ODS_ImportLibrary(FileName)
+                    Assert.Equal(New String() {"A1", "A2"}, Target.Works.Keys)
+                    Using Work As WorkDefinition = Target.Works("A2")
+                        Assert.Equal(New Object() {"Roof", 30.0}, New Object() {Work.Title, Work.Price_Purchase})
+                    End Using
+                End Using
+            Next
+        Finally
+            RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+        End Try
     End Sub
 
 End Class

@@ -153,13 +153,13 @@ Friend Class ExpImpTXT
                 If Materials.Works.Selections Is Nothing _
                 OrElse Materials.Works.Selections.Count = 0 Then
                     For i As Integer = 0 To Keys.Length - 1
-                        ' All-rows branch: a field whose value is Nothing is skipped together
-                        ' with its separator.
+                        ' All-rows branch: a field whose value is Nothing, or that the row
+                        ' lacks, is left empty, so each value stays under its header.
                         Using Row As Row = sData.Rows(Keys(i))
                             Line = New System.Text.StringBuilder
-                            Dim RowsKeys() As String = Row.Keys
+                            Dim RowsKeys() As String = sData.Columns.Keys ' in the order of the header (GetEntete)
                             For j As Integer = 0 To RowsKeys.Length - 1
-                                If Not Row.Item(RowsKeys(j)) Is Nothing Then
+                                If Row.ContainsKey(RowsKeys(j)) AndAlso Not Row.Item(RowsKeys(j)) Is Nothing Then
                                     Select Case RowsKeys(j)
                                         Case "Description", "BuildingContract_Description"
                                             ' Descriptions are stored as RTF; the Rtf setter
@@ -190,8 +190,8 @@ Friend Class ExpImpTXT
                                                     Line.Append(DelimitationTXT & Row.Item(RowsKeys(j)) & DelimitationTXT)
                                             End Select
                                     End Select
-                                    Line.Append(SeparatorColumn)
                                 End If
+                                Line.Append(SeparatorColumn)
                             Next
                             ' Drops the separator appended after the last field.
                             If SeparatorColumn.Length > 0 Then Line.Remove(Line.Length - SeparatorColumn.Length, SeparatorColumn.Length)
@@ -214,8 +214,9 @@ Friend Class ExpImpTXT
                             ' commas in doubles become dots.
                             Using Row As Row = sData.Rows(Keys(i))
                                 Line = New System.Text.StringBuilder
-                                Dim RowsKeys() As String = Row.Keys
+                                Dim RowsKeys() As String = sData.Columns.Keys
                                 For j As Integer = 0 To RowsKeys.Length - 1
+                                    If Not Row.ContainsKey(RowsKeys(j)) Then Line.Append(SeparatorColumn) : Continue For
                                     Select Case RowsKeys(j)
                                         Case "Description", "BuildingContract_Description"
                                             Try : FieldRichText.Rtf = Row.Item(RowsKeys(j)).ToString
