@@ -251,6 +251,15 @@ Public Class MaterialsTests
         Return Materials
     End Function
 
+    ''' <summary>Shows the catalogue's window and gives it back.</summary>
+    Private Shared Function ShowWindow(ByVal Materials As Materials_Class) As Windows.Forms.Form
+        Materials.Show()
+        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+            If Form.GetType.Name = "frmInterface" Then Return Form
+        Next
+        Return Nothing
+    End Function
+
     Private Shared Function NewFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "MaterialsTests_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Folder)
@@ -370,12 +379,8 @@ Public Class MaterialsTests
     Public Sub Window_ToolbarButton_ShowsItsTable()
         Dim Folder As String = NewFolder()
         Using Materials As Materials_Class = OpenArtpro(Folder)
-            Materials.Show()
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
             Try
-                Dim Window As Windows.Forms.Form = Nothing
-                For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-                    If Form.GetType.Name = "frmInterface" Then Window = Form
-                Next
                 Assert.NotNull(Window)
                 Windows.Forms.Application.DoEvents()
                 Dim ToolChecked As PropertyInfo = Window.GetType.GetProperty("ToolChecked")
@@ -431,13 +436,9 @@ Public Class MaterialsTests
     <Fact>
     Public Sub Window_WorkModifiedWithANewTitleReferenceAndPrice_ComesBackChanged()
         Using Materials As Materials_Class = OpenCatalogue()
-            Materials.Show()
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
             AcceptDialogs()
             Try
-                Dim Window As Windows.Forms.Form = Nothing
-                For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-                    If Form.GetType.Name = "frmInterface" Then Window = Form
-                Next
                 Windows.Forms.Application.DoEvents()
                 Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
                 Dim btAdd As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btAddSameLevel", Flags).GetValue(Window), Windows.Forms.ToolStripButton)
@@ -483,6 +484,50 @@ Public Class MaterialsTests
         Finally
             RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
         End Try
+    End Sub
+
+    ''' <summary>Printing on the PDF printer that tests/hosts.sh sets up.</summary>
+    <Fact>
+    Public Sub Window_PreviewThenPrint_WritesThePdfOfTheWorks()
+        Dim PdfFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim Start As Date = Date.UtcNow.AddSeconds(-1)
+        Using Materials As Materials_Class = OpenArtpro(NewFolder())
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
+            AddHandler Windows.Forms.Application.Idle, AddressOf CloseDialog
+            Try
+                For Each Item As String In New String() {"mnuPrintView", "mnuPrint"}
+                    CType(Window.GetType.GetProperty(Item, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
+                Next
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf CloseDialog
+                Materials.Hidden()
+            End Try
+        End Using
+        ' cups-pdf writes the file after the job is queued.
+        Dim Printed As Boolean = False
+        For Wait As Integer = 1 To 60
+            If Directory.Exists(PdfFolder) Then
+                For Each Pdf As FileInfo In New DirectoryInfo(PdfFolder).GetFiles("*.pdf")
+                    If Pdf.LastWriteTimeUtc >= Start AndAlso Pdf.Length > 0 Then Printed = True
+                Next
+            End If
+            If Printed Then Exit For
+            Threading.Thread.Sleep(1000)
+        Next
+        Assert.True(Printed, "no new PDF in " & PdfFolder)
+    End Sub
+
+    ''' <summary>Closes the preview (or a message) once it is shown and painted.</summary>
+    Private Shared Sub CloseDialog(ByVal sender As Object, ByVal e As EventArgs)
+        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+            If Form.Modal AndAlso Form.Visible Then
+                For Each Child As Windows.Forms.Control In Form.Controls
+                    Child.Refresh()
+                Next
+                Form.Close()
+                Return
+            End If
+        Next
     End Sub
 
 End Class

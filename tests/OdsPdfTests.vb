@@ -165,9 +165,9 @@ Public Class OdsPdfTests
 
     ''' <summary>
     ''' A one-page PDF form: text field "Name", check box "Agree" (state Yes), radio group "Choice"
-    ''' (states A and B) in a parent field "Group", and list "Color".
+    ''' (states A and B) in a parent field "Group", and list "Color"; written as form.pdf in Folder.
     ''' </summary>
-    Private Function WriteForm() As String
+    Friend Shared Function WriteForm(ByVal Folder As String) As String
         Dim Pdf As New PdfSharp.Pdf.PdfDocument
         Dim Page As PdfSharp.Pdf.PdfPage = Pdf.AddPage
         Dim Annotations As New PdfSharp.Pdf.PdfArray(Pdf)
@@ -237,7 +237,7 @@ Public Class OdsPdfTests
 
     <Xunit.Fact>
     Public Sub Pdf_FormFieldsListedFilledAndSaved()
-        Dim Source As String = WriteForm()
+        Dim Source As String = WriteForm(Folder)
         Dim Filled As String = System.IO.Path.Combine(Folder, "filled.pdf")
         Using Pdf As ObvaNex.Library.PDFLibrary = ObvaNex.Library.PDFLibrary.GetPDFLibrary(Source)
             Xunit.Assert.Equal(4, Pdf.FormFieldCount)

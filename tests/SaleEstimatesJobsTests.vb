@@ -557,33 +557,19 @@ Public Class SaleEstimatesJobsTests
     Public Sub CreatePDF_Define_ReadsBackTheMappingItSaved()
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
-        ' A PDF form of one text field, "Client".
-        Dim Pdf As New PdfSharp.Pdf.PdfDocument
-        Dim Field As New PdfSharp.Pdf.PdfDictionary(Pdf)
-        Field.Elements.SetName("/Type", "/Annot")
-        Field.Elements.SetName("/Subtype", "/Widget")
-        Field.Elements.SetName("/FT", "/Tx")
-        Field.Elements("/T") = New PdfSharp.Pdf.PdfString("Client")
-        Field.Elements("/Rect") = New PdfSharp.Pdf.PdfArray(Pdf, New PdfSharp.Pdf.PdfReal(50), New PdfSharp.Pdf.PdfReal(700), New PdfSharp.Pdf.PdfReal(250), New PdfSharp.Pdf.PdfReal(720))
-        Pdf.Internals.AddObject(Field)
-        Pdf.AddPage.Elements("/Annots") = New PdfSharp.Pdf.PdfArray(Pdf, Field.Reference)
-        Dim Form As New PdfSharp.Pdf.PdfDictionary(Pdf)
-        Form.Elements("/Fields") = New PdfSharp.Pdf.PdfArray(Pdf, Field.Reference)
-        Pdf.Internals.Catalog.Elements("/AcroForm") = Form
-        Dim PdfFile As String = IO.Path.Combine(Folder, "Order.pdf")
-        Pdf.Save(PdfFile)
+        Dim PdfFile As String = OdsPdfTests.WriteForm(Folder)
 
         ' The first read makes the mapping beside the form; the field is mapped and saved.
         Using Mapping As SaleEstimates.CreatePDF_Define = OpenMapping(PdfFile)
-            Mapping.Parameters("Client").Value = "Project_Name"
-            Mapping.Parameters("Client").IsFormula = True
+            Mapping.Parameters("Name").Value = "Project_Name"
+            Mapping.Parameters("Name").IsFormula = True
             Mapping.Save()
         End Using
         Using Mapping As SaleEstimates.CreatePDF_Define = OpenMapping(PdfFile)
-            Xunit.Assert.Equal(New String() {"Client"}, Mapping.Parameters.ToKeysArray)
-            Xunit.Assert.Equal("Project_Name", Mapping.Parameters("Client").Value)
-            Xunit.Assert.Equal(SaleEstimates.CreatePDF_Define.FIELD_TYPE.Text, Mapping.Parameters("Client").Type)
-            Xunit.Assert.True(Mapping.Parameters("Client").IsFormula)
+            Xunit.Assert.Equal(New String() {"Name", "Agree", "Group.Choice", "Color"}, Mapping.Parameters.ToKeysArray)
+            Xunit.Assert.Equal("Project_Name", Mapping.Parameters("Name").Value)
+            Xunit.Assert.Equal(SaleEstimates.CreatePDF_Define.FIELD_TYPE.Text, Mapping.Parameters("Name").Type)
+            Xunit.Assert.True(Mapping.Parameters("Name").IsFormula)
         End Using
         IO.Directory.Delete(Folder, True)
     End Sub
