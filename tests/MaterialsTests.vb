@@ -313,43 +313,63 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
-    Public Sub Works_ExportedToXmlOdsAndText_HoldEveryWork()
+    Public Sub Works_ExportedToXmlOdsAndText_HoldEveryWork_AndAreImportedBack()
         Dim Folder As String = NewFolder()
         Dim XmlFile As String = Path.Combine(Folder, "works.materials")
+        Dim OdsFile As String = Path.Combine(Folder, "works.ods")
         Dim TxtFile As String = Path.Combine(Folder, "works.txt")
-        Using Materials As Materials_Class = OpenArtpro(Folder)
-            Materials.XML_ExportLibrary(XmlFile)
-            Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(XmlFile)
-                Dim Content As New MemoryStream
-                For Each Entry As Ionic.Zip.ZipEntry In Zip
-                    Entry.Extract(Content)
-                Next
-                Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
-                Assert.Contains("A1", Xml)
-                Assert.Contains("Roof", Xml)
-            End Using
+        Dim Unit As String
+        ' The text export asks for its layout first; the test accepts the proposed one.
+        AcceptDialogs()
+        Try
+            Using Materials As Materials_Class = OpenArtpro(Folder)
+                Unit = Materials.Works.GetStringValue("A1", "Unit")
+                Materials.XML_ExportLibrary(XmlFile)
+                Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(XmlFile)
+                    Dim Content As New MemoryStream
+                    For Each Entry As Ionic.Zip.ZipEntry In Zip
+                        Entry.Extract(Content)
+                    Next
+                    Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
+                    Assert.Contains("A1", Xml)
+                    Assert.Contains("Roof", Xml)
+                End Using
 
-            Dim OdsFile As String = Path.Combine(Folder, "works.ods")
-            Materials.ODS_ExportLibrary(OdsFile, False)
-            Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(OdsFile)
-                Dim Content As New MemoryStream
-                Zip("content.xml").Extract(Content)
-                Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
-                Assert.Contains("Brick wall", Xml)
-                Assert.Contains("Roof", Xml)
-            End Using
+                Materials.ODS_ExportLibrary(OdsFile, False)
+                Using Zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(OdsFile)
+                    Dim Content As New MemoryStream
+                    Zip("content.xml").Extract(Content)
+                    Dim Xml As String = Text.Encoding.UTF8.GetString(Content.ToArray)
+                    Assert.Contains("Brick wall", Xml)
+                    Assert.Contains("Roof", Xml)
+                End Using
 
-            ' The text export asks for its layout first; the test accepts the proposed one.
-            AcceptDialogs()
-            Try
                 Materials.TXT_ExportLibrary(TxtFile, False)
-            Finally
-                RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
-            End Try
-            Dim Lines As String() = File.ReadAllLines(TxtFile)
-            Assert.Contains(Lines, Function(Line) Line.Contains("Brick wall"))
-            Assert.Contains(Lines, Function(Line) Line.Contains("Roof"))
-        End Using
+                Dim Lines As String() = File.ReadAllLines(TxtFile)
+                Assert.Contains(Lines, Function(Line) Line.Contains("Brick wall"))
+                Assert.Contains(Lines, Function(Line) Line.Contains("Roof"))
+            End Using
+
+            ' Each file is imported into a writable catalogue with the columns of DevisCAD's works.
+            For Each FileName As String In New String() {XmlFile, OdsFile, TxtFile}
+                Using Target As Materials_Class = OpenCatalogue()
+                    If FileName = XmlFile Then
+                        Target.XML_ImportLibrary(FileName)
+                    ElseIf FileName = OdsFile Then
+                        Target.ODS_ImportLibrary(FileName)
+                    Else
+                        Target.TXT_ImportLibrary(FileName)
+                    End If
+                    Assert.Equal(New String() {"A1", "A2"}, Target.Works.Keys)
+                    Assert.Equal(New String() {"Brick wall", Unit}, New String() {Target.Works.GetStringValue("A1", "Title"), Target.Works.GetStringValue("A1", "Unit")})
+                    Using Work As WorkDefinition = Target.Works("A2")
+                        Assert.Equal(New Object() {"Roof", 30.0}, New Object() {Work.Title, Work.Price_Purchase})
+                    End Using
+                End Using
+            Next
+        Finally
+            RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+        End Try
     End Sub
 
     Private Shared Sub AcceptDialogs()
@@ -413,27 +433,6 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
-    Public Sub Works_ExportedToText_AreImportedBackWithTheirTitlesAndUnits()
-        Dim Folder As String = NewFolder()
-        Dim TxtFile As String = Path.Combine(Folder, "works.txt")
-        Dim Unit As String
-        AcceptDialogs()
-        Try
-            Using Materials As Materials_Class = OpenArtpro(Folder)
-                Unit = Materials.Works.GetStringValue("A1", "Unit")
-                Materials.TXT_ExportLibrary(TxtFile, False)
-            End Using
-            Using Target As Materials_Class = OpenCatalogue()
-                Target.TXT_ImportLibrary(TxtFile)
-                Assert.Equal("Brick wall", Target.Works.GetStringValue("A1", "Title"))
-                Assert.Equal(Unit, Target.Works.GetStringValue("A1", "Unit"))
-            End Using
-        Finally
-            RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub Window_WorkModifiedWithANewTitleReferenceAndPrice_ComesBackChanged()
         Using Materials As Materials_Class = OpenCatalogue()
             Dim Window As Windows.Forms.Form = ShowWindow(Materials)
@@ -459,31 +458,6 @@ Public Class MaterialsTests
                 Materials.Hidden()
             End Try
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub Works_ExportedToXmlAndOds_AreImportedIntoACatalogueWithTheColumnsOfDevisCAD()
-        Dim Folder As String = NewFolder()
-        Dim XmlFile As String = Path.Combine(Folder, "works.materials")
-        Dim OdsFile As String = Path.Combine(Folder, "works.ods")
-        Using Materials As Materials_Class = OpenArtpro(Folder)
-            Materials.XML_ExportLibrary(XmlFile)
-            Materials.ODS_ExportLibrary(OdsFile, False)
-        End Using
-        AcceptDialogs()
-        Try
-            For Each FileName As String In New String() {XmlFile, OdsFile}
-                Using Target As Materials_Class = OpenCatalogue()
-                    If FileName = XmlFile Then Target.XML_ImportLibrary(FileName) Else Target.ODS_ImportLibrary(FileName)
-                    Assert.Equal(New String() {"A1", "A2"}, Target.Works.Keys)
-                    Using Work As WorkDefinition = Target.Works("A2")
-                        Assert.Equal(New Object() {"Roof", 30.0}, New Object() {Work.Title, Work.Price_Purchase})
-                    End Using
-                End Using
-            Next
-        Finally
-            RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
-        End Try
     End Sub
 
     ''' <summary>Printing on the PDF printer that tests/hosts.sh sets up.</summary>
