@@ -204,6 +204,27 @@ Namespace MaterialsCatalogue
         End Function
     End Class
 
+    ''' <summary>The articles of the catalogue in memory, with the columns of DevisCAD's (005) Articles; it starts empty.</summary>
+    Public Class Articles
+        Inherits Plugin_DB_Memory
+        Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
+            MyBase.Initializes(MyDefPlugin)
+            For Each Name As String In New String() {"Reference", "Title", "Description", "Unit"}
+                mColumns.Add(Name, Name, mNameTable)
+            Next
+            For Each Name As String In New String() {"Hidden", "HiddenCode", "HiddenPrice", "HiddenQty", "Labor"}
+                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Boolean
+            Next
+            For Each Name As String In New String() {"Price_Purchase", "Price_RateFG", "Price_Production", "Price_RateBen", "Price_Unit", "Price_UnitVAT", "Price_UnitTTC", "Quantity_Multiple"}
+                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Double
+            Next
+            mColumns.Add("Price_CodeVAT", "Price_CodeVAT", mNameTable).Type = ColumnTypeDefinition.Integer
+            mReadOnly = False
+            MakeKeys()
+            Return True
+        End Function
+    End Class
+
     ''' <summary>The generic dimensions, writable.</summary>
     Public Class Dimensions
         Inherits DimensionsGeneric
@@ -429,6 +450,36 @@ Public Class MaterialsTests
                 Dialog.AcceptButton.PerformClick()
             End Using
             Assert.Equal(New String() {"A2"}, Materials.Works.Selections.Keys)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Window_VATRateRemoved_MovesItsWorkAndArticleToRate0()
+        Using Materials As Materials_Class = OpenCatalogue()
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
+            AcceptDialogs()
+            Try
+                Windows.Forms.Application.DoEvents()
+                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+                CType(Window.GetType.GetProperty("btVATs", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
+                Dim btAdd As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btAddSameLevel", Flags).GetValue(Window), Windows.Forms.ToolStripButton)
+                btAdd.PerformClick()
+                btAdd.PerformClick()
+                Assert.Equal(New String() {"0", "1", "2"}, Materials.VATs.Keys)
+                Materials.Works.Add("W1")
+                Materials.Works("W1").Price_CodeVAT = 1
+                Materials.Articles.Add("A1")
+                Materials.Articles("A1").Price_CodeVAT = 1
+                CType(Window.GetType.GetProperty("cvVATS", Flags).GetValue(Window), CollectorView).SelectedNode = "1"
+                ' The question is answered Yes.
+                CType(Window.GetType.GetProperty("btRemove", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
+                Assert.Equal(New String() {"0", "2"}, Materials.VATs.Keys)
+                Assert.Equal(0, Materials.Works("W1").Price_CodeVAT)
+                Assert.Equal(0, Materials.Articles("A1").Price_CodeVAT)
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
+                Materials.Hidden()
+            End Try
         End Using
     End Sub
 

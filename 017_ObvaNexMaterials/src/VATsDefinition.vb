@@ -324,7 +324,7 @@ Public Class VATsDefinition
         'Comprobamos si ya existe
         Dim Keys As String() = sData.Keys
         ' A code that already exists is rejected, so keys stay unique.
-        If Not Keys Is Nothing AndAlso Array.IndexOf(Keys, NewItem.Code) >= 0 Then Throw New ExceptionTranslated(52303, NewItem.Code)
+        If Not Keys Is Nothing AndAlso Array.IndexOf(Keys, CStr(NewItem.Code)) >= 0 Then Throw New ExceptionTranslated(52303, NewItem.Code)
 
         'Añadimos el elemento
         sData.Add(NewItem.Code, NewItem.GetRow)
@@ -368,12 +368,12 @@ Public Class VATsDefinition
         If Keys.Length - 1 = 0 Then Throw New ExceptionTranslated(52352)
 
         'Buscamos
-        If Array.IndexOf(Keys, Code) < 0 Then Throw New ExceptionTranslated(52347, Code)
-        If Array.IndexOf(Keys, UpdateToOlderVAT) < 0 Then Throw New ExceptionTranslated(52347, UpdateToOlderVAT)
+        If Array.IndexOf(Keys, CStr(Code)) < 0 Then Throw New ExceptionTranslated(52347, Code)
+        If Array.IndexOf(Keys, CStr(UpdateToOlderVAT)) < 0 Then Throw New ExceptionTranslated(52347, UpdateToOlderVAT)
 
         'Buscamos la posición
         Dim i As Integer
-        Dim x As Integer = Array.IndexOf(Keys, Code)
+        Dim x As Integer = Array.IndexOf(Keys, CStr(Code))
         'Borramos de la matrtiz las claves la posición
         For i = x To Keys.Length - 1 - 1
             Keys(i) = Keys(i + 1)
@@ -390,7 +390,7 @@ Public Class VATsDefinition
                 Filtre.Add(FilterCondition.And, "Price_CodeVAT", FilterOperator.Igual, Code)
 
                 'Actualizamos los artículos al IVA que se indica
-                Using Values As New ValuesDefinition(mParent.Articles.sData)
+                Using Values As New ValuesDefinition(mParent.Articles.sData.Columns)
                     'Añadimos los valores
                     Values.Add("Price_CodeVAT", UpdateToOlderVAT)
                     'Actualizamos
@@ -409,8 +409,8 @@ Public Class VATsDefinition
                 'Añadimos el código del iva en las líneas de valores
                 Filtre.Add(FilterCondition.And, "Price_CodeVAT", FilterOperator.Igual, Code)
 
-                'Actualizamos los artículos al IVA que se indica
-                Using Values As New ValuesDefinition(mParent.Articles.sData)
+                'Actualizamos las obras al IVA que se indica
+                Using Values As New ValuesDefinition(mParent.Works.sData.Columns)
                     'Añadimos los valores
                     Values.Add("Price_CodeVAT", UpdateToOlderVAT)
                     'Actualizamos
