@@ -313,6 +313,45 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
+    Public Sub Window_ExportLibrary_WithoutTheRegistryKeyOfANewUser_WritesItsFile()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Materials_Class.RegKey, False)
+        SavedAs = Path.Combine(NewFolder(), "library.materials")
+        Using Materials As Materials_Class = OpenArtpro(NewFolder())
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
+            AddHandler Windows.Forms.Application.Idle, AddressOf SaveAs
+            Try
+                CType(Window.GetType.GetProperty("mnuExportLibrary", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf SaveAs
+                Materials.Hidden()
+            End Try
+        End Using
+        Assert.True(File.Exists(SavedAs), "no file " & SavedAs)
+    End Sub
+
+    ''' <summary>The file name that SaveAs types into the save dialog.</summary>
+    Private Shared SavedAs As String
+
+    ''' <summary>Types SavedAs into the file dialog's name box and saves; closes a message box.</summary>
+    Private Shared Sub SaveAs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+            If Form.Modal AndAlso Form.Visible Then
+                For Each Box As Windows.Forms.ComboBox In Form.Controls.OfType(Of Windows.Forms.ComboBox)()
+                    If Box.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown Then
+                        Box.Text = SavedAs
+                        Form.AcceptButton.PerformClick()
+                        Return
+                    End If
+                Next
+                If Form.GetType.DeclaringType Is GetType(Windows.Forms.MessageBox) Then
+                    Form.Close()
+                    Return
+                End If
+            End If
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Works_ExportedToXmlOdsAndText_HoldEveryWork_AndAreImportedBack()
         Dim Folder As String = NewFolder()
         Dim XmlFile As String = Path.Combine(Folder, "works.materials")

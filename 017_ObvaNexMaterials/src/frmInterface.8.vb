@@ -510,7 +510,7 @@ Partial Friend Class frmInterface
     ''' </summary>
     Private Sub mnuExportLibrary_Click(sender As System.Object, e As System.EventArgs) Handles mnuExportLibrary.Click
         Try
-            Using rkApp As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegKey, True)
+            Using rkApp As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(RegKey)
                 Using saveFile As New System.Windows.Forms.SaveFileDialog
                     saveFile.Filter = GeneralsMat.Translator.Translate(Translation.Message.MsgbxSaveMaterialsFile) & " (*.materials)|*.materials|" & _
                                       GeneralsMat.Translator.Translate(Translation.Message.MsgbxSaveSQLFile) & " (*.sql)|*.sql|" & _

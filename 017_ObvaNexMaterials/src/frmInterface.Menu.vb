@@ -14,9 +14,9 @@ Partial Friend Class frmInterface
 			Try
 				' The key is opened writable because the chosen format and path are stored back
 				' into it. Value names are prefixed with the form name so each form keeps its own
-				' defaults. RegKey must already exist under HKEY_CURRENT_USER, because OpenSubKey
-				' does not create it.
-				Using rk As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegKey, True)
+				' defaults. CreateSubKey opens RegKey under HKEY_CURRENT_USER, and creates it for a
+				' new user who has none yet.
+				Using rk As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(RegKey)
 					Using SFD As New SaveFileDialog
 						SFD.AddExtension = True
 						SFD.SupportMultiDottedExtensions = True
@@ -69,7 +69,7 @@ Partial Friend Class frmInterface
 
 		Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuImport.Click
 			Try
-				Using rk As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(RegKey, True)
+				Using rk As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(RegKey)
 					Using OFD As New OpenFileDialog
 						OFD.Multiselect = False
 						OFD.Filter = GeneralsMat.Translator.Translate(Message.MSG_FilterMaterials) & " (*.materials)|*.materials|" & GeneralsMat.Translator.Translate(Message.MSG_FilterLIS) & " (*.lis)|*.lis|" & GeneralsMat.Translator.Translate(Message.MSG_FilterODS) & " (*.ods)|*.ods|" & GeneralsMat.Translator.Translate(Message.MSG_FilterTXT) & " (*.txt)|*.txt"
