@@ -415,6 +415,64 @@ Public Class MaterialsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' ARTPRO opened by name on the file of its registry value, window shown; Tools > Options,
+    ''' "Change..." picks another file, OK (issue 21).
+    ''' </summary>
+    <Fact>
+    Public Sub Window_OptionsWithAnotherFile_ReloadsOntoItsWorks()
+        Dim Folder As String = NewFolder()
+        Dim First As String = Path.Combine(Folder, "prices.asc")
+        File.WriteAllLines(First, New String() {"""A1"",""Brick wall"",""m2"",""12.50"""})
+        OtherFile = Path.Combine(Folder, "other.asc")
+        File.WriteAllLines(OtherFile, New String() {"""B1"",""Floor"",""m2"",""20""", """B2"",""Door"",""U"",""150"""})
+        Using Key As RegistryKey = Registry.CurrentUser.CreateSubKey(DB_ARTPRO.DefinePlugin.RegKey)
+            Key.SetValue("FileName", First)
+        End Using
+        Using Materials As Materials_Class = NewMaterials()
+            Materials.Initialize("ARTPRO", "")
+            Materials.Open()
+            Dim Window As Windows.Forms.Form = ShowWindow(Materials)
+            AddHandler Windows.Forms.Application.Idle, AddressOf AnswerOptions
+            Try
+                Windows.Forms.Application.DoEvents()
+                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+                CType(Window.GetType.GetProperty("mnuOptions", Flags).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
+                Assert.Equal(New String() {"B1", "B2"}, CType(Window.GetType.GetProperty("cvWorks", Flags).GetValue(Window), CollectorView).GetKeys)
+                Assert.Equal(New String() {"B1", "B2"}, Materials.Works.Keys)
+            Finally
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerOptions
+                Materials.Hidden()
+                Registry.CurrentUser.DeleteSubKeyTree(DB_ARTPRO.DefinePlugin.RegKey, False)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The file that "Change..." picks in ARTPRO's options.</summary>
+    Private Shared OtherFile As String
+
+    ''' <summary>
+    ''' Answers the dialog on top: ARTPRO's options press "Change...", then OK once a file is picked;
+    ''' the file dialog opens OtherFile; a message (user32's EnumWindows, missing here) is closed.
+    ''' </summary>
+    Private Shared Sub AnswerOptions(ByVal sender As Object, ByVal e As EventArgs)
+        For Index As Integer = Windows.Forms.Application.OpenForms.Count - 1 To 0 Step -1
+            Dim Form As Windows.Forms.Form = Windows.Forms.Application.OpenForms(Index)
+            If Not (Form.Modal AndAlso Form.Visible) Then Continue For
+            If Form.Controls.ContainsKey("btChangeFile") Then
+                If CType(Form, frmIOkCancel).OkEnabled Then Form.AcceptButton.PerformClick() Else CType(Form.Controls("btChangeFile"), Windows.Forms.Button).PerformClick()
+            ElseIf Form.GetType.Name = "DialogForm" Then
+                For Each Box As Windows.Forms.Control In Form.Controls
+                    If TypeOf Box Is Windows.Forms.ComboBox AndAlso CType(Box, Windows.Forms.ComboBox).DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown Then Box.Text = OtherFile
+                Next
+                Form.AcceptButton.PerformClick()
+            Else
+                Form.Close()
+            End If
+            Return
+        Next
+    End Sub
+
     <Fact>
     Public Sub PropertyDialog_InSelectionMode_SelectsTheRowsHoldingTheCheckedValues()
         Dim Folder As String = NewFolder()

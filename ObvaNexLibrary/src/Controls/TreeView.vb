@@ -69,10 +69,14 @@ Public Class TreeView
         mSelections = Selections
         Refresh()
     End Sub
+    ''' <summary>
+    ''' The selections left are empty, not Nothing: 017's window reads their count whenever the view
+    ''' gets the focus, also while Reload has the view disconnected.
+    ''' </summary>
     Public Sub Disconnect() Implements ControlToView.Disconnect
         mData = Nothing
         mLinked = Nothing
-        mSelections = Nothing
+        mSelections = New SelectionsDefinition(Nothing)
         Nodes.Clear()
         mNodes.Clear()
     End Sub
