@@ -336,39 +336,44 @@ Public Class MaterialsTests
     <Fact>
     Public Sub Window_ExportLibrary_WithoutTheRegistryKeyOfANewUser_WritesItsFile()
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Materials_Class.RegKey, False)
-        SavedAs = Path.Combine(NewFolder(), "library.materials")
+        FileTyped = Path.Combine(NewFolder(), "library.materials")
         Using Materials As Materials_Class = OpenArtpro(NewFolder())
             Dim Window As Windows.Forms.Form = ShowWindow(Materials)
-            AddHandler Windows.Forms.Application.Idle, AddressOf SaveAs
+            AddHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
             Try
                 CType(Window.GetType.GetProperty("mnuExportLibrary", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
             Finally
-                RemoveHandler Windows.Forms.Application.Idle, AddressOf SaveAs
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
                 Materials.Hidden()
             End Try
         End Using
-        Assert.True(File.Exists(SavedAs), "no file " & SavedAs)
+        Assert.True(File.Exists(FileTyped), "no file " & FileTyped)
     End Sub
 
-    ''' <summary>The file name that SaveAs types into the save dialog.</summary>
-    Private Shared SavedAs As String
+    ''' <summary>The file that AnswerFileDialogs types into a file dialog.</summary>
+    Private Shared FileTyped As String
 
-    ''' <summary>Types SavedAs into the file dialog's name box and saves; closes a message box.</summary>
-    Private Shared Sub SaveAs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each Form As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-            If Form.Modal AndAlso Form.Visible Then
+    ''' <summary>
+    ''' Answers the dialog on top: a plug-in's options press "Change...", then OK once a file is
+    ''' picked; a file dialog takes FileTyped in its name box; a message box is closed.
+    ''' </summary>
+    Private Shared Sub AnswerFileDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Index As Integer = Windows.Forms.Application.OpenForms.Count - 1 To 0 Step -1
+            Dim Form As Windows.Forms.Form = Windows.Forms.Application.OpenForms(Index)
+            If Not (Form.Modal AndAlso Form.Visible) Then Continue For
+            If Form.Controls.ContainsKey("btChangeFile") Then
+                If CType(Form, frmIOkCancel).OkEnabled Then Form.AcceptButton.PerformClick() Else CType(Form.Controls("btChangeFile"), Windows.Forms.Button).PerformClick()
+            ElseIf Form.GetType.DeclaringType Is GetType(Windows.Forms.MessageBox) Then
+                Form.Close()
+            Else
                 For Each Box As Windows.Forms.ComboBox In Form.Controls.OfType(Of Windows.Forms.ComboBox)()
                     If Box.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown Then
-                        Box.Text = SavedAs
+                        Box.Text = FileTyped
                         Form.AcceptButton.PerformClick()
-                        Return
                     End If
                 Next
-                If Form.GetType.DeclaringType Is GetType(Windows.Forms.MessageBox) Then
-                    Form.Close()
-                    Return
-                End If
             End If
+            Return
         Next
     End Sub
 
@@ -484,8 +489,8 @@ Public Class MaterialsTests
         Dim Folder As String = NewFolder()
         Dim First As String = Path.Combine(Folder, "prices.asc")
         File.WriteAllLines(First, New String() {"""A1"",""Brick wall"",""m2"",""12.50"""})
-        OtherFile = Path.Combine(Folder, "other.asc")
-        File.WriteAllLines(OtherFile, New String() {"""B1"",""Floor"",""m2"",""20""", """B2"",""Door"",""U"",""150"""})
+        FileTyped = Path.Combine(Folder, "other.asc")
+        File.WriteAllLines(FileTyped, New String() {"""B1"",""Floor"",""m2"",""20""", """B2"",""Door"",""U"",""150"""})
         Using Key As RegistryKey = Registry.CurrentUser.CreateSubKey(DB_ARTPRO.DefinePlugin.RegKey)
             Key.SetValue("FileName", First)
         End Using
@@ -493,7 +498,7 @@ Public Class MaterialsTests
             Materials.Initialize("ARTPRO", "")
             Materials.Open()
             Dim Window As Windows.Forms.Form = ShowWindow(Materials)
-            AddHandler Windows.Forms.Application.Idle, AddressOf AnswerOptions
+            AddHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
             Try
                 Windows.Forms.Application.DoEvents()
                 Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
@@ -501,36 +506,11 @@ Public Class MaterialsTests
                 Assert.Equal(New String() {"B1", "B2"}, CType(Window.GetType.GetProperty("cvWorks", Flags).GetValue(Window), CollectorView).GetKeys)
                 Assert.Equal(New String() {"B1", "B2"}, Materials.Works.Keys)
             Finally
-                RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerOptions
+                RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
                 Materials.Hidden()
                 Registry.CurrentUser.DeleteSubKeyTree(DB_ARTPRO.DefinePlugin.RegKey, False)
             End Try
         End Using
-    End Sub
-
-    ''' <summary>The file that "Change..." picks in ARTPRO's options.</summary>
-    Private Shared OtherFile As String
-
-    ''' <summary>
-    ''' Answers the dialog on top: ARTPRO's options press "Change...", then OK once a file is picked;
-    ''' the file dialog opens OtherFile; a message (user32's EnumWindows, missing here) is closed.
-    ''' </summary>
-    Private Shared Sub AnswerOptions(ByVal sender As Object, ByVal e As EventArgs)
-        For Index As Integer = Windows.Forms.Application.OpenForms.Count - 1 To 0 Step -1
-            Dim Form As Windows.Forms.Form = Windows.Forms.Application.OpenForms(Index)
-            If Not (Form.Modal AndAlso Form.Visible) Then Continue For
-            If Form.Controls.ContainsKey("btChangeFile") Then
-                If CType(Form, frmIOkCancel).OkEnabled Then Form.AcceptButton.PerformClick() Else CType(Form.Controls("btChangeFile"), Windows.Forms.Button).PerformClick()
-            ElseIf Form.GetType.Name = "DialogForm" Then
-                For Each Box As Windows.Forms.Control In Form.Controls
-                    If TypeOf Box Is Windows.Forms.ComboBox AndAlso CType(Box, Windows.Forms.ComboBox).DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown Then Box.Text = OtherFile
-                Next
-                Form.AcceptButton.PerformClick()
-            Else
-                Form.Close()
-            End If
-            Return
-        Next
     End Sub
 
     <Fact>
