@@ -204,25 +204,9 @@ Namespace MaterialsCatalogue
         End Function
     End Class
 
-    ''' <summary>The articles of the catalogue in memory, with the columns of DevisCAD's (005) Articles; it starts empty.</summary>
+    ''' <summary>The articles of the catalogue in memory, with the columns of its works; it starts empty.</summary>
     Public Class Articles
-        Inherits Plugin_DB_Memory
-        Public Overrides Function Initializes(ByRef MyDefPlugin As IDefinePlugin) As Boolean
-            MyBase.Initializes(MyDefPlugin)
-            For Each Name As String In New String() {"Reference", "Title", "Description", "Unit"}
-                mColumns.Add(Name, Name, mNameTable)
-            Next
-            For Each Name As String In New String() {"Hidden", "HiddenCode", "HiddenPrice", "HiddenQty", "Labor"}
-                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Boolean
-            Next
-            For Each Name As String In New String() {"Price_Purchase", "Price_RateFG", "Price_Production", "Price_RateBen", "Price_Unit", "Price_UnitVAT", "Price_UnitTTC", "Quantity_Multiple"}
-                mColumns.Add(Name, Name, mNameTable).Type = ColumnTypeDefinition.Double
-            Next
-            mColumns.Add("Price_CodeVAT", "Price_CodeVAT", mNameTable).Type = ColumnTypeDefinition.Integer
-            mReadOnly = False
-            MakeKeys()
-            Return True
-        End Function
+        Inherits Works
     End Class
 
     ''' <summary>The generic dimensions, writable.</summary>
