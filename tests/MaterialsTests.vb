@@ -265,6 +265,11 @@ Public Class MaterialsTests
         Return Nothing
     End Function
 
+    ''' <summary>A control of the window (its menu items, buttons and views are Friend).</summary>
+    Private Shared Function Member(ByVal Window As Windows.Forms.Form, ByVal Name As String) As Object
+        Return Window.GetType.GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window)
+    End Function
+
     Private Shared Function NewFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "MaterialsTests_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Folder)
@@ -325,7 +330,7 @@ Public Class MaterialsTests
             Dim Window As Windows.Forms.Form = ShowWindow(Materials)
             AddHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
             Try
-                CType(Window.GetType.GetProperty("mnuExportLibrary", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
+                Member(Window, "mnuExportLibrary").PerformClick()
             Finally
                 RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
                 Materials.Hidden()
@@ -455,7 +460,7 @@ Public Class MaterialsTests
                 Dim ToolChecked As PropertyInfo = Window.GetType.GetProperty("ToolChecked")
                 Assert.Equal(TableOfMaterial.Name.Works, ToolChecked.GetValue(Window))
 
-                Dim btDimensions As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btDimensions", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripButton)
+                Dim btDimensions As Windows.Forms.ToolStripButton = Member(Window, "btDimensions")
                 btDimensions.PerformClick()
                 Assert.Equal(TableOfMaterial.Name.Dimensions, ToolChecked.GetValue(Window))
             Finally
@@ -485,9 +490,8 @@ Public Class MaterialsTests
             AddHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
             Try
                 Windows.Forms.Application.DoEvents()
-                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-                CType(Window.GetType.GetProperty("mnuOptions", Flags).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
-                Assert.Equal(New String() {"B1", "B2"}, CType(Window.GetType.GetProperty("cvWorks", Flags).GetValue(Window), CollectorView).GetKeys)
+                Member(Window, "mnuOptions").PerformClick()
+                Assert.Equal(New String() {"B1", "B2"}, Member(Window, "cvWorks").GetKeys)
                 Assert.Equal(New String() {"B1", "B2"}, Materials.Works.Keys)
             Finally
                 RemoveHandler Windows.Forms.Application.Idle, AddressOf AnswerFileDialogs
@@ -521,9 +525,8 @@ Public Class MaterialsTests
             AcceptDialogs()
             Try
                 Windows.Forms.Application.DoEvents()
-                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-                CType(Window.GetType.GetProperty("btVATs", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
-                Dim btAdd As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btAddSameLevel", Flags).GetValue(Window), Windows.Forms.ToolStripButton)
+                Member(Window, "btVATs").PerformClick()
+                Dim btAdd As Windows.Forms.ToolStripButton = Member(Window, "btAddSameLevel")
                 btAdd.PerformClick()
                 btAdd.PerformClick()
                 Assert.Equal(New String() {"0", "1", "2"}, Materials.VATs.Keys)
@@ -531,9 +534,9 @@ Public Class MaterialsTests
                 Materials.Works("W1").Price_CodeVAT = 1
                 Materials.Articles.Add("A1")
                 Materials.Articles("A1").Price_CodeVAT = 1
-                CType(Window.GetType.GetProperty("cvVATS", Flags).GetValue(Window), CollectorView).SelectedNode = "1"
+                Member(Window, "cvVATS").SelectedNode = "1"
                 ' The question is answered Yes.
-                CType(Window.GetType.GetProperty("btRemove", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
+                Member(Window, "btRemove").PerformClick()
                 Assert.Equal(New String() {"0", "2"}, Materials.VATs.Keys)
                 Assert.Equal(0, Materials.Works("W1").Price_CodeVAT)
                 Assert.Equal(0, Materials.Articles("A1").Price_CodeVAT)
@@ -551,15 +554,14 @@ Public Class MaterialsTests
             AcceptDialogs()
             Try
                 Windows.Forms.Application.DoEvents()
-                Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-                Dim btAdd As Windows.Forms.ToolStripButton = CType(Window.GetType.GetProperty("btAddSameLevel", Flags).GetValue(Window), Windows.Forms.ToolStripButton)
+                Dim btAdd As Windows.Forms.ToolStripButton = Member(Window, "btAddSameLevel")
                 Typed.Enqueue(New String() {"Wall", "W1", "10"})
                 Typed.Enqueue(New String() {"Roof", "R1", "20"})
                 btAdd.PerformClick()
                 btAdd.PerformClick()
-                CType(Window.GetType.GetProperty("cvWorks", Flags).GetValue(Window), CollectorView).SelectedNode = "1"
+                Member(Window, "cvWorks").SelectedNode = "1"
                 Typed.Enqueue(New String() {"Brick wall", "B1", "12.5"})
-                CType(Window.GetType.GetProperty("btModify", Flags).GetValue(Window), Windows.Forms.ToolStripButton).PerformClick()
+                Member(Window, "btModify").PerformClick()
                 Using Work As WorkDefinition = Materials.Works("1")
                     Assert.Equal(New Object() {"Brick wall", "B1", 12.5}, New Object() {Work.Title, Work.Reference, Work.Price_Purchase})
                 End Using
@@ -582,7 +584,7 @@ Public Class MaterialsTests
             AddHandler Windows.Forms.Application.Idle, AddressOf CloseDialog
             Try
                 For Each Item As String In New String() {"mnuPrintView", "mnuPrint"}
-                    CType(Window.GetType.GetProperty(Item, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), Windows.Forms.ToolStripMenuItem).PerformClick()
+                    Member(Window, Item).PerformClick()
                 Next
             Finally
                 RemoveHandler Windows.Forms.Application.Idle, AddressOf CloseDialog
