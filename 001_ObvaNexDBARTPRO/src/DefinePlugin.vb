@@ -260,9 +260,9 @@ Public Class DefinePlugin
     ''' Returns True only when the dialog closes with OK.
     ''' </summary>
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
-        With New frmOption(Me)
-            Return .ShowDialog = Windows.Forms.DialogResult.OK
-        End With
+        Using frm As New frmOption(Me)
+            Return frm.ShowDialog = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 #End Region
 
