@@ -57,7 +57,7 @@ Public Class Works
         myColumn.Type = ColumnTypeDefinition.Str
 
 
-        Dim Input As New System.IO.StreamReader(MyDefPlugin.FileName, System.Text.Encoding.GetEncoding(858))
+        Using Input As New System.IO.StreamReader(MyDefPlugin.FileName, System.Text.Encoding.GetEncoding(858))
         ' Caches each raw unit text, ignoring case, so each spelling is resolved or created
         ' only once.
         Dim myListUnit As New Generic.Dictionary(Of String, String)(StringComparer.CurrentCultureIgnoreCase)
@@ -116,6 +116,7 @@ Public Class Works
 Sorte:
         Loop
         Input.Close()
+        End Using
 
         ' Keys are built once, after every row is loaded; failure reports the error and fails
         ' initialisation.
