@@ -67,19 +67,23 @@ Public Class Works
     '--- Folders
     cmdString = "SELECT [FAMILLE], [LIBELLE] FROM [DEVFPROD] ORDER BY [FAMILLE];"
     cmd = GetCommand(cmdString, mConnexion)
-    rdr = cmd.ExecuteReader
-    Do While rdr.Read()
-      Key = rdr(1).ToString
-      ' An empty label becomes a single space, so a folder title is never empty.
-      If Key.Length = 0 Then Key = " "
-
-      ' The dictionary ignores case, so a family repeated in DEVFPROD, even with different case,
-      ' makes Add throw.
-      mFolders.Add(rdr(0), Key)
-    Loop
-    rdr.Close()
     rdr = Nothing
-    cmd.Dispose()
+    Try
+      rdr = cmd.ExecuteReader
+      Do While rdr.Read()
+        Key = rdr(1).ToString
+        ' An empty label becomes a single space, so a folder title is never empty.
+        If Key.Length = 0 Then Key = " "
+
+        ' The dictionary ignores case, so a family repeated in DEVFPROD, even with different case,
+        ' makes Add throw.
+        mFolders.Add(rdr(0), Key)
+      Loop
+    Finally
+      If Not rdr Is Nothing Then rdr.Close()
+      rdr = Nothing
+      cmd.Dispose()
+    End Try
     If Not mKeys Is Nothing Then
       ' Folder keys are merged in only when at least one item key exists. With no items, no
       ' folders are listed either.
