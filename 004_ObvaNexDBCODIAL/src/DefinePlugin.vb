@@ -293,9 +293,10 @@ Public Class DefinePlugin
     ''' </summary>
     ''' <param name="ProductKeyOrelseSerialDongle">the productkey of the office suite or the serial dongle</param>
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements Library.IDefinePluginLibrary.ShowParameters
-        Dim frm As New frmOption(Me)
-        ' True only when the window closes with OK; any other closing counts as unchanged.
-        Return frm.ShowDialog = Windows.Forms.DialogResult.OK
+        Using frm As New frmOption(Me)
+            ' True only when the window closes with OK; any other closing counts as unchanged.
+            Return frm.ShowDialog = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     Public Sub VerificationAndCompact() Implements Library.IDefinePluginLibrary.VerificationAndCompact
