@@ -154,7 +154,7 @@ Public Class Works_ancien
             mKeys = DirectCast(listKeys.ToArray(GetType(String)), String())
         End If
 
-        req = "SELECT [LUNITE] FROM [" & mNameTable & "] ORDER BY [" & mNameColumnOfCode & "];"
+        req = "SELECT [UNITEVENTE] FROM [" & mNameTable & "] ORDER BY [" & mNameColumnOfCode & "];"
         IDbCommand = GetCommand(req, mConnexion)
         Dim reader As DbDataReader = IDbCommand.ExecuteReader
         Dim unit As String
