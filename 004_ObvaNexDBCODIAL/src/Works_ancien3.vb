@@ -322,7 +322,7 @@ Public Class Works_ancien3
                     If mColumns.Item(i).NameInDB = mColumns.Item(i).Name Then
                         Req = Req & ", [" & mColumns.Item(i).NameInDB & "]"
                     Else
-                        Req = Req & ", [" & mColumns.Item(i).NameInDB & "] AS [" & mColumns.Item(i).Name & "]"
+                        Req = Req & ", " & If(mColumns.Item(i).NameInDB = mNameColumnOfCode, "[" & mNameTable & "].", "") & "[" & mColumns.Item(i).NameInDB & "] AS [" & mColumns.Item(i).Name & "]"
                     End If
                 End If
             Next
@@ -363,7 +363,7 @@ Public Class Works_ancien3
                     Next i
                 Next J
 
-                Dim mKey As String = CStr(mRow.Item("Unit"))
+                Dim mKey As String = Convert.ToString(mRow.Item("Unit"))
                 ' If the stored unit has no mapping, the lookup throws and the unit is
                 ' returned as stored.
                 Try
@@ -612,13 +612,13 @@ Public Class Works_ancien3
         mWhere = mWhere.Replace("[PHASE].[PRIXUNITTTC]", "[LIGNEPH].[PRIXUNITTTC]")
         mWhere = mWhere.Replace("[PHASE].[DESIGN]", "[LIGNEPH].[DESIGN]")
         If Len(mWhere) = 0 Then
-            bSQL.Append("[PHASE] INNER JOIN [LIGNEPH] ON [PHASE].[NOMPHASE] = [LIGNEPH].[NOMPHASE]")
+            bSQL.Append("[PHASE] INNER JOIN [LIGNEPH] ON [PHASE].[NOMPHASE] = [LIGNEPH].[NOMPHASE] WHERE [LIGNEPH].[LIGNE]='1'")
         Else
             Dim From As String = Filters.ToSQL_From(TypeQuerySQL.ODBC, "")
             ' The bare PHASE table in the filter's FROM clause is widened to the join, so the
             ' LIGNEPH columns used in the WHERE clause are available.
             From = From.Replace("[PHASE]", " [PHASE] INNER JOIN [LIGNEPH] ON [PHASE].[NOMPHASE] = [LIGNEPH].[NOMPHASE] ")
-            bSQL.Append(From & " WHERE " & mWhere)
+            bSQL.Append(From & " WHERE (" & mWhere & ") AND [LIGNEPH].[LIGNE]='1'")
         End If
         bSQL.Append(" ORDER BY [PHASE].[FAMILLE], [PHASE].[SFAMILLE], [" & mNameTable & "].[" & mNameColumnOfCode & "];")
 
