@@ -679,7 +679,7 @@ Reboucle1:
                                        SQL.GetDoubleForDB(rowOUVR_TITRE.TryGetValue3("TVAReel")) & ", " & _
                                        SQL.GetDoubleForDB(rowOUVR_TITRE.TryGetValue3("PVTTC")) & ", " & _
                                        SQL.GetBooleanForDB(rowOUVR_TITRE.TryGetValue4("MainDOeuvre")) & ", " & _
-                                       SQL.GetBooleanForDB(rowOUVR_TITRE.TryGetValue3("ConditionnementQte")) & ")",
+                                       SQL.GetDoubleForDB(rowOUVR_TITRE.TryGetValue3("ConditionnementQte")) & ")",
                                        ConnexionDest)
                     command.ExecuteNonQuery()
                 End Using
