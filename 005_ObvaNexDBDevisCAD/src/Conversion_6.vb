@@ -271,8 +271,8 @@ Friend Class Conversion_6
                 ' into a Double. VAT is then taken from the rounded price: 12.35 at a rate of
                 ' 20 gives 2.47, and the total including tax is 14.82. That total is the sum
                 ' of two rounded values and is not rounded again.
-                Dim Price As Double = CDbl(Format(Ligne.TryGetValue3("PrixEuro1"), BaseFormat))
-                Dim PriceVAT As Double = CDbl(Format(Price * PositivRate / 100, BaseFormat))
+                Dim Price As Double = CDbl(Format(Ligne.TryGetValue3("PrixEuro1"), BaseFormat).Replace(" ", ""))
+                Dim PriceVAT As Double = CDbl(Format(Price * PositivRate / 100, BaseFormat).Replace(" ", ""))
                 Dim PriceTTC As Double = Price + PriceVAT
                 Dim Code451 As String = Ligne.TryGetValue1("Code451")
                 If Code451 Is Nothing Then Code451 = ""
@@ -327,7 +327,7 @@ Friend Class Conversion_6
                     Using Command As OleDbCommand = GetCommand("INSERT INTO [TechnicalSpecifications] ([Code], [Title], [Description], [Hidden], [HiddenCode]) VALUES (" & SQL.GetStringForDB(Code1) & ", " & SQL.GetStringForDB(NetTitre(Ligne.TryGetValue1("Titre2"))) & ", " & SQL.GetStringForDB(Ligne.TryGetValue1("Des2")) & ", false, false)", ConnexionDest)
                         Command.ExecuteNonQuery()
                     End Using
-                    [Resume].Add(Unites(i1))
+                    [Resume].Add(Code1)
                 Else
                     Try
                         ' Des2 is loaded as RTF. When it is not valid RTF it is taken as plain
@@ -419,6 +419,8 @@ Friend Class Conversion_6
                                 Remove(ConnexionDest, "Dimensions", "Code", Keys(i2))
                             End If
                         Next i2
+                        SetValue(ConnexionDest, "Dimensions", "Code", DEFs(i1).Code, "Factor", DEFs(i1).Factor)
+                        SetValue(ConnexionDest, "Dimensions", "Code", DEFs(i1).Code, "Editable", False)
                     Else
                         Using Command As OleDbCommand = GetCommand("INSERT INTO [Dimensions] ([Code], [Title], [Unit], [Factor], [Arround], [Hidden], [Editable]) VALUES (" & SQL.GetStringForDB(DEFs(i1).Code) & ", " & SQL.GetStringForDB(DEFs(i1).Title) & ", " & SQL.GetStringForDB(DEFs(i1).Unit) & ", " & SQL.GetDoubleForDB(DEFs(i1).Factor) & ", " & SQL.GetDoubleForDB(DEFs(i1).Arround) & ", false, false)", ConnexionDest)
                             Command.ExecuteNonQuery()
