@@ -771,6 +771,7 @@ Public Class DefinePlugin
 
         Catch ex As Exception
             Me.SendErr(ex)
+            If tempConnexion IsNot Nothing Then tempConnexion.Dispose()
             tempConnexion = Nothing
             Throw ex
         End Try
@@ -785,11 +786,13 @@ Public Class DefinePlugin
     End Function
 
     Public Sub VerificationAndCompact() Implements IDefinePluginLibrary.VerificationAndCompact
+        Dim tClosed As Boolean = False
         Try
             If Me.mConnexion Is Nothing OrElse Me.mConnexion.State <> ConnectionState.Open Then
                 Throw New ExceptionTranslated(52720)
             ElseIf Me.TypeQuerySQL = Library.TypeQuerySQL.OLEDB AndAlso mSecurityFile.Length = 0 AndAlso mUserName.Length = 0 Then
                 mConnexion.Close()
+                tClosed = True
                 Dim tNewFileName As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\tempdb.mdb"
                 Dim JRO As Object = System.Activator.CreateInstance(System.Type.GetTypeFromProgID("JRO.JetEngine"))
                 Dim Params() As Object = New Object() {"Provider='Microsoft.Jet.OLEDB.4.0';Persist Security Info=False;Data Source='" & Me.mFileName & "';", _
@@ -808,6 +811,12 @@ Public Class DefinePlugin
                 mConnexion.Open()
             End If
         Catch ex As Exception
+            If tClosed AndAlso mConnexion.State = ConnectionState.Closed Then
+                Try
+                    mConnexion.Open()
+                Catch ex2 As Exception
+                End Try
+            End If
             Me.SendErr(ex)
             Throw ex
         End Try
