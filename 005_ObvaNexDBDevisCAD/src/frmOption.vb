@@ -897,8 +897,8 @@ Partial Public Class frmOption
                         End If
                     End Using
                 End If
-                ' Tag holds the value loaded in frmOption_Load, which is the "before" value. Text
-                ' is the "after" value the user typed.
+                ' Tag holds the value loaded in frmOption_Load or stored by the last save, which is
+                ' the "before" value. Text is the "after" value the user typed.
                 Dim mUpdateWorks As New UpdateWorks(mDefinitionLibrary, txtSeparatorWork.Tag, txtSeparatorWork.Text, txtFormatWork.Tag, txtFormatWork.Text, chkAutoResizeWork.Checked)
                 Dim mUpdateArticles As New UpdateArticles(mDefinitionLibrary, txtSeparatorArticle.Tag, txtSeparatorArticle.Text, txtFormatArticle.Tag, txtFormatArticle.Text, chkAutoResizeArticle.Checked)
                 Dim mUpdateBuildingContract As New UpdateBuildingContract(mDefinitionLibrary, txtSeparatorBuildingContract.Tag, txtSeparatorBuildingContract.Text, txtFormatBuildingContract.Tag, txtFormatBuildingContract.Text, chkAutoResizeBuildingContract.Checked)
@@ -929,6 +929,37 @@ Partial Public Class frmOption
                 Using COM_Commit As System.Data.Common.DbCommand = mDefinitionLibrary.GetCommand("COMMIT TRANSACTION")
                     COM_Commit.ExecuteNonQuery()
                 End Using
+                'mémoriser les valeurs enregistrées pour le prochain enregistrement
+                numArrounPrice.Tag = numArrounPrice.Value
+                numArroundQuantity.Tag = numArroundQuantity.Value
+                numArroundRate.Tag = numArroundRate.Value
+                hTxtSymbolePrice.Tag = hTxtSymbolePrice.Text
+                chkOutlook.Tag = chkOutlook.Checked
+                chkAutoResizeWork.Tag = chkAutoResizeWork.Checked
+                chkAutoResizeArticle.Tag = chkAutoResizeArticle.Checked
+                chkAutoResizeBuildingContract.Tag = chkAutoResizeBuildingContract.Checked
+                chkAutoResizeTechnicalSpecification.Tag = chkAutoResizeTechnicalSpecification.Checked
+                chkAutoResizeContractor.Tag = chkAutoResizeContractor.Checked
+                txtSeparatorWork.Tag = txtSeparatorWork.Text
+                txtSeparatorArticle.Tag = txtSeparatorArticle.Text
+                txtSeparatorBuildingContract.Tag = txtSeparatorBuildingContract.Text
+                txtSeparatorTechnicalSpecification.Tag = txtSeparatorTechnicalSpecification.Text
+                txtSeparatorContractor.Tag = txtSeparatorContractor.Text
+                txtFormatWork.Text = mUpdateWorks.FormatCodeAfter
+                txtFormatWork.Tag = mUpdateWorks.FormatCodeAfter
+                txtFormatArticle.Text = mUpdateArticles.FormatCodeAfter
+                txtFormatArticle.Tag = mUpdateArticles.FormatCodeAfter
+                txtFormatBuildingContract.Text = mUpdateBuildingContract.FormatCodeAfter
+                txtFormatBuildingContract.Tag = mUpdateBuildingContract.FormatCodeAfter
+                txtFormatTechnicalSpecification.Text = mUpdateTechnicalSpecifications.FormatCodeAfter
+                txtFormatTechnicalSpecification.Tag = mUpdateTechnicalSpecifications.FormatCodeAfter
+                txtFormatContractor.Text = mUpdateContractors.FormatCodeAfter
+                txtFormatContractor.Tag = mUpdateContractors.FormatCodeAfter
+                txtFormatWork.Separator = txtSeparatorWork.Text
+                txtFormatArticle.Separator = txtSeparatorArticle.Text
+                txtFormatBuildingContract.Separator = txtSeparatorBuildingContract.Text
+                txtFormatTechnicalSpecification.Separator = txtSeparatorTechnicalSpecification.Text
+                txtFormatContractor.Separator = txtSeparatorContractor.Text
 
             Catch ex As System.Exception
                 ' A failed rollback is ignored so that the original error is still reported.
