@@ -75,6 +75,7 @@ Public Class DevisSocGenerator
 
 
         aStream = New StreamWriter(mOutputFileName, False, CType(IIf(mEncoding = 0, System.Text.Encoding.GetEncoding(1252), System.Text.Encoding.Unicode), System.Text.Encoding))
+        Try
 
         aStream.WriteLine("Matériau" + ChrW(9) + "Nom_de_macro" + ChrW(9) + "métré_brut" + ChrW(9) + "Unité" + ChrW(9) + "Id_élt_Allmétré" + ChrW(9) + "métré selon unité" + ChrW(9) + "Longueur" + ChrW(9) + "Hauteur" + ChrW(9) + "Largeur" + ChrW(9) + "Volume" + ChrW(9) + "perim, surf" + ChrW(9) + "Fait,aretier,noue,gout,rive" + ChrW(9) + "Formel_13" + ChrW(9) + "Fonction des pièces" + ChrW(9) + "Fonction du parent" + ChrW(9) + "Quantité" + ChrW(9) + "Dimensions")
         Dim aKeys() As String = mSale.EstimatedSpecifications.Keys
@@ -96,8 +97,10 @@ Public Class DevisSocGenerator
             aStream.WriteLine(Ref + ChrW(9) + ChrW(9) + qty + ChrW(9) + unit + ChrW(9) + ChrW(9) + qty + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + ChrW(9) + "1" + ChrW(9) + qty.Replace(",", "."))
         Next
 
+        Finally
         aStream.Close()
         aStream.Dispose()
+        End Try
 
         ' The file is opened with the application associated with its type. Close releases the
         ' handle without ending that process.
