@@ -74,7 +74,7 @@ Public Class Works
                 ' A line with an empty code continues the previous coded line: its third field
                 ' becomes the description of the last row added.
                 If aLine(0).Length = 0 Then
-                    Me.mRows(nomenclatures(nomenclatures.Count - 1)).Add1("Description", aLine(2).Trim)
+                    If nomenclatures.Count > 0 Then Me.mRows(nomenclatures(nomenclatures.Count - 1)).Add1("Description", aLine(2).Trim)
                 Else
                     Dim aRow As New Library.Row
 
@@ -86,7 +86,7 @@ Public Class Works
                     ' "A1" stored as "3", both "A1.2" and "A12" become "3.2".
                     If references.Count > 0 Then
                         For p As Integer = references.Count - 1 To 0 Step -1
-                            If nom.StartsWith(references(p)) Then
+                            If nom.Length > references(p).Length AndAlso nom.StartsWith(references(p)) Then
                                 If nom.Substring(references(p).Length, 1) = mCodeDelimitation Then
                                     nom = nomenclatures(p) + nom.Substring(references(p).Length)
                                 Else
