@@ -71,9 +71,12 @@ Partial Public Class DefinePlugin
             Try
                 Using Str As New MemoryStream
                     My.Resources.euclide.Save(Str)
+                    Str.Position = 0
                     ' validateImageData is True, so malformed image data throws here and is caught
                     ' by the fallback rather than failing later.
-                    Return Bitmap.FromStream(Str, True, True)
+                    Using Img As System.Drawing.Image = Bitmap.FromStream(Str, True, True)
+                        Return New Bitmap(Img)
+                    End Using
                 End Using
 
             Catch ex As Exception
