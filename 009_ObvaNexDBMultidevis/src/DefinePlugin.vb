@@ -242,10 +242,11 @@ Public Class DefinePlugin
     Implements IDefinePluginLibrary.Logo
         Get
             Try
-                Using mStream As New IO.MemoryStream
-                    My.Resources.MultiDevis.Save(mStream)
-                    Return System.Drawing.Image.FromStream(mStream, True, True)
-                End Using
+                ' The stream stays open because the image reads from it for its whole life.
+                Dim mStream As New IO.MemoryStream
+                My.Resources.MultiDevis.Save(mStream)
+                mStream.Position = 0
+                Return System.Drawing.Image.FromStream(mStream, True, True)
             Catch ex As Exception
                 ' Any failure of the stream route falls back to the icon's own bitmap.
                 Return My.Resources.MultiDevis.ToBitmap
@@ -550,7 +551,8 @@ Public Class DefinePlugin
                 ' example, "D:\Data\Bib\" gives "D:\Data\Bib\Bib.mdb".
                 Try
                     'Path + Name of Library
-                    mBiblio = mCommande.ExecuteScalar & "Bib.mdb"
+                    Dim mChemin As Object = mCommande.ExecuteScalar
+                    If mChemin IsNot Nothing AndAlso Not IsDBNull(mChemin) Then mBiblio = mChemin & "Bib.mdb"
                 Catch ex As Exception
                 End Try
             End Using
@@ -621,9 +623,9 @@ Public Class DefinePlugin
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean _
     Implements IDefinePlugin.ShowParameters
         ' Returns True only when the dialog closes with OK.
-        With New frmOption(Me)
-            Return (.ShowDialog = DialogResult.OK)
-        End With
+        Using mForm As New frmOption(Me)
+            Return (mForm.ShowDialog = DialogResult.OK)
+        End Using
     End Function
 
     Public Sub VerificationAndCompact() _
