@@ -139,21 +139,25 @@ Public Class MultiQuoteGenerator
     Public Overrides Sub Generate()
         Dim Cmd As DbCommand = Nothing
 
-        ' A quote counts as existing only when Affaires holds a [Type]='D' row for CodeDevis;
-        ' the file on disk is not checked.
-        Cmd = GetCommand("SELECT COUNT([Code affaire]) FROM [Affaires] WHERE [Type]='D' AND [Code affaire]=" & _
-                         ObvaNex.Library.SQL.GetStringForDB(CodeDevis) & ";", mDefPlugin.Connexion(3))
-        If Cmd.ExecuteScalar = 0 Then
-            ' When creation fails, nothing is written. mConDevis may still be Nothing then,
-            ' and the silent Catch below absorbs the resulting error.
-            If CreeDevis() = False Then GoTo CloseDevis
-        Else
-            ' An existing quote file is opened and appended to. New lines get fresh IdDetail
-            ' suffixes next to the old ones.
-            Call SetConnexionDevis()
-        End If
+        Try
+            ' A quote counts as existing only when Affaires holds a [Type]='D' row for CodeDevis;
+            ' the file on disk is not checked.
+            Cmd = GetCommand("SELECT COUNT([Code affaire]) FROM [Affaires] WHERE [Type]='D' AND [Code affaire]=" & _
+                             ObvaNex.Library.SQL.GetStringForDB(CodeDevis) & ";", mDefPlugin.Connexion(3))
+            If Cmd.ExecuteScalar = 0 Then
+                ' When creation fails, nothing is written. mConDevis may still be Nothing then,
+                ' and the silent Catch below absorbs the resulting error.
+                If CreeDevis() = False Then GoTo CloseDevis
+            Else
+                ' An existing quote file is opened and appended to. New lines get fresh IdDetail
+                ' suffixes next to the old ones.
+                Call SetConnexionDevis()
+            End If
 
-        Call WriteDevis()
+            Call WriteDevis()
+        Catch ex As Exception
+            Me.SendError(ex)
+        End Try
 
 CloseDevis:
         ' Close errors are ignored. mConDevis is left disposed, not set to Nothing.
@@ -188,9 +192,11 @@ CloseDevis:
             'Get num quotation
             NumAffaire = 0
             ' The quote number is the current maximum plus one. On an empty Affaires table,
-            ' MAX is DBNull, the +1 throws, and creation is reported as failed.
+            ' MAX is DBNull and the first quote gets number 1.
             Cmd = GetCommand("SELECT MAX([Numero]) FROM [Affaires];", mDefPlugin.Connexion(3))
-            NumAffaire = CType(Cmd.ExecuteScalar + 1, Integer)
+            Dim MaxNumero As Object = Cmd.ExecuteScalar
+            If MaxNumero IsNot Nothing AndAlso Not IsDBNull(MaxNumero) Then NumAffaire = CType(MaxNumero, Integer)
+            NumAffaire += 1
             ' Example: number 42 gives "DEV " followed by the two-digit year, the two-digit
             ' month and ".42".
             Reference = "DEV " & Format(Now, "yy.MM") & "." & CType(NumAffaire, String)
@@ -231,7 +237,7 @@ CloseDevis:
 
         Catch ex As Exception
             Dim Ex2 As New Exception("Error to create quotation '" & CodeDevis & "'", ex)
-            Me.SendError(ex)
+            Me.SendError(Ex2)
             Return False
         End Try
 
@@ -325,13 +331,13 @@ CloseDevis:
                         ' "1" and the computed value. Example: Quantity_Total 12.5 with
                         ' coefficient 2 gives "+", "(A*B)*2", "1" and 25, the value rounded to
                         ' 3 decimals.
-                        Strg = "+" & vbTab & Strg & vbTab & "1" & vbTab & Library.SQL.GetDoubleForDB(Math.Round(spec.Quantity_Total * Quantity.Coefficient, 3))
+                        Strg = "+" & vbTab & Strg & vbTab & "1" & vbTab & Library.SQL.GetDoubleForDB(Math.Round(spec.Quantity_Total * Quantity.Coefficient, 3)) & vbCrLf
 
                         'Complete formule
                         If sql.Length = 0 Then
                             sql = Strg
                         Else
-                            sql &= vbCrLf & Strg
+                            sql &= Strg
                         End If
                     Next
                     'Add formule 
@@ -379,8 +385,8 @@ CloseDevis:
                     sql = "[Quantité]@-1" & "{" & sql & "TG" & vbTab & "Total Général" & vbTab & "2" & vbTab & vbTab & Library.SQL.GetDoubleForDB(spec.Quantity_Total) & vbCrLf & "}" & vbCrLf
                 End If
 
-                ' This number comes from GetNewNumCode, whether the reference later turns out
-                ' to be a work or an article.
+                ' This number comes from GetNewNumCode; an article replaces it below with the
+                ' number from GetNewNumCodeArticle.
                 NumCode = CType(GetNewNumCode, String)
                 ' Works are searched before articles, so a code found in both libraries is
                 ' exported as a work.
@@ -392,6 +398,7 @@ CloseDevis:
                         Me.SendError(ex)
                         Exit Sub
                     Else
+                        NumCode = CType(GetNewNumCodeArticle, String)
                         If CreeArticle(sArticle, NumCode, IdDetail, False, sql, spec.Quantity_Total) = False Then Exit Sub
                     End If
                 Else
@@ -449,7 +456,7 @@ CloseDevis:
         Dim Cmd As DbCommand
         Dim sql As String
         Dim sNumCode As String
-        Dim Dr1 As DbDataReader
+        Dim Dr1 As DbDataReader = Nothing
         Dim cptr1 As Integer
         Dim sSousArticle As DataRow
         Dim NewIdDetail As String
@@ -701,6 +708,11 @@ CloseDevis:
         Catch ex As Exception
             Me.SendError(ex)
             Return False
+        Finally
+            If Dr1 IsNot Nothing Then
+                Dr1.Close()
+                Dr1.Dispose()
+            End If
         End Try
 
         Return True
@@ -851,7 +863,7 @@ CloseDevis:
                 sql = "INSERT INTO [Etude] ([Numero], [IdDetail], [Arborescence], [Type], [Code], [NumCode], [Libelle], [Unite], [PAU], [PRU], [PVU], " & _
                       "[Quantite], [UseMetre], [CodeTVA], [TauxTVA]) VALUES (" & _
                       GetIntegerForDB(GetNewNumero) & ", " & _
-                      GetIntegerForDB(IdDetail) & ", " & _
+                      GetStringForDB(IdDetail) & ", " & _
                       GetStringForDB(GetArboMultiDevis(IdDetail, 1)) & ", " & _
                       GetStringForDB(sArticle("Type").ToString) & ", " & _
                       GetStringForDB(sArticle("Code").ToString) & ", " & _
