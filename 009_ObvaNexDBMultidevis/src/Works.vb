@@ -150,12 +150,34 @@ Public Class Works
         Sql = "SELECT [Ordre], [IdHier], [Parent], [Libelle] FROM [Famille] WHERE [Type]>499 AND [Type]<600 ORDER BY [Parent], [Ordre];"
         CmdDb = GetCommand(Sql, mConnexion)
         Dim DataReader As System.Data.Common.DbDataReader = CmdDb.ExecuteReader()
-        While DataReader.Read
-            mFolders.Add(CInt(DataReader.Item(0).ToString), DataReader.Item(1).ToString, DataReader.Item(2).ToString, DataReader.Item(3).ToString)
+        Dim Pending As New List(Of FolderDefinition)
+        Try
+            While DataReader.Read
+                Pending.Add(New FolderDefinition(CInt(DataReader.Item(0).ToString), DataReader.Item(1).ToString, DataReader.Item(2).ToString, DataReader.Item(3).ToString))
+            End While
+        Finally
+            DataReader.Close()
+            DataReader = Nothing
+            CmdDb.Dispose()
+        End Try
+
+        ' Folders are added parent first, whatever order the rows were read in.
+        Dim Added As New List(Of String)
+        Dim Progress As Boolean = True
+        While Pending.Count > 0 AndAlso Progress
+            Progress = False
+            For Each F As FolderDefinition In Pending.ToArray()
+                If F.Parent = "@" OrElse F.Parent.Length = 0 OrElse Added.Contains(F.Parent) Then
+                    mFolders.Add(F.Order, F.IdHier, F.Parent, F.Title)
+                    Added.Add(F.IdHier)
+                    Pending.Remove(F)
+                    Progress = True
+                End If
+            Next
         End While
-        DataReader.Close()
-        DataReader = Nothing
-        CmdDb.Dispose()
+        For Each F As FolderDefinition In Pending
+            mFolders.Add(F.Order, F.IdHier, F.Parent, F.Title)
+        Next
 
         ' When the item query returns no rows, mKeys stays Nothing and the folder keys are not
         ' merged in either.
