@@ -79,6 +79,8 @@ Public Class frmGenerate
                 cmbDevis.Items.Add(New ItemDevis(cursor(0).ToString(), cursor(1).ToString(), cursor(2).ToString()))
             End While
 
+            cursor.Close()
+            cmd.Dispose()
             cmd = mGen.GetCommand("SELECT [CClient], [Nom] FROM [Clients] WHERE [Sommeil]=0 ORDER BY [CClient]", mGen.mDefPlugin.Connexion(3))
             cursor = cmd.ExecuteReader()
             While (cursor.Read())
@@ -92,6 +94,9 @@ Public Class frmGenerate
             OkEnabled = False
             mInLoad = False
             Return
+        Finally
+            If (Not (cursor Is Nothing)) Then cursor.Close()
+            If (Not (cmd Is Nothing)) Then cmd.Dispose()
         End Try
 
         OkEnabled = True
@@ -194,6 +199,7 @@ Public Class frmGenerate
                     Exit For
                 End If
             Next
+            If (cmbClient.SelectedIndex < 0) Then cmbClient.Enabled = True
         End If
     End Sub
 End Class
