@@ -78,7 +78,7 @@ Public Class frmOption
     ''' </summary>
     Private Sub btChangeFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btChangeFolder.Click
         Dim lConnexion As System.Data.OleDb.OleDbConnection() = Nothing
-        Dim dlgFolder As New FolderBrowserDialog()
+        Using dlgFolder As New FolderBrowserDialog()
         dlgFolder.ShowNewFolderButton = False
         dlgFolder.Description = "Select the data folder of MultiDevis:"
         If (Len(txtDataFolder.Text) > 0) Then
@@ -138,5 +138,6 @@ Public Class frmOption
                 MsgBox(ex.Message)
             End Try
         End If
+        End Using
     End Sub
 End Class
