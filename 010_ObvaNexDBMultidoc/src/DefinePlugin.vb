@@ -120,7 +120,10 @@ Public Class DefinePlugin
                 ' bitmap conversion is returned instead.
                 Using LogoKt As MemoryStream = New MemoryStream
                     My.Resources.multidoc.Save(LogoKt)
-                    Return System.Drawing.Image.FromStream(LogoKt, True, True)
+                    LogoKt.Position = 0
+                    Using LogoImg As Image = System.Drawing.Image.FromStream(LogoKt, True, True)
+                        Return New Bitmap(LogoImg)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.multidoc.ToBitmap
