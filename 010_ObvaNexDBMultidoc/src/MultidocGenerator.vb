@@ -150,12 +150,14 @@ Public Class MultidocGenerator
             For Loop1 As Integer = 0 To Keys.Length - 1
                 ' Option: only selected items
                 If (mSelectionOnly AndAlso Not (mSale.EstimatedSpecifications.Selections.ContainsKey(Keys(Loop1)))) Then
+                    LevelID(Library.Generals.GetLevelCode(Keys(Loop1), mSale.EstimatedSpecifications.CodeDelimitation) + 1) = LevelID(Library.Generals.GetLevelCode(Keys(Loop1), mSale.EstimatedSpecifications.CodeDelimitation))
                     Continue For
                 End If
 
                 ' Total item
                 bIsFolder = Library.Generals.IsFolder(Keys, Keys(Loop1), mSale.EstimatedSpecifications.CodeDelimitation)
                 If (bIsFolder) AndAlso (mSuppressFolders) Then
+                    LevelID(Library.Generals.GetLevelCode(Keys(Loop1), mSale.EstimatedSpecifications.CodeDelimitation) + 1) = LevelID(Library.Generals.GetLevelCode(Keys(Loop1), mSale.EstimatedSpecifications.CodeDelimitation))
                     Continue For
                 End If
 
@@ -427,7 +429,10 @@ Public Class MultidocGenerator
                             End If
                         End If
                     End If
+                    rTranche.Close()
+                    rHierarchie.Close()
                 Else
+                    rHierarchie.Close()
                     ' Only a folder absent from the library is built from the estimate. It takes
                     ' its title from the estimate and has no fee, memo, prefix, suffix or
                     ' descriptif.
@@ -602,7 +607,7 @@ Public Class MultidocGenerator
                 If sReader.HasRows Then
                     ' The existence check runs once, before the loop, so every row read gets the
                     ' same NewId.
-                    If GetExistId(TableName, NewId) Then
+                    If GetExistId(TableName, IdColumns, NewId) Then
                         If (CreateANewId) Then
                             NewId = GetNewId(TableName)
                         Else
