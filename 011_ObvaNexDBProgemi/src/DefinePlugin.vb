@@ -131,9 +131,12 @@ Public Class DefinePlugin
             Try
                 Using ms As New IO.MemoryStream
                     My.Resources.progemi.Save(ms)
+                    ms.Position = 0
                     ' If the icon cannot be re-encoded or read back, the bitmap conversion below
                     ' is used instead.
-                    Return System.Drawing.Image.FromStream(ms, True, True)
+                    Using img As System.Drawing.Image = System.Drawing.Image.FromStream(ms, True, True)
+                        Return New System.Drawing.Bitmap(img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.progemi.ToBitmap
@@ -313,9 +316,10 @@ Public Class DefinePlugin
     End Sub
 
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements Library.IDefinePlugin.ShowParameters
-        Dim frm As New frmOption(Me)
-        ' True only when the dialog closes with OK; the key argument is not used.
-        Return frm.ShowDialog = Windows.Forms.DialogResult.OK
+        Using frm As New frmOption(Me)
+            ' True only when the dialog closes with OK; the key argument is not used.
+            Return frm.ShowDialog = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     ''' <summary>
