@@ -96,7 +96,7 @@ Public Class frmOption
             browse.FileName = Me.txtFile.Text
         End If
         If browse.ShowDialog = Windows.Forms.DialogResult.OK Then
-            CreeListBordereaux()
+            Me.chkBordereaux.Items.Clear()
             Try
                 ' Opening and closing the file only proves it is readable; if that fails, OK stays
                 ' disabled.
