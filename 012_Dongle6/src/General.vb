@@ -126,6 +126,7 @@ Module General
 
         fDongle.lblLanguage.Text = "?"
         fDongle.lblAPJViewver.Text = "?"
+        fDongle.lblRedway.Text = "?"
         fDongle.lblBanner.Text = "?"
         fDongle.lblList.Text = "?"
         fDongle.lblRenovation.Text = "?"
@@ -174,7 +175,7 @@ Module General
             End If
             fDongle.LblV2.Text = aDongle.Serial
             ' Dates in year 2100 or later are treated as unset and shown as "-".
-            fDongle.LblV3.Text = IIf(aDongle.DateFrom.Year >= 2100, "-", Format(aDongle.DateFrom, "dd/MM/yyyy hh:mm"))
+            fDongle.LblV3.Text = IIf(aDongle.DateFrom.Year >= 2100, "-", Format(aDongle.DateFrom, "dd/MM/yyyy HH:mm"))
             fDongle.LblV4.Text = IIf(aDongle.DateTo.Year >= 2100, "-", Format(aDongle.DateTo, "dd/MM/yyyy"))
             fDongle.LblV5.Text = IIf(aDongle.DateToDis.Year >= 2100, "-", Format(aDongle.DateToDis, "dd/MM/yyyy"))
             ' Rental time is shown as hours/minutes, with the same "not set" markers as the
