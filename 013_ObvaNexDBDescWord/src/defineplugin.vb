@@ -280,7 +280,9 @@ Public Class DefinePlugin
 
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
         ' True only when the dialog closes with OK; cancelling or closing gives False.
-        Return (New frmOption(Me).ShowDialog = Windows.Forms.DialogResult.OK)
+        Using frm As New frmOption(Me)
+            Return (frm.ShowDialog = Windows.Forms.DialogResult.OK)
+        End Using
     End Function
 
     Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
