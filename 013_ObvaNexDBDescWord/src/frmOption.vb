@@ -47,7 +47,7 @@ Partial Public Class frmOption
     End Property
 
     Private Sub btChangeFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btChangeFile.Click
-        Dim opf As New OpenFileDialog()
+        Using opf As New OpenFileDialog()
         opf.AddExtension = True
         opf.Filter = "File DescWord(*.txt)|*.txt"
 
@@ -66,5 +66,6 @@ Partial Public Class frmOption
                 MsgBox(ex.Message)
             End Try
         End If
+        End Using
     End Sub
 End Class
