@@ -269,13 +269,14 @@ BodyEnd:
         ' The description is always stored as RTF. Valid RTF is kept, and anything the RichTextBox
         ' rejects is treated as plain text and converted.
         If Len(NewRow("Description")) > 0 Then
-            Dim Rich As New RichTextBox
-            Try
-                Rich.Rtf = CStr(NewRow("Description"))
-            Catch ex As Exception
-                Rich.Text = CStr(NewRow("Description"))
-            End Try
-            NewRow("Description") = Rich.Rtf
+            Using Rich As New RichTextBox
+                Try
+                    Rich.Rtf = CStr(NewRow("Description"))
+                Catch ex As Exception
+                    Rich.Text = CStr(NewRow("Description"))
+                End Try
+                NewRow("Description") = Rich.Rtf
+            End Using
         End If
 
         ' Reference
