@@ -322,9 +322,10 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
     End Function
 
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
-        Dim Dim_Parametres As New frmOption(Me)
+        Using Dim_Parametres As New frmOption(Me)
 
-        Return Dim_Parametres.ShowDialog = Windows.Forms.DialogResult.OK
+            Return Dim_Parametres.ShowDialog = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     Public Sub VerificationAndCompact() Implements IDefinePlugin.VerificationAndCompact
