@@ -421,7 +421,7 @@ Partial Public Class ArticleDefinition
         Row.Item("Price_UnitVAT") = myvalues.Item(myvalues.IndexOf("Price_UnitVAT")).Value
 
         If mParent IsNot Nothing Then
-          If myvalues.IndexOf("Price_RateFG") >= 0 Then UpdatePriceOfLinks(value)
+          If myvalues.IndexOf("Price_RateFG") >= 0 Then UpdatePriceOfLinks(myvalues.Item(myvalues.IndexOf("Price_RateFG")).ToDouble)
           If myvalues.IndexOf("Price_RateFG") >= 0 Or myvalues.IndexOf("Price_Purchase") >= 0 Then UpdatePriceLinked()
         End If
       End Using
@@ -478,7 +478,7 @@ Partial Public Class ArticleDefinition
         myvalues.Add("Price_Unit", GetPrice_Rounded(value))
         ' Production is non-zero here because of the guard above. Margin = (Unit / Production - 1)
         ' * 100; for example, 132 / 110 gives 20.
-        myvalues.Add("Price_RateBen", GetPrice_Rounded((myvalues.Item(myvalues.IndexOf("Price_Unit")).ToDouble / Me.Price_Production - 1) * 100))
+        myvalues.Add("Price_RateBen", GetRate_Rounded((myvalues.Item(myvalues.IndexOf("Price_Unit")).ToDouble / Me.Price_Production - 1) * 100))
 
         Dim TTC As Double
         TTC = 0
