@@ -182,7 +182,7 @@ Public Class Article_Contractors_Link
             Return Me.Row.Item("Reference")
         End Get
         Set(ByVal Value As String)
-            If Not Me.mParent Is Nothing Then Me.mParent.Update(Me.Row.Item("Code"), "Reference", Value)
+            If Not Me.mParent Is Nothing Then Me.mParent.Update(Me.Row.Item("CodeContractor"), "Reference", Value)
             Me.Row.Item("Reference") = Value
         End Set
     End Property
@@ -209,7 +209,7 @@ Public Class Article_Contractors_Link
 
                     '******************************************************
                     For I = 0 To strKeys.Length - 1
-                        If Not strKeys(I) = Row.Item("Code") Then
+                        If Not strKeys(I) = Row.Item("CodeContractor") Then
                             If Me.mParent.Parent.Parent.sDataContractorsLink.Rows(Me.mParent.Parent.Code, strKeys(I), "Selected") Then
                                 Me.mParent.Parent.Parent.sDataContractorsLink.Update(Me.mParent.Parent.Code, strKeys(I), "Selected", False)
                             End If
