@@ -98,7 +98,7 @@ Public Class Article_Contractors_Links
     If Me.IndexOf(NewLink.CodeContractor) >= 0 Then Throw New ExceptionTranslated(Message.ErrorAlreadyExistIntoDatabaseKey2, NewLink.CodeContractor, NewLink.Code)
 
     ' A selected link first clears Selected on every link of this article, so at most one stays
-    ' selected. A failure of that clearing is ignored and the add goes on.
+    ' selected. A failure of that clearing is raised and the link is not added.
     If NewLink.Selected Then
       Dim Conditions As FiltersDefinition = New FiltersDefinition(sData.Columns)
       Conditions.Add("Code", NewLink.Code)
@@ -107,7 +107,7 @@ Public Class Article_Contractors_Links
       Try
         sData.Updates(Conditions, Values)
       Catch ex As Exception
-
+        Throw
       End Try
     End If
 
