@@ -169,14 +169,14 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         tResfreshAsynch.Start()
     End Sub
     ''' <summary>
-    ''' True when no background refresh was started or its thread is no longer in the Running state.
+    ''' True when no background refresh was started or its thread has ended.
     ''' </summary>
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of ArticleDefinition).IsSynch
         Get
             'Si la tache synchrone n'éxiste pas
             If tResfreshAsynch Is Nothing Then Return True
             'Si la tache synchrone déja terminer
-            If tResfreshAsynch.ThreadState <> ThreadState.Running Then Return True
+            If Not tResfreshAsynch.IsAlive Then Return True
             'Retourne False
             Return False
         End Get
@@ -187,7 +187,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     Public Sub WaitSynch() Implements ObvaNex.Library.IElements(Of ArticleDefinition).WaitSynch
         'Si la tache asynchrone existe et qu'elle est en cours d'éxecution
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 'Attendre la fin
                 tResfreshAsynch.Join()
             End If
@@ -567,7 +567,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
                 For i As Integer = 0 To mKeys.Length - 1
                     ' Only codes that currently have a link are rewritten. The works link stores
                     ' the article in CodeArticle, and the supplier link stores it in Code.
-                    If mParent.Works.sDataArticlesLink.Keys(mKeys(i)) IsNot Nothing Then
+                    If mParent.Works.sDataArticlesLink.Keys2(mKeys(i)) IsNot Nothing Then
                         Filter.Item(0).Value = mKeys(i)
                         LValues.Item(0).Value = Result(mKeys(i))
                         mParent.Works.sDataArticlesLink.Updates(Filter, LValues)
