@@ -195,7 +195,7 @@ Imports ObvaNex.Library
     ''' refresh ends.
     ''' </summary>
     Public Sub WaitSynch() Implements _BuildingContractDefinition.WaitSynch, ObvaNex.Library.IElements(Of BuildingContract_Line).WaitSynch
-        If Not Me.tResfreshAsynch Is Nothing AndAlso Me.tResfreshAsynch.ThreadState = ThreadState.Running Then
+        If Not Me.tResfreshAsynch Is Nothing AndAlso Me.tResfreshAsynch.IsAlive Then
             Me.tResfreshAsynch.Join()
         End If
     End Sub
@@ -424,7 +424,7 @@ Imports ObvaNex.Library
         Dim tF As New FiltersDefinition(Me.mParent.Works.sData.Columns)
         Try
             For i As Integer = 0 To Result.Count - 1
-                tF.Add(FilterCondition.And, "BuildingContract_CodeAffected", FilterOperator.Equals, Result(i))
+                tF.Add(FilterCondition.Or, "BuildingContract_CodeAffected", FilterOperator.Equals, Result(i))
             Next
 
             Dim tV As New ValuesDefinition(Me.mParent.Works.sData.Columns)
@@ -455,6 +455,7 @@ Imports ObvaNex.Library
     ''' rewritten; BuildingContract_CodeEnd is left as it was.
     ''' </summary>
     Private Sub UpdateLink(ByRef mKeys As String(), ByRef Result As CopyDefinition)
+        If Me.mParent.Works Is Nothing Then Exit Sub
         Using tF As New FiltersDefinition(Me.mParent.Works.sData.Columns)
             tF.Add(FilterCondition.Or, "BuildingContract_CodeAffected", FilterOperator.Equals, mKeys(0))
             Using tV As New ValuesDefinition(Me.mParent.Works.sData.Columns)
