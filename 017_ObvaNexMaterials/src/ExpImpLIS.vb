@@ -374,7 +374,7 @@ Friend Class ExpImpLIS : Implements System.IDisposable
 
                                             .Write(Separator & Separator & Separator & "")
                                             If work_row.IndexOfKey("Reference") >= 0 Then
-                                                .Write(work_row.Item("Reference").ToString)
+                                                .Write(work_row.Item("Reference").ToString.Replace(Separator, ""))
                                             End If
                                             .WriteLine("")
 
@@ -442,7 +442,7 @@ Friend Class ExpImpLIS : Implements System.IDisposable
 
                                                 .Write(Separator & Separator & Separator & "")
                                                 If selected_row.IndexOfKey("Reference") >= 0 Then
-                                                    .Write(selected_row.Item("Reference").ToString)
+                                                    .Write(selected_row.Item("Reference").ToString.Replace(Separator, ""))
                                                 End If
                                                 .WriteLine("")
 
@@ -559,11 +559,12 @@ Friend Class ExpImpLIS : Implements System.IDisposable
 
                 'Read line
                 CodeBarre = Reader.ReadLine()
-                CurrentPosition += CodeBarre.Length
+                CurrentPosition += Len(CodeBarre)
                 If CodeBarre <> TypeDocument Then Throw New Library.ExceptionTranslated(Translation.Message.MSG_52317, FileName)
 
                 'Read line '.'
                 Delimiteur = Reader.ReadLine
+                If Delimiteur Is Nothing Then Throw New Library.ExceptionTranslated(Translation.Message.MSG_52317, FileName)
                 CurrentPosition += Delimiteur.Length
 
                 Me.ImpWork.ReportProgress(CInt(CurrentPosition / TotalLength * 100))
@@ -624,6 +625,7 @@ Friend Class ExpImpLIS : Implements System.IDisposable
 
                 'Read line and suppress CR 
                 CodeBarre = Reader.ReadLine()
+                If CodeBarre Is Nothing Then Throw New Library.ExceptionTranslated(Translation.Message.MSG_52317, FileName)
                 CurrentPosition += CodeBarre.Length
 
                 Materials.Dimensions.CheckTable()
@@ -773,6 +775,9 @@ Friend Class ExpImpLIS : Implements System.IDisposable
                         'Indique à la tache appelante que l'opération a été abandonnée
                         e.Cancel = True
                         Try : Reader.Close() : Catch Ex As Exception : End Try
+                        For X As Integer = 0 To ListOfThreads.Count - 1
+                            ListOfThreads.Item(X).Join()
+                        Next
                         Exit Sub
                     End If
                 End While
@@ -1110,7 +1115,7 @@ Friend Class ExpImpLIS : Implements System.IDisposable
                 End While
             End If
 
-            Using Unite As New UnitDefinition(Materials, Code, Title, Unit, CDbl(Dimension.Arround))
+            Using Unite As New UnitDefinition(Materials, Code, TitleUnit, Unit, CDbl(Dimension.Arround))
                 ' Factor 1 marks the base unit, which export writes on the "dim:" line.
                 Unite.Factor = 1
                 Materials.Dimensions.sData.Add(Code, Unite.GetRow)
