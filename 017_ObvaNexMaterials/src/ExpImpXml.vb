@@ -152,7 +152,7 @@ Friend Class ExpImpXML
             xElem.Attributes.Append(bElem)
 
             bElem = ThisDocument.CreateAttribute("Name")
-            bElem.Value = ConvertSymboleTexteInHTML(Materials.Plugin.Name)
+            bElem.Value = Materials.Plugin.Name
             xElem.Attributes.Append(bElem)
 
             bElem = ThisDocument.CreateAttribute("Version")
@@ -497,10 +497,9 @@ Friend Class ExpImpXML
                                         ' CInt of a Boolean gives -1 for True and 0 for False.
                                         xVal.InnerXml = CInt(aRow.Item(KeysColumns(iCol)))
                                     Case ColumnTypeDefinition.Date
-                                        ' The value is turned into text, read back with
-                                        ' XmlConvert.ToDateTime and written with CStr, so the
-                                        ' file holds the date in the current culture's format.
-                                        xVal.InnerXml = CStr(XmlConvert.ToDateTime(CStr(aRow.Item(KeysColumns(iCol))), XmlDateTimeSerializationMode.Local))
+                                        ' The value is written with CStr, so the file holds
+                                        ' the date in the current culture's format.
+                                        xVal.InnerXml = CStr(CDate(aRow.Item(KeysColumns(iCol))))
                                     Case Else
                                         ' Text is escaped first because InnerXml parses it as
                                         ' markup. An unescaped "<" or "&" would throw
@@ -1054,16 +1053,21 @@ Friend Class ExpImpXML
 
         Public sData As ITable1
         Public Values As List(Of ItemXML)
+        Public Failure As Exception = Nothing
 
         Public Sub StartImport()
-            For iLoop As Integer = 0 To Values.Count - 1
-                ' Items built with the update constructor have AddValues set to Nothing.
-                If Values(iLoop).AddValues Is Nothing Then
-                    sData.Update(Values(iLoop).Code, Values(iLoop).UpdateValues)
-                Else
-                    sData.Add(Values(iLoop).Code, Values(iLoop).AddValues)
-                End If
-            Next
+            Try
+                For iLoop As Integer = 0 To Values.Count - 1
+                    ' Items built with the update constructor have AddValues set to Nothing.
+                    If Values(iLoop).AddValues Is Nothing Then
+                        sData.Update(Values(iLoop).Code, Values(iLoop).UpdateValues)
+                    Else
+                        sData.Add(Values(iLoop).Code, Values(iLoop).AddValues)
+                    End If
+                Next
+            Catch ex As Exception
+                Failure = ex
+            End Try
         End Sub
 
         Public Sub New(ByRef Data As ITable1)
@@ -1093,6 +1097,20 @@ Friend Class ExpImpXML
         Code = Replace(Code, CodeDelimitation, ToCodeDelimitation)
         If Len(ToCodeFormat) > 0 Then Code = Generals.MakeFormatCode(Code, ToCodeDelimitation, ToCodeFormat, ToAutoResizeCodeFormat)
         Return Code
+    End Function
+
+    Private Shared Sub WaitBatches(ByVal Threads As List(Of ThreadXML), ByVal ThreadsXML As List(Of System.Threading.Thread))
+        For iLoop As Integer = 0 To ThreadsXML.Count - 1
+            ThreadsXML(iLoop).Join()
+            If Threads(iLoop).Failure IsNot Nothing Then Throw Threads(iLoop).Failure
+        Next
+    End Sub
+
+    Private Shared Function SectionCodeDelimitation(ByVal Element As XmlElement, ByVal SectionName As String) As String
+        For Each Section As XmlNode In Element.ParentNode.ChildNodes
+            If Section.Name = SectionName AndAlso TypeOf Section Is XmlElement Then Return DirectCast(Section, XmlElement).GetAttribute("CodeDelimitation")
+        Next
+        Return ""
     End Function
 
     ' Fonction qui lit les données d'un élément XML pour charger un objet Table
@@ -1246,11 +1264,12 @@ Friend Class ExpImpXML
                     ' holds more than 600 items, it is started before the next item is queued,
                     ' so each batch started here carries 601 items. For 1,500 new rows that
                     ' gives 601, 601 and a last batch of 298, which is started after the loop.
-                    ' Several batches then call sData.Add and sData.Update at the same time,
-                    ' so the table must accept concurrent writes.
+                    ' Each batch starts only after the earlier ones have finished, so only one
+                    ' batch writes to the table at a time.
                     If iThread.Values.Count > 600 Then
                         'Start import by thread
                         Dim ThisThread As New System.Threading.Thread(AddressOf iThread.StartImport)
+                        WaitBatches(Threads, ThreadsXML)
                         ThisThread.Start()
                         ThreadsXML.Add(ThisThread)
                         'Renew the instan of ThreadXML to new datas
@@ -1312,6 +1331,7 @@ Friend Class ExpImpXML
                         If iThread.Values.Count > 600 Then
                             'Start import by thread
                             Dim ThisThread As New System.Threading.Thread(AddressOf iThread.StartImport)
+                            WaitBatches(Threads, ThreadsXML)
                             ThisThread.Start()
                             ThreadsXML.Add(ThisThread)
                             'Renew the instan of ThreadXML to new datas
@@ -1326,19 +1346,21 @@ Friend Class ExpImpXML
                 If Worker.CancellationPending Then
                     e.Cancel = True
                     ' Cancelling leaves by Exit Sub, so the batch being filled is never
-                    ' started and its queued items are dropped. Batches already started keep
-                    ' writing.
+                    ' started and its queued items are dropped. Batches already started are
+                    ' waited for first.
+                    WaitBatches(Threads, ThreadsXML)
                     Exit Sub
                 End If
             Next
 
             ' The last batch is always started, even when it is empty, and does nothing in
-            ' that case. None of the started threads is joined. Rows can still be written to
-            ' sData after FromXML and its worker have returned, including after Import calls
-            ' Materials.Refesh.
+            ' that case. Every batch is waited for before FromXML returns, and an error
+            ' raised in a batch is thrown here.
             Dim ThisThread2 As New System.Threading.Thread(AddressOf iThread.StartImport)
+            WaitBatches(Threads, ThreadsXML)
             ThisThread2.Start()
             ThreadsXML.Add(ThisThread2)
+            WaitBatches(Threads, ThreadsXML)
 
         Catch ex As Exception
             ' On any failure, batches still in the Running state are aborted. Batches that
@@ -1523,13 +1545,16 @@ Friend Class ExpImpXML
         Dim CodeFormatOfTable As String = sData.CodeFormat
         Dim CodeAutoResizeOfTable As Boolean = sData.AutoResizeCodeFormat
         ' GetAttribute gives an empty string when the section has no such attribute.
-        ' ToXMLLinks writes no delimitation attributes on link sections.
+        ' ToXMLLinks writes no delimitation attributes on link sections, so the delimitation
+        ' of the linked table's own section in the file is used then.
         Dim CodeDelimitationImporting As String = ThisElement.GetAttribute("CodeDelimitation")
+        If Len(CodeDelimitationImporting) = 0 Then CodeDelimitationImporting = SectionCodeDelimitation(ThisElement, ThisElement.Name.Split("_"c)(0))
 
         Dim CodeDelimitationOfTable2 As String = sData.CodeDelimitation2
         Dim CodeFormatOfTable2 As String = sData.CodeFormat2
         Dim CodeAutoResizeOfTable2 As Boolean = sData.AutoResizeCodeFormat2
         Dim CodeDelimitationImporting2 As String = ThisElement.GetAttribute("CodeDelimitation2")
+        If Len(CodeDelimitationImporting2) = 0 Then CodeDelimitationImporting2 = SectionCodeDelimitation(ThisElement, ThisElement.Name.Split("_"c)(1))
 
         ' Existing pairs are compared as Code & "|¤|" & Code2, so this must be the same
         ' separator passed to KeysBySeparator, and codes must not contain it. Example: "01"
