@@ -219,15 +219,15 @@ Try
     sw.Close()
   End Using
 
+Catch ex As System.Exception
+  Materials.SendError(Translator.Translate(Message.ExportSQLTitle), ex)
+Finally
   ' Eliminate the temp files
   For i As Integer = 0 To tempFile.Length - 1
     If Len(tempFile(i)) > 0 Then
       System.IO.File.Delete(tempFile(i))
     End If
   Next
-
-Catch ex As System.Exception
-  Materials.SendError(Translator.Translate(Message.ExportSQLTitle), ex)
 End Try
 
 End Sub
@@ -687,7 +687,7 @@ Using sw As New System.IO.StreamWriter(TempFileName, False)
           End If
         Next
         sw.WriteLine("IF EXISTS(SELECT 1 FROM " & NameTable & _
-                     " WHERE " & Join(ListFN.ToArray, " AND ") & ";)")
+                     " WHERE " & Join(ListFN.ToArray, " AND ") & ")")
 
         sw.WriteLine(" UPDATE [" & NameTable & "] SET " & Join(ListSQL.ToArray, ", ") & _
                      " WHERE " & Join(ListFN.ToArray, " AND ") & ";")
@@ -994,11 +994,11 @@ Using sw As New System.IO.StreamWriter(TempFileName, False)
 
   If Not CreateDatabase AndAlso Not ErazeTableBefore Then
     sw.WriteLine("IF EXISTS(SELECT 1 FROM Version WHERE [Number]=" & _
-                 ObvaNex.Library.SQL.GetIntegerForDB(Materials.Plugin.Version.Major) & ";)")
+                 ObvaNex.Library.SQL.GetIntegerForDB(Materials.Plugin.VersionLibrary) & ")")
 
     sw.WriteLine(" UPDATE [Version] SET [Description]=" & _
                  ObvaNex.Library.SQL.GetStringForDB(IIf(Len(Materials.Plugin.Description) = 0, Materials.Plugin.Name, Materials.Plugin.Description)) & _
-                 ", [Date]=" & ObvaNex.Library.SQL.GetDateForDB(Now(), TypeQuerySQL.SQLServer) & " WHERE [Number]=" & Materials.Plugin.Version.Major & ";")
+                 ", [Date]=" & ObvaNex.Library.SQL.GetDateForDB(Now(), TypeQuerySQL.SQLServer) & " WHERE [Number]=" & ObvaNex.Library.SQL.GetIntegerForDB(Materials.Plugin.VersionLibrary) & ";")
     sw.WriteLine("ELSE")
   End If
 
