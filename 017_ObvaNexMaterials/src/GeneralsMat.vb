@@ -97,7 +97,7 @@ Friend Module GeneralsMat
                 If mKeys(Ctr) = Code Then
                     Result.Add(mKeys(Ctr), LstFirstCodeOfUpdate)
                     mKeys(Ctr) = LstFirstCodeOfUpdate
-                ElseIf mKeys(Ctr).StartsWith(Code) Then
+                ElseIf mKeys(Ctr).StartsWith(Code & CodeDelimitation) Then
                     Result.Add(mKeys(Ctr), LstFirstCodeOfUpdate & mKeys(Ctr).Substring(Len(Code)))
                     mKeys(Ctr) = LstFirstCodeOfUpdate & mKeys(Ctr).Substring(Len(Code))
                 End If
