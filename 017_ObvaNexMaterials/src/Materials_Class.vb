@@ -318,6 +318,7 @@ Public NotInheritable Class Materials_Class
                         ' The first public, non-abstract type implementing IDefinePluginLibrary
                         ' whose construction succeeds becomes the plugin. Construction failures
                         ' are swallowed and the next type is tried.
+                        mPlugin = Nothing
                         For Each T In objDLL.GetTypes()
                             ' Only class not abstract
                             If T.IsPublic AndAlso (Not ((T.Attributes And Reflection.TypeAttributes.Abstract) = Reflection.TypeAttributes.Abstract)) Then
@@ -337,7 +338,7 @@ Public NotInheritable Class Materials_Class
                         If mPlugin Is Nothing Then
                             objDLL = Nothing
                             RemoveHandler _plugins.SendError, AddressOf SendError
-                            RemoveHandler _plugins.SendError, AddressOf SendError
+                            RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                             _plugins.Dispose()
                             Dim exW As New ExceptionTranslated(Message.Null_interface, "ObvaNex.Library.IDefinePluginLibrary")
                             SendError(Reflection.Assembly.GetExecutingAssembly.GetName.Name, exW)
@@ -348,21 +349,21 @@ Public NotInheritable Class Materials_Class
                         If Not mPlugin.IsMovable And Len(FileName) > 0 Then
                             objDLL = Nothing
                             RemoveHandler _plugins.SendError, AddressOf SendError
-                            RemoveHandler _plugins.SendError, AddressOf SendError
+                            RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                             _plugins.Dispose()
                             Dim exW As New ExceptionTranslated(Message.Error_not_movable, mPlugin.Name)
                             SendError(Reflection.Assembly.GetExecutingAssembly.GetName.Name, exW)
                             Throw exW
                         End If
 
-                        ' memParameters is left as it was; Open prefers memFileName when both are
-                        ' set.
+                        ' memParameters belonged to the previous plugin, so it is cleared below.
                         RemoveHandler _plugins.SendError, AddressOf SendError
-                        RemoveHandler _plugins.SendError, AddressOf SendError
+                        RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                         _plugins.Dispose()
 
                         ' This file name is only save if all be ok and need reload (movable).
                         memFileName = FileName
+                        memParameters = ""
 
                         Exit Sub
 
@@ -370,7 +371,7 @@ Public NotInheritable Class Materials_Class
                 Next
 
                 RemoveHandler _plugins.SendError, AddressOf SendError
-                RemoveHandler _plugins.SendError, AddressOf SendError
+                RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                 _plugins.Dispose()
             Finally
                 If _plugins IsNot Nothing Then
@@ -419,12 +420,14 @@ Public NotInheritable Class Materials_Class
             Throw
         End Try
 
+        Try
         For i As Integer = 0 To _plugins.Count - 1
             If _plugins.Plugin(i).DefinitionLibrary.Name = PluginName Then
 
 
                 objDLL = System.Reflection.Assembly.LoadFrom(_plugins.Plugin(i).AssemblyPath)
 
+                mPlugin = Nothing
                 For Each T In objDLL.GetTypes()
                     ' Only class not abstract
                     If T.IsPublic AndAlso (Not ((T.Attributes And Reflection.TypeAttributes.Abstract) = Reflection.TypeAttributes.Abstract)) Then
@@ -445,7 +448,7 @@ Public NotInheritable Class Materials_Class
                 If mPlugin Is Nothing Then
                     objDLL = Nothing
                     RemoveHandler _plugins.SendError, AddressOf SendError
-                    RemoveHandler _plugins.SendError, AddressOf SendError
+                    RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                     _plugins.Dispose()
                     _plugins = Nothing
                     Dim exW As New ExceptionTranslated(Message.Null_interface, "ObvaNex.Library.IDefinePluginLibrary")
@@ -458,7 +461,7 @@ Public NotInheritable Class Materials_Class
                 If Not mPlugin.IsParametersSavable Then
                     objDLL = Nothing
                     RemoveHandler _plugins.SendError, AddressOf SendError
-                    RemoveHandler _plugins.SendError, AddressOf SendError
+                    RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                     _plugins.Dispose()
                     _plugins = Nothing
                     Dim exW As New ExceptionTranslated(Message.Error_not_movable, mPlugin.Name)
@@ -467,7 +470,7 @@ Public NotInheritable Class Materials_Class
                 End If
 
                 RemoveHandler _plugins.SendError, AddressOf SendError
-                RemoveHandler _plugins.SendError, AddressOf SendError
+                RemoveHandler _plugins.SendErrorEx, AddressOf SendError
                 _plugins.Dispose()
                 _plugins = Nothing
 
@@ -479,9 +482,18 @@ Public NotInheritable Class Materials_Class
 
             End If
         Next
+        Catch
+            If _plugins IsNot Nothing Then
+                RemoveHandler _plugins.SendError, AddressOf SendError
+                RemoveHandler _plugins.SendErrorEx, AddressOf SendError
+                _plugins.Dispose()
+                _plugins = Nothing
+            End If
+            Throw
+        End Try
 
         RemoveHandler _plugins.SendError, AddressOf SendError
-        RemoveHandler _plugins.SendError, AddressOf SendError
+        RemoveHandler _plugins.SendErrorEx, AddressOf SendError
         _plugins.Dispose()
         _plugins = Nothing
         Dim exBP As New ExceptionTranslated(Message.Bad_plugin, PluginName)
@@ -1430,7 +1442,7 @@ Public NotInheritable Class Materials_Class
             ' Error  who is the authentification key.
             Throw New ExceptionTranslated(Message.Null_serial_key)
         End If
-        If mPlugin.IsParametersSaved Then
+        If mPlugin IsNot Nothing AndAlso mPlugin.IsParametersSaved Then
             SendMessageBox(Me, MsgBoxStyle.Critical, Message.Not_allow, "Selected_Plugin")
             Return DialogResult.Abort
         End If
@@ -1469,7 +1481,7 @@ Public NotInheritable Class Materials_Class
             ' Error  who is the authentification key.
             Throw New ExceptionTranslated(Message.Null_serial_key)
         End If
-        If mPlugin.IsParametersSaved Then
+        If mPlugin IsNot Nothing AndAlso mPlugin.IsParametersSaved Then
             SendMessageBox(Me, MsgBoxStyle.Critical, Message.Not_allow, "Selected_Plugin")
             Return DialogResult.Abort
         End If
