@@ -249,7 +249,8 @@ Partial Public Class PluginDefine
       System.Threading.Thread.Sleep(1000)
     Loop
     ' A compaction error is kept until the parent has been closed and reopened, so the parent is
-    ' reopened even when compaction fails; close and open errors are ignored.
+    ' reopened even when compaction fails; close errors are ignored and an open error is raised
+    ' when compaction succeeded.
     Try
       mPlugin.VerificationAndCompact()
     Catch excp As Exception
@@ -260,7 +261,9 @@ Partial Public Class PluginDefine
     Catch : End Try
     Try
       mParent.Open()
-    Catch : End Try
+    Catch excp As Exception
+      If Ex Is Nothing Then Ex = excp
+    End Try
     If Ex IsNot Nothing Then Throw Ex
     ' The table checks run again only when compaction succeeded.
     mParent.Dimensions.CheckTable()
