@@ -230,7 +230,7 @@ Public Class UnitDefinition
                     'AGGIORNO TUTTE GLI ARTICOLI VSS IN FUNZIONE DEL Arround
                     '-----------------------------------------------
                     '-----------------------------------------------
-                    If Not .Articles Is Nothing AndAlso Not .Articles.sData Is Nothing AndAlso Not .Works.sDataArticlesLink Is Nothing Then
+                    If Not .Articles Is Nothing AndAlso Not .Articles.sData Is Nothing AndAlso Not .Works Is Nothing AndAlso Not .Works.sDataArticlesLink Is Nothing Then
                         Dim keysArticles() As String
                         '------------------------------------------------
                         'CALCOLO QUANTITA ARTICOLI
