@@ -82,7 +82,7 @@ Public Class WorksDefinition
     ''' </summary>
     Public Sub Dispose() Implements ObvaNex.Library.IElements(Of WorkDefinition).Dispose
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
 
@@ -240,12 +240,12 @@ Public Class WorksDefinition
 #End Region
 #Region "Asynch"
     ''' <summary>
-    ''' Only a thread in the Running state is aborted. The reference is then dropped and a new
+    ''' Only a thread that is still alive is aborted. The reference is then dropped and a new
     ''' thread replaces it.
     ''' </summary>
     Public Sub RefreshAsynch() Implements ObvaNex.Library.IElements(Of WorkDefinition).RefreshAsynch
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
 
@@ -253,18 +253,18 @@ Public Class WorksDefinition
         tResfreshAsynch.Start()
     End Sub
     ''' <summary>
-    ''' True when no refresh thread exists or the thread is in any state other than Running.
+    ''' True when no refresh thread exists or the thread is no longer alive.
     ''' </summary>
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of WorkDefinition).IsSynch
         Get
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
     ''' <summary>
-    ''' Blocks the caller only when the refresh thread is in the Running state.
+    ''' Blocks the caller only when the refresh thread is still alive.
     ''' </summary>
     Public Sub WaitSynch() Implements ObvaNex.Library.IElements(Of WorkDefinition).WaitSynch
-        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
@@ -312,7 +312,7 @@ Public Class WorksDefinition
         ' changed yet.
         If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.Reference_unauthorized, Code)
         ' Links are cleared before the rows. Each link table is cleared on its own, so a failure
-        ' in one does not stop the rest or the row removal.
+        ' in one does not stop the rest, but it does stop the row removal.
         SuppressLink(Result)
         sData.Remove(Result.ToArray)
         ' Selections are cleared by the requested code, not by every code in Result.
@@ -549,25 +549,27 @@ Public Class WorksDefinition
 
     ''' <summary>
     ''' Each removal is in its own Try, so a failing link table is skipped and does not stop the
-    ''' others.
+    ''' others. An error is raised once all of them have been tried.
     ''' </summary>
     Private Sub SuppressLink(ByRef Result As List(Of String))
+        Dim mError As Exception = Nothing
         If sDataWorksLink IsNot Nothing Then
-            Try : sDataWorksLink.Remove(Result.ToArray) : Catch ex As Exception : End Try
-            Try : sDataWorksLink.Remove2(Result.ToArray) : Catch ex As Exception : End Try
+            Try : sDataWorksLink.Remove(Result.ToArray) : Catch ex As Exception : mError = ex : End Try
+            Try : sDataWorksLink.Remove2(Result.ToArray) : Catch ex As Exception : mError = ex : End Try
         End If
 
         If sDataArticlesLink IsNot Nothing Then
-            Try : sDataArticlesLink.Remove(Result.ToArray) : Catch ex As Exception : End Try
+            Try : sDataArticlesLink.Remove(Result.ToArray) : Catch ex As Exception : mError = ex : End Try
         End If
 
         If sDataTechnicalSpecificationsLink IsNot Nothing Then
-            Try : sDataTechnicalSpecificationsLink.Remove(Result.ToArray) : Catch ex As Exception : End Try
+            Try : sDataTechnicalSpecificationsLink.Remove(Result.ToArray) : Catch ex As Exception : mError = ex : End Try
         End If
 
         If sDataContractorsLink IsNot Nothing Then
-            Try : sDataContractorsLink.Remove(Result.ToArray) : Catch ex As Exception : End Try
+            Try : sDataContractorsLink.Remove(Result.ToArray) : Catch ex As Exception : mError = ex : End Try
         End If
+        If mError IsNot Nothing Then Throw mError
     End Sub
 
     ''' <summary>
@@ -601,11 +603,9 @@ Public Class WorksDefinition
                     mValuesParentW.Add("CodeWork", Result(mKeys(0)))
 
                     For i As Integer = 0 To mKeys.Length - 1
-                        If sDataWorksLink.Keys(mKeys(i)) IsNot Nothing Then
-                            mFiltersParentW(0).Value = mKeys(i)
-                            mValuesParentW(0).Value = Result(mKeys(i))
-                            sDataWorksLink.Updates(mFiltersParentW, mValuesParentW)
-                        End If
+                        mFiltersParentW(0).Value = mKeys(i)
+                        mValuesParentW(0).Value = Result(mKeys(i))
+                        sDataWorksLink.Updates(mFiltersParentW, mValuesParentW)
                     Next
                 End Using
             End Using
@@ -713,7 +713,7 @@ Public Class WorksDefinition
     End Function
     Public Function GetCodesWithUnits(ByVal Units() As String) As String()
         Using mFilters As New FiltersDefinition(sData.Columns)
-            For i As Integer = 0 To Units.Length - 1 : mFilters.Add(FilterCondition.And, "Unit", FilterOperator.Equal, Units(i)) : Next
+            For i As Integer = 0 To Units.Length - 1 : mFilters.Add(FilterCondition.Or, "Unit", FilterOperator.Equal, Units(i)) : Next
             Return sData.GetKeys(mFilters)
         End Using
     End Function
