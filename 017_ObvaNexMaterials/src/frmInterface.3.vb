@@ -67,7 +67,11 @@ Partial Friend Class frmInterface
     Private Sub InitAsynchInvoke()
         ' Invoke runs Init on the UI thread and blocks this worker until it finishes. If the
         ' handle is gone, Init is skipped without any error.
-        If IsHandleCreated Then Invoke(New dInitAsynchInvoked(AddressOf Init))
+        Try
+            If IsHandleCreated Then Invoke(New dInitAsynchInvoked(AddressOf Init))
+        Catch ex As ObjectDisposedException
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     Friend Sub Init()
@@ -309,9 +313,9 @@ Partial Friend Class frmInterface
             End If
         End Using
 
-        ' Both strips share one renderer and end up at (0,0) in the panel of tsActions. This
-        ' overrides any Left and Top just read from the registry.
-        If tsMain.Renderer IsNot Nothing Then
+        ' With the APC renderer, both strips share it and end up at (0,0) in the panel of
+        ' tsActions. No saved Left and Top were read in that case.
+        If TypeOf tsMain.Renderer Is ToolStripRenderAPC Then
             tsActions.Renderer = tsMain.Renderer
             tscContainer.LeftToolStripPanel.Renderer = tsMain.Renderer
             tsMain.Parent = tscContainer.RightToolStripPanel
