@@ -412,6 +412,7 @@ Partial Friend Class frmInterface
             End If
             CodeParent = mMaterials.Articles.ShowCreateArticle(CodeParent)
             If CodeParent.Length > 0 Then
+                cvArticles.Refresh()
                 cvArticles.SelectedNode = CodeParent
             End If
         Catch ex As Exception
@@ -454,6 +455,7 @@ Partial Friend Class frmInterface
                 Dim delList As List(Of String) = MakeListRemove(cvArticles)
                 delIndex = mMaterials.Articles.IndexOf(cvArticles.SelectedNode)
                 mMaterials.Articles.Remove(delList.ToArray)
+                cvArticles.Refresh()
                 Dim Keys As String() = mMaterials.Articles.Keys
                 If Keys IsNot Nothing AndAlso Keys.Length > 0 Then
                     If delIndex > (Keys.Length - 1) Then delIndex = (Keys.Length - 1)
