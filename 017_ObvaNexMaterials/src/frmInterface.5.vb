@@ -15,7 +15,7 @@ Partial Friend Class frmInterface
     ''' </summary>
     Public Sub ShowArticle(ByVal Code As String, _
                         ByVal FindIfInSelection As Boolean, _
-                        Optional ByVal IsUpdated As Boolean = False)
+                        Optional ByRef IsUpdated As Boolean = False)
 
         Try
 
