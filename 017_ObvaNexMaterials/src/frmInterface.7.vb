@@ -254,7 +254,7 @@ Fin:
                 ' key whose level is at least Niveau and that starts with the previous key is
                 ' dropped, since its ancestor is already in the list. After a removal i is
                 ' stepped back, so the next key is again compared with the retained one.
-                While i < Keys.Count - 1
+                While i < Keys.Count
                     If GetLevelCode(CStr(Keys.Item(i)), Delimitation) >= Niveau AndAlso _
                     CStr(Keys.Item(i)).StartsWith(CStr(Keys.Item(i - 1))) Then
                         Keys.RemoveAt(i)
