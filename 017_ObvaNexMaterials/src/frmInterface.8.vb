@@ -470,8 +470,8 @@ Partial Friend Class frmInterface
     ''' <summary>
     ''' Builds the list of keys an action should apply to. With no marked entries, the list holds
     ''' just the focused node. Otherwise it holds only keys marked SelectionType.Selected, and any
-    ''' key that begins with the key just before it is dropped, so a parent is not listed again
-    ''' through its own children. Example: "A", "A.1", "A.1.2", "B" becomes "A", "B".
+    ''' key that begins with the key just before it followed by a separator is dropped, so a parent
+    ''' is not listed again through its own children. Example: "A", "A.1", "A.1.2", "B" becomes "A", "B".
     ''' </summary>
     Private Function MakeListRemove(ByRef lvControl As CollectorView) As Generic.List(Of String)
         Dim ListKey As New Generic.List(Of String)
@@ -491,7 +491,9 @@ Partial Friend Class frmInterface
             ' giving each parent directly before its descendants. A list of zero or one key skips
             ' the loop.
             While offset < ListKey.Count - 1
-                If ListKey.Item(offset + 1).StartsWith(ListKey.Item(offset)) Then
+                If ListKey.Item(offset + 1).StartsWith(ListKey.Item(offset)) AndAlso _
+                   ListKey.Item(offset + 1).Length > ListKey.Item(offset).Length AndAlso _
+                   Not Char.IsLetterOrDigit(ListKey.Item(offset + 1)(ListKey.Item(offset).Length)) Then
                     ListKey.RemoveAt(offset + 1)
                     ' Stepping back and then forward keeps offset in place, so the same parent is
                     ' compared with the key that moved up into the next slot.
