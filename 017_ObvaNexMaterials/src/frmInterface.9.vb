@@ -399,8 +399,8 @@ Partial Friend Class frmInterface
                      "BuildingContract_Reserved", "", "", TableViewStyle.enUnitOfLinkFrom.isOriginal)
 
                 End Select
-            ' Articles is the destination side of the Works and Contractors links, hence
-            ' FromDestToSource.
+            ' Articles is the destination side of the Works link, hence FromDestToSource,
+            ' and the source side of the Contractors link, hence Default.
             Case 1 ' Title: Articles
                 Select Case SecondaryDataIndex
 
@@ -416,7 +416,7 @@ Partial Friend Class frmInterface
 
                         fStyle.ChangeData(Nothing, Nothing, Nothing, Nothing,
                                           mMaterials.VATs.sData, mMaterials.Articles.sData, mMaterials.Articles.Keys, "",
-                                          mMaterials.Articles.sDataContractorsLink, LinkDirection.FromDestToSource,
+                                          mMaterials.Articles.sDataContractorsLink, LinkDirection.Default,
                                           mMaterials.Contractors.sData, Nothing,
                                           "", "", "", TableViewStyle.enUnitOfLinkFrom.isOriginal)
 
