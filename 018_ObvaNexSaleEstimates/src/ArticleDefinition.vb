@@ -286,10 +286,11 @@ Imports ObvaNex.Library.Translation
                             For j As Integer = 0 To tmp_Keys.Length - 1 Step 1
                                 Dim Qty As Double
                                 Qty = Generals.GetDouble(Me.mSaleEstimates.EstimatedSpecifications.sDataArticlesLink.Rows(tmp_Keys(j), Me.Code, "Quantity"))
-                                Qty = Me.mSaleEstimates.Plugin.ArroundQuantity.GetRounded(Qty, Me.Row.Item1("Unit"))
+                                Dim tmp_OldQty As Double = Qty
+                                Qty = Me.mSaleEstimates.Plugin.ArroundQuantity.GetRounded(Qty, value)
                                 ' The undo row is recorded before the link is updated, keeping
                                 ' undo in step with each change.
-                                Me.mSaleEstimates.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Update, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, tmp_Keys(j), Me.Code, "", "Quantity", Qty))
+                                Me.mSaleEstimates.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Update, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, tmp_Keys(j), Me.Code, "", "Quantity", tmp_OldQty))
                                 Me.mSaleEstimates.EstimatedSpecifications.sDataArticlesLink.Update(tmp_Keys(j), Me.Code, "Quantity", Qty)
 
                                 ' A specification can link this code under several keys. The list
