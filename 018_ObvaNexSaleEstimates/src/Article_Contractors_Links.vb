@@ -75,7 +75,7 @@ Public Class Article_Contractors_Links
                 Filtres.Add("Code", NewLink.Code)
                 Using Valeurs As New Library.ValuesDefinition(Me.sData.Columns)
                     Valeurs.Add("Selected", False)
-                    Try : Me.sData.Updates(Filtres, Valeurs) : Catch ex As Exception : End Try
+                    Me.sData.Updates(Filtres, Valeurs)
                 End Using
             End Using
         End If
