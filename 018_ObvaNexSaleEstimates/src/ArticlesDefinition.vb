@@ -356,8 +356,8 @@ Public Class ArticlesDefinition
         ' -- Attend la fin de la t√¢che toujours en cours
         If tResfreshAsynch IsNot Nothing Then
             ' -- Interrompt le thread toujours en cours
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
-                ' A previous refresh in the Running state is aborted, and the field always holds
+            If tResfreshAsynch.IsAlive Then
+                ' A previous refresh that is still alive is aborted, and the field always holds
                 ' the newest thread.
                 tResfreshAsynch.Abort()
             End If
@@ -371,12 +371,12 @@ Public Class ArticlesDefinition
     End Sub
     Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of ArticleDefinition).IsSynch
         Get
-            ' True when no refresh was started or when the last one is not in the Running state.
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            ' True when no refresh was started or when the last one has ended.
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
     Public Sub WaitSynch() Implements IElements(Of ArticleDefinition).WaitSynch
-        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then
             ' Blocks the caller until the background refresh ends. Returns at once when none is
             ' running.
             tResfreshAsynch.Join()
@@ -832,11 +832,11 @@ Public Class ArticlesDefinition
                     ' rename gets an UpdateCode undo row holding the new and the old code.
                     For Index2 As Int32 = 0 To tCopyUp.Count - 1
                         ' -- Supprime le filter pr√©sent
-                        Dim tFilters As New FiltersDefinition(sData.Columns)
+                        Using tFilters As New FiltersDefinition(sData.Columns)
                         tFilters.Add(FilterCondition.Or, "Code", FilterOperator.Equal, tKeys(Index2))
 
                         ' -- Cr√©er les nouvelles valeurs
-                        Dim tValues As New ValuesDefinition(sData.Columns)
+                        Using tValues As New ValuesDefinition(sData.Columns)
                         tValues.Add("Code", tCopyUp(tKeys(Index2)))
 
                         ' -- Changement des codes des articles sous le dossier s√©lectionn√© (Articles)
@@ -844,6 +844,8 @@ Public Class ArticlesDefinition
 
                         ' -- Update
                         sData.Updates(tFilters, tValues)
+                        End Using
+                        End Using
                     Next Index2
 
                     ' -- Mise √† jour de la parent√© Code -> Parent
@@ -1018,7 +1020,7 @@ Public Class ArticlesDefinition
 
                     ' -- Mise √† jour du mouvement vide pour l'Undo effacer les types li√©s des articles
                     For Index As Int32 = 0 To tKeysParent.Length - 1
-                        mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Remove, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, tKeysParent(Index), Code, "", mParent.EstimatedSpecifications.sDataArticlesLink.Rows(Code, tKeysParent(Index))))
+                        mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Remove, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, tKeysParent(Index), Code, "", mParent.EstimatedSpecifications.sDataArticlesLink.Rows(tKeysParent(Index), Code)))
                     Next
 
                     ' -- Supprime l'entr√©e de la table
@@ -1075,13 +1077,14 @@ Public Class ArticlesDefinition
 
         ' -- Supprime les entr√©es entreprises
         Try
-            ' Errors while removing supplier links are ignored, so the caller still removes the
+            ' Errors while removing supplier links are passed on, so the caller does not remove the
             ' article rows. This method records no undo rows for the links it removes.
             If sDataContractorsLink IsNot Nothing Then
                 ' -- Supprime l'entr√©e de la table
                 sDataContractorsLink.Remove(Result.ToArray)
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -1106,7 +1109,7 @@ Public Class ArticlesDefinition
         If tKeys Is Nothing OrElse tKeys.Length = 0 Then Throw New ExceptionTranslated(Message.StringIsEmpty)
 
         ' -- Creation du dictionnaire avec new cle
-        Dim tCopy As New CopyDefinition
+        Using tCopy As New CopyDefinition
         GeneralsMat.ChangeCode(tKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, Code, ToCode, tCopy)
 
         ' An empty copy list means the source code was not found.
@@ -1134,6 +1137,8 @@ Public Class ArticlesDefinition
 
         ' -- Mise √† jour de la parent√© Code -> Parent
         UpdateLink(tKeys, tCopy)
+
+        End Using
 
         ' -- Modifie les propri√©t√©s du dossier (compte les sous dossiers, les prix...).
         SetFolderParameters(GetParentCode(ToCode))
