@@ -171,7 +171,7 @@ Public Class BuildingContractDefinition
       Using Filtre As New FiltersDefinition(mParent.EstimatedSpecifications.sData.Columns)
 
         ' recherche des lignes d'ouverture
-        Filtre.Add(FilterCondition.And, "BuildingContract_CodeEnd", FilterOperator.StringIsEmpty, "")
+        Filtre.Add(FilterCondition.And, "BuildingContract_CodeEnd", FilterOperator.NotEqual, "")
         Dim mKeyLink As String() = mParent.EstimatedSpecifications.GetKeys(Filtre)
         If mKeyLink IsNot Nothing AndAlso mKeyLink.Length > 0 Then
           ' Création d'une copy de la collection
@@ -253,14 +253,14 @@ Public Class BuildingContractDefinition
 
   Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of BuildingContract_Line).IsSynch
     Get
-      ' Only the exact Running state counts. A refresh thread blocked in a wait reports
-      ' WaitSleepJoin and is treated as finished, so WaitSynch does not join it either.
-      Return (tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.ThreadState = ThreadState.Running)
+      ' A refresh thread that is still alive, including one blocked in a wait, counts as running,
+      ' and WaitSynch joins it.
+      Return (tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive)
     End Get
   End Property
 
   Public Sub WaitSynch() Implements ObvaNex.Library.IElements(Of BuildingContract_Line).WaitSynch
-    If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Join()
+    If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then tResfreshAsynch.Join()
 
   End Sub
 
@@ -434,14 +434,16 @@ Public Class BuildingContractDefinition
       mSelections.Remove(ListDeletedCode.ToArray)
     Else
       ' liaison avec la ligne de devis
-      Dim Filters As New FiltersDefinition(mParent.EstimatedSpecifications.sData.Columns)
-      If Code.Contains(CodeDelimitation) Then
-        Filters.Add("BuildingContract_CodeAffected", GetParentCode(Code))
-      Else
-        Filters.Add("BuildingContract_CodeAffected", "")
-      End If
-      Filters.Add("BuildingContract_CodeEnd", GetEndCode(Code))
-      Dim keyFolder As String() = mParent.EstimatedSpecifications.GetKeys(Filters)
+      Dim keyFolder As String()
+      Using Filters As New FiltersDefinition(mParent.EstimatedSpecifications.sData.Columns)
+        If Code.Contains(CodeDelimitation) Then
+          Filters.Add("BuildingContract_CodeAffected", GetParentCode(Code))
+        Else
+          Filters.Add("BuildingContract_CodeAffected", "")
+        End If
+        Filters.Add("BuildingContract_CodeEnd", GetEndCode(Code))
+        keyFolder = mParent.EstimatedSpecifications.GetKeys(Filters)
+      End Using
       If keyFolder IsNot Nothing AndAlso keyFolder.Length > 0 Then
         Using LinkFolder As EstimatedSpecificationDefinition = mParent.EstimatedSpecifications(keyFolder(0))
           LinkFolder.SetBuildingContract_Code("", LinkFolder.BuildingContract_CodeEnd)
@@ -706,7 +708,7 @@ Public Class BuildingContractDefinition
     Dim mElement As BuildingContract_Line = Me(mCodeParent)
 
     ' Modifie le prix sur la ligne de BC à partir de la différence obtenue entre la ligne à impacter et la ligne initiale
-    Dim mVls As New ValuesDefinition(sData.Columns)
+    Using mVls As New ValuesDefinition(sData.Columns)
     mVls.Add("Price_Total", mElement.Price_Total + Diff_Total)
     mVls.Add("Price_TotalTTC", mElement.Price_TotalTTC + Diff_TotalTTC)
     ' The VAT difference is derived, not passed in. For example, Diff_Total 100 and
@@ -718,6 +720,7 @@ Public Class BuildingContractDefinition
 
     ' Mise à jour de la ligne
     Update(mCodeParent, mVls)
+    End Using
 
     ' Répercute la différence de prix sur toutes les lignes parentes
     UpdateParentPrice(mCodeParent, CodeTVA, Diff_Total, Diff_TotalTTC, Diff_Total_Reserved, Diff_TotalTTC_Reserved)
