@@ -215,7 +215,7 @@ Public Class ContractorsDefinition
     ''' Returns at once when no refresh thread is running.
     ''' </summary>
     Public Sub WaitSynch() Implements IElements(Of ContractorDefinition).WaitSynch
-        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
@@ -243,6 +243,8 @@ Public Class ContractorsDefinition
         ' holds the code the table kept.
         mCode = aRow.Item("Code")
         NewItem.SetCode(mCode)
+        '---> Registering for undo
+        mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Add, TableOfSaleEstimates.Name.Contractors, mCode, sData.Rows(mCode)))
         ' Adding a child turns its parent into a folder, which drops the parent's direct
         ' links.
         Me.SetFolderParameters(Me.GetParentCode(mCode))
