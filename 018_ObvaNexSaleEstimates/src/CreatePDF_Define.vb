@@ -174,7 +174,7 @@ Imports VB = Microsoft.VisualBasic
         ' CreateXML needs an empty mName, which is why CleanFilename clears it before calling
         ' here. An object that already holds a loaded mapping is rejected.
         If mName.Length > 0 Then Throw New ExceptionTranslated(Message.GenericException)
-        If Not PDFFileName.EndsWith(".pdf") Then Throw New ExceptionTranslated(Message.NotAPDFFile, PDFFileName)
+        If Not PDFFileName.EndsWith(".pdf", StringComparison.OrdinalIgnoreCase) Then Throw New ExceptionTranslated(Message.NotAPDFFile, PDFFileName)
         If Not IO.File.Exists(PDFFileName) Then Throw New ExceptionTranslated(Message.FileDoesntExists, PDFFileName)
         ToolTipText = ""
         mParameters.Clear()
@@ -311,7 +311,7 @@ Imports VB = Microsoft.VisualBasic
                                                                 DirectCast(lParam, UserParameterInteger).GetValueFormated, lNodesUpdated)
                                                         Case TreeViewParameters.FIELD_TYPE.YesNo
                                                             lOK = lOK And SetValue(lPDFLibrary, lKeys(Cc),
-                                                                CBool(lParam.Value), lNodesUpdated)
+                                                                CStr(CBool(lParam.Value)), lNodesUpdated)
                                                         Case TreeViewParameters.FIELD_TYPE.List
                                                             lOK = lOK And SetValue(lPDFLibrary, lKeys(Cc),
                                                                 Join(DirectCast(lParam, UserParameterList).Value, ", "), lNodesUpdated)
@@ -520,10 +520,10 @@ Imports VB = Microsoft.VisualBasic
     ''' IsNotVar = True tells the formula that the name is neither of these.
     ''' </summary>
     Private Sub GetValueOfVariable(ByRef Variable As String, ByRef Value As Object, ByRef IsNotVar As Boolean)
-        If Header.ContainsKey(Variable) Then
+        If Header IsNot Nothing AndAlso Header.ContainsKey(Variable) Then
             Value = Header.Item(Variable)
             IsNotVar = False
-        ElseIf Sale.UserParameters.IndexOf(Variable) >= 0 Then
+        ElseIf Sale IsNot Nothing AndAlso Sale.UserParameters IsNot Nothing AndAlso Sale.UserParameters.IndexOf(Variable) >= 0 Then
             Dim lParam As IUserParameter = Sale.UserParameters(Variable)
 
             If lParam IsNot Nothing Then
