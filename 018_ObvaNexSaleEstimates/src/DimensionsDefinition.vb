@@ -21,12 +21,13 @@ Public Class DimensionsDefinition
     Public Sub Dispose() Implements IDisposable.Dispose
         If (Not IsNothing(Me.tResfreshAsynch)) Then
             ' Worker threads are stopped before sData and mParent are cleared, because both
-            ' threads read them. Only a thread in the exact Running state is aborted.
+            ' threads read them. The refresh thread is aborted only in the exact Running state,
+            ' the check thread whenever it is alive.
             If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
         If (Not IsNothing(Me.thCheck)) Then
-            If (Me.thCheck.ThreadState = Threading.ThreadState.Running) Then Me.thCheck.Abort()
+            If (Me.thCheck.IsAlive) Then Me.thCheck.Abort()
             Me.thCheck = Nothing
         End If
         Me.mInCheckingTable = False
@@ -67,7 +68,7 @@ Public Class DimensionsDefinition
     End Sub
     Public Sub CheckTableEnd()
         If (Not IsNothing(Me.thCheck)) Then
-            If (Me.thCheck.ThreadState = Threading.ThreadState.Running) Then Me.thCheck.Abort()
+            If (Me.thCheck.IsAlive) Then Me.thCheck.Abort()
             Me.thCheck = Nothing
         End If
         Me.mInCheckingTable = False
@@ -282,6 +283,7 @@ Public Class DimensionsDefinition
             Dim DimensionKeys As String()
             Dim k As ArrayList = New ArrayList()
             DimensionKeys = Me.sData.Keys
+            If (IsNothing(DimensionKeys)) Then Return Nothing
             For i As Integer = 0 To DimensionKeys.Length - 1
                 If (DimensionKeys(i).Contains(Me.CodeDelimitation)) Then k.Add(DimensionKeys(i))
             Next
@@ -422,9 +424,9 @@ Public Class DimensionsDefinition
         End Get
     End Property
     Public Sub WaitSynch() Implements Library.IElements(Of DimensionDefinition).WaitSynch
-        ' Join happens only while the state is exactly Running. In any other state this returns at
+        ' Join happens while the refresh thread is alive. Otherwise this returns at
         ' once.
-        If (Not IsNothing(Me.tResfreshAsynch)) AndAlso (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Join()
+        If (Not IsNothing(Me.tResfreshAsynch)) AndAlso (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Join()
     End Sub
 #End Region
 
@@ -584,7 +586,7 @@ Public Class DimensionsDefinition
         ' Only a row whose Editable column holds False is refused. A row with Editable True, or
         ' with no Editable column at all, can be removed. CheckTable sets Editable False on
         ' protected units, so those are the rows this guards.
-        If (If(Not Row.ContainsKey("Editable") OrElse Not CBool(Not Row("Editable")), False, True)) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Remove_element_access_denied)
+        If (Not IsNothing(Row)) AndAlso (If(Not Row.ContainsKey("Editable") OrElse Not CBool(Not Row("Editable")), False, True)) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Remove_element_access_denied)
 
         ' Kept in a field because SuppressLink, called below, reads the replacement unit from it.
         Me.mUpdateToOlderUnit = UpdateToOlderUnit
@@ -635,7 +637,7 @@ Public Class DimensionsDefinition
     End Sub
     ''' <summary>
     ''' In the three related tables, rows that use a removed unit get the replacement unit. The
-    ''' filter holds one Unit equality per removed code, joined with AND. Errors from each table's
+    ''' filter holds one Unit equality per removed code, joined with OR. Errors from each table's
     ''' update are swallowed, so the other tables and the removal itself still go ahead.
     ''' </summary>
     Private Sub SuppressLink(ByRef Result As List(Of String))
@@ -649,7 +651,7 @@ Public Class DimensionsDefinition
             Try
                 For i = 0 To Result.Count - 1
                     dimension = Me.sData.Rows(Result(i), "Unit")
-                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.AND, "Unit", Library.FilterOperator.EQUAL, dimension)
+                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.OR, "Unit", Library.FilterOperator.EQUAL, dimension)
                 Next
                 oValuesUpdateToOlderUnit = New Library.ValuesDefinition(DirectCast(Me.mParent.EstimatedSpecifications.sData, Library.ITable).Columns)
                 Try
@@ -671,7 +673,7 @@ Public Class DimensionsDefinition
             Try
                 For i = 0 To Result.Count - 1
                     dimension = Me.sData.Rows(Result(i), "Unit")
-                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.AND, "Unit", Library.FilterOperator.EQUAL, dimension)
+                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.OR, "Unit", Library.FilterOperator.EQUAL, dimension)
                 Next
                 oValuesUpdateToOlderUnit = New Library.ValuesDefinition(DirectCast(Me.mParent.Articles.sData, Library.ITable).Columns)
                 Try
@@ -694,7 +696,7 @@ Public Class DimensionsDefinition
             Try
                 For i = 0 To Result.Count - 1
                     dimension = Me.sData.Rows(Result(i), "Unit")
-                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.AND, "Unit", Library.FilterOperator.EQUAL, dimension)
+                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.OR, "Unit", Library.FilterOperator.EQUAL, dimension)
                 Next
                 oValuesUpdateToOlderUnit = New Library.ValuesDefinition(DirectCast(Me.mParent.Quantitative.sData, Library.ITable).Columns)
                 Try
@@ -766,7 +768,8 @@ Public Class DimensionsDefinition
             ' The first row holding the unit decides the dimension. The result lists the Unit
             ' texts, not the codes, of every unit under that dimension, the given one included. An
             ' unknown unit or any failure gives an empty array.
-            Result.AddRange(sData.GetKeys(oFilters))
+            Keys1 = sData.GetKeys(oFilters)
+            If (Not IsNothing(Keys1)) Then Result.AddRange(Keys1)
             Keys1 = Me.sData.Keys
             If (Result.Count > 0) AndAlso (Keys1.Length > 0) Then
                 Try
@@ -804,11 +807,12 @@ Public Class DimensionsDefinition
         Return Quantity * factor
     End Function
     Public Function ConvertQuantity2(ByVal UnitSource As String, ByVal UnitDestination As String, ByVal Quantity As Double) As Double
-        ' GetCodeOfUnit returns "" for an unknown unit. Two different unknown units therefore both
-        ' become "", and ConvertQuantity1 returns the quantity unchanged. A single unknown unit
-        ' raises Code_is_empty.
+        ' GetCodeOfUnit returns "" for an unknown unit. An unknown source unit raises Code_is_empty
+        ' here, before ConvertQuantity1 could see two equal empty codes. An unknown destination
+        ' raises Code_is_empty in ConvertQuantity1.
         If (UnitSource = UnitDestination) OrElse (Quantity = 0) Then Return Quantity
         Dim CodeUnitSource As String = GetCodeOfUnit(UnitSource)
+        If (Len(CodeUnitSource) = 0) Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Code_is_empty, CodeUnitSource)
         Dim CodeUnitDestination As String = GetCodeOfUnit(UnitDestination)
         Return ConvertQuantity1(CodeUnitSource, CodeUnitDestination, Quantity)
     End Function
