@@ -79,7 +79,7 @@ Imports ObvaNex.Library
             ' CodeTechnicalSpecification.
             For Key = 0 To InitialValues.Count - 1
 
-                If Field(Key) <> "Code" And Field(Key) <> "CodeTechnicalSpecification" Then Row.Add(Field(Key), InitialValues(CInt(Field(Key))))
+                If Field(Key) <> "Code" And Field(Key) <> "CodeTechnicalSpecification" Then Row.Add(Field(Key), InitialValues(Field(Key)).Value)
 
             Next
 
