@@ -125,8 +125,8 @@ Public Class EstimatedSpecification_TechnicalSpecifications_Links
          Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.Fatal_Library_ItemNotFound, NewLink.CodeTechnicalSpecification)
       End If
 
-      ' Verifica che il codice della specifica di ricerca non sia stato già collegato a questa specifica di vendita
-      If Me.IndexOf(NewLink.CodeTechnicalSpecification) >= 0 Then
+      ' Verifica che il codice della specifica di ricerca non sia stato già collegato alla specifica di vendita del collegamento
+      If Me.sData.Rows(NewLink.Code, NewLink.CodeTechnicalSpecification) IsNot Nothing Then
          ' Rejects a second link to the same technical specification, keeping each pair unique in
          ' the table.
          Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.Fatal_Library_KeyDefinitionIsNotUnique, NewLink.CodeTechnicalSpecification, NewLink.Code)
