@@ -101,6 +101,7 @@ Partial Public Class EstimatedSpecification_Works_Links
         ' Caps the walk at 1000 listed codes. The error names the first code in the list,
         ' which is the item being linked.
         If ListPrecedentWork.Count > 999 Then Throw New ExceptionTranslated(Translation.Message.KO_StackOverflow_1Param, ListPrecedentWork(0))
+        ListPrecedentWork.Add(TestCode)
         Dim sw As EstimatedSpecificationDefinition = Parent.Parent(TestCode)
         Dim s() As String
         If Not sw Is Nothing AndAlso Not sw.WorksLink Is Nothing AndAlso sw.WorksLink.Count > 0 Then
@@ -110,8 +111,8 @@ Partial Public Class EstimatedSpecification_Works_Links
                 If Len(c) > 0 Then Return c
             Next
         End If
-        ' A code is listed only after all the links below it have been checked.
-        ListPrecedentWork.Add(TestCode)
+        ' A code stays listed only while the links below it are being checked.
+        ListPrecedentWork.RemoveAt(ListPrecedentWork.Count - 1)
         Return ""
     End Function
 #End Region
@@ -130,7 +131,7 @@ Partial Public Class EstimatedSpecification_Works_Links
             For i As Integer = 0 To tKey.Length - 1
                 ' Each linked sub-work that has no links of its own left is deleted from the
                 ' definition.
-                If Parent.Parent.IsSubWork(tKey(i).Code2) AndAlso mParent.Parent.SubWork(tKey(i).Code2).WorksLink.Count = 0 Then Parent.Parent.Remove(tKey(i).Code2)
+                If Parent.Parent.IsSubWork(tKey(i).Code2) AndAlso Parent.Parent.SubWork(tKey(i).Code2).WorksLink.Count = 0 Then Parent.Parent.Remove(tKey(i).Code2)
             Next
         End Using
 
@@ -153,7 +154,7 @@ Partial Public Class EstimatedSpecification_Works_Links
         sData.Remove(New KeyDefinition2(Code, CodeWork))
         ' The row is removed first. The linked sub-work is then deleted if it has no links of
         ' its own.
-        If Parent.Parent.IsSubWork(CodeWork) AndAlso mParent.Parent.SubWork(CodeWork).WorksLink.Count = 0 Then Parent.Parent.Remove(CodeWork)
+        If Parent.Parent.IsSubWork(CodeWork) AndAlso Parent.Parent.SubWork(CodeWork).WorksLink.Count = 0 Then Parent.Parent.Remove(CodeWork)
         If UpdateParent Then Parent.Price_Purchase = Parent.Price_Purchase
     End Sub
 #End Region
