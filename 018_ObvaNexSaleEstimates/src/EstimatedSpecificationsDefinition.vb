@@ -809,7 +809,7 @@ Imports System.Drawing.Printing
                 Dim mBuildingContract_Price_Total As Double = GetDoubleValue(mCodeDestroy(mCompteur), "BuildingContract_Price_Total"), mBuildingContract_Price_TotalTTC As Double = GetDoubleValue(mCodeDestroy(mCompteur), "BuildingContract_Price_TotalTTC"),
                     mBuildingContract_Price_Total_Reserved As Double = GetDoubleValue(mCodeDestroy(mCompteur), "BuildingContract_Price_Total_Reserved"), mBuildingContract_Price_TotalTTC_Reserved As Double = GetDoubleValue(mCodeDestroy(mCompteur), "BuildingContract_Price_TotalTTC_Reserved")
                 Dim mBuildingContract_CodeAffected As String = GetStringValue(mCodeDestroy(mCompteur), "BuildingContract_CodeAffected")
-                RemoveTotalPrice(mCodeDestroy(mCompteur), mCodeVAT, mPrice_Total, mPrice_TotalTTC, mBuildingContract_Price_Total, mBuildingContract_Price_TotalTTC, mBuildingContract_Price_Total_Reserved, mBuildingContract_Price_TotalTTC_Reserved, mBuildingContract_CodeAffected)
+                If Not IsFolder(mKeys, mCodeDestroy(mCompteur), sData.CodeDelimitation) Then RemoveTotalPrice(mCodeDestroy(mCompteur), mCodeVAT, mPrice_Total, mPrice_TotalTTC, mBuildingContract_Price_Total, mBuildingContract_Price_TotalTTC, mBuildingContract_Price_Total_Reserved, mBuildingContract_Price_TotalTTC_Reserved, mBuildingContract_CodeAffected)
             Next
         End Using
         Me.sData.Remove(mCodeDestroy.ToArray)
@@ -1290,7 +1290,7 @@ Imports System.Drawing.Printing
                 Using mValues1 As New ValuesDefinition(sDataWorksLink.Columns)
                     mValues1.Add("CodeWork", Result(mKeys(0)))
                     For mCompteur = 0 To mKeys.Length - 1
-                        mEstSpecKeys = sDataWorksLink.Keys(mKeys(mCompteur))
+                        mEstSpecKeys = sDataWorksLink.Keys2(mKeys(mCompteur))
                         If Not mEstSpecKeys Is Nothing Then
                             mFilters.Item(0).Value = mKeys(mCompteur)
                             mValues1.Item(0).Value = Result(mKeys(mCompteur))
@@ -1415,7 +1415,7 @@ Imports System.Drawing.Printing
                         ' VAT code is created. Example: 03 to 03.02 drops the rows of 03, and
                         ' 03.02 to 04 creates a row per VAT code for 04.
                         If Not mKeys(mCompteur).Contains(sData.CodeDelimitation) AndAlso Not Result(mKeys(mCompteur)).Contains(sData.CodeDelimitation) Then
-                            mKeyBatch = mParent.Generalities.sDataBatch.Keys(Result(mKeys(mCompteur)))
+                            mKeyBatch = mParent.Generalities.sDataBatch.Keys(mKeys(mCompteur))
                             If Not mKeyBatch Is Nothing Then
                                 mFilters.Item(0).Value = mKeys(mCompteur)
                                 mValues1.Item(0).Value = Result(mKeys(mCompteur))
@@ -2242,7 +2242,7 @@ Imports System.Drawing.Printing
                 Do While mParentCode.Length > 0 AndAlso Not mKeysResult.Contains(mParentCode)
                     mKeysResult.Add(mParentCode)
                     mNewFolderName.Add(mParentCode)
-                    mParentCode = GetParentCode(mKeysResult(mCompteur))
+                    mParentCode = GetParentCode(mParentCode)
                 Loop
             Next
             ' Sorting puts every parent before its children, and the renaming pass below depends
@@ -2322,6 +2322,7 @@ Imports System.Drawing.Printing
         If mNewFolderName.Count > 0 Then
             For mCompteurFolder As Integer = 0 To mNewFolderName.Count - 1
                 mCompteur = mKeysResult.IndexOf(mNewFolderName(mCompteurFolder))
+                If mCompteur < 0 Then Continue For
                 For mCompteurResult As Integer = mCompteur + 1 To mKeysResult.Count - 1
                     If Not mKeysResult(mCompteurResult).StartsWith(mKeysResult(mCompteur)) Then Exit For
                     mFolderResult(mCompteurResult) = mKeysResult(mCompteur) & mFolderResult(mCompteurResult).Substring(mFolderResult(mCompteur).Length)
