@@ -25,7 +25,11 @@ Friend Class GeneratorSaleTaskLocations : Implements IDisposable
         If Me.Worker IsNot Nothing Then
             ' CancelAsync throws if the worker was created with WorkerSupportsCancellation
             ' off.
-            If Me.Worker.IsBusy Then Me.Worker.CancelAsync()
+            If Me.Worker.IsBusy Then
+                ' DoWork still uses the fields below; it stops at its next cancellation check.
+                Me.Worker.CancelAsync()
+                Return
+            End If
             Me.Worker.Dispose()
             Me.Worker = Nothing
         End If
@@ -76,7 +80,11 @@ Partial Friend Class GeneratorSaleTaskQuantitative : Implements IDisposable
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         If Me.Worker IsNot Nothing Then
-            If Me.Worker.IsBusy Then Me.Worker.CancelAsync()
+            If Me.Worker.IsBusy Then
+                ' DoWork still uses the fields below; it stops at its next cancellation check.
+                Me.Worker.CancelAsync()
+                Return
+            End If
             Me.Worker.Dispose()
             Me.Worker = Nothing
         End If
