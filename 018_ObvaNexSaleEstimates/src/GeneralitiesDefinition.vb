@@ -82,7 +82,7 @@ Public Class GeneralitiesDefinition
         ' The background refresh is aborted before the fields it reads (mParent, the tables) are
         ' set to Nothing.
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         If mProjectTypes IsNot Nothing Then
@@ -123,9 +123,9 @@ Public Class GeneralitiesDefinition
         Refresh(True)
     End Sub
     Public Sub RefreshAsynch()
-        ' A previous refresh that is still Running is aborted before a new thread starts.
+        ' A previous refresh that is still alive is aborted before a new thread starts.
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         tResfreshAsynch = New Threading.Thread(AddressOf pRefreshAsynch)
@@ -503,9 +503,9 @@ Public Class GeneralitiesDefinition
             mRow("Project_TotalVAT") = oTotalVAT
             mRow("Project_TotalTTC") = oTotalTTC
 
-            mRow("Project_TotalReserved") = oTotal_Reserved
-            mRow("Project_TotalVATReserved") = oTotalVAT_Reserved
-            mRow("Project_TotalTTCReserved") = oTotalTTC_Reserved
+            mRow("Project_Total_Reserved") = oTotal_Reserved
+            mRow("Project_TotalVAT_Reserved") = oTotalVAT_Reserved
+            mRow("Project_TotalTTC_Reserved") = oTotalTTC_Reserved
         End Using
 
     End Sub
