@@ -170,7 +170,7 @@ Partial Public Class GeneralitiesDetail
     ''' </summary>
     Public Sub ReadAsynch()
         If Not tRead Is Nothing Then
-            If tRead.ThreadState = ThreadState.Running Then Exit Sub
+            If tRead.IsAlive Then Exit Sub
             tRead = Nothing
         End If
 
@@ -181,10 +181,14 @@ Partial Public Class GeneralitiesDetail
 
     ''' <summary>
     ''' InRead stays True for the whole load and is reset only after the Catch, so it is cleared
-    ''' even when loading fails. This method runs on the thread started by ReadAsynch, and can also
-    ''' be called directly.
+    ''' even when loading fails. Called from another thread, such as the one started by ReadAsynch,
+    ''' it hands itself to the thread that owns the control. It can also be called directly.
     ''' </summary>
     Public Sub Read()
+        If Me.InvokeRequired Then
+            Me.Invoke(New System.Windows.Forms.MethodInvoker(AddressOf Read))
+            Exit Sub
+        End If
         InRead = True
         Me.SuspendLayout()
 
@@ -291,7 +295,7 @@ Partial Public Class GeneralitiesDetail
                 Me.gvChargesFromCost.Initialize(AmountVAT.ChargesFromTotalCost)
                 Me.numTotalEntreprise.Value = AmountVAT.TotalEntreprise
                 Me.numFixedChargeEntreprise.Value = AmountVAT.FixedCharge
-                Me.numTotalProduct.Value = AmountVAT.Total
+                Me.numTotalProduct.Value = AmountVAT.TotalProduct
                 Me.gvChargeFromProduct.Initialize(AmountVAT.ChargesFromTotalProduct)
                 Me.numTotal.Value = AmountVAT.Total
                 Me.numTotalTTC.Value = AmountVAT.TotalTTC
@@ -347,7 +351,7 @@ Partial Public Class GeneralitiesDetail
         ' On the first call none exist, so Remove throws and the empty Catch absorbs it, which
         ' also ends the loop at the first missing name.
         Try
-            For index = 0 To mAmount.Count - 1
+            For index = 0 To Me.gvPricesEstimatedSpecifications.Columns.Count - 1
                 Me.gvPricesEstimatedSpecifications.Columns.Remove("gvesTVA" & index)
             Next
         Catch ex As Exception
@@ -375,7 +379,7 @@ Partial Public Class GeneralitiesDetail
         Me.gvPricesEstimatedSpecifications.Rows(2).Cells(Me.gvesTotal.Index).Value = GetPrice_Formated(mAmount.EstimatedSpecifications.TotalTTC)
 
         Try
-            For index = 0 To mAmount.Count - 1
+            For index = 0 To Me.gvPricesBuildingContract.Columns.Count - 1
                 Me.gvPricesBuildingContract.Columns.Remove("gvbcTVA" & index)
             Next
         Catch ex As Exception
@@ -427,7 +431,11 @@ Partial Public Class GeneralitiesDetail
         ' The margin is the building-contract total measured against the estimated cost, as a
         ' percentage. For example, a total of 12000 on a cost of 10000 gives (12000 / 10000 - 1) *
         ' 100 = 20.
-        numIncludingMargins.Value = ((mAmount.BuildingContract.Total / mAmount.EstimatedSpecifications.TotalCost) - 1) * 100
+        If mAmount.EstimatedSpecifications.TotalCost <> 0 Then
+            numIncludingMargins.Value = ((mAmount.BuildingContract.Total / mAmount.EstimatedSpecifications.TotalCost) - 1) * 100
+        Else
+            numIncludingMargins.Value = 0
+        End If
 
         Me.OnResize(New System.EventArgs)
 
@@ -655,7 +663,7 @@ Partial Public Class GeneralitiesDetail
                 mParentClass.Client.WebSite = Nothing
             Else
 
-                If txtClientWebSite.Text.StartsWith("http://") OrElse txtClientWebSite.Text.StartsWith("ftp://") Then
+                If txtClientWebSite.Text.StartsWith("http://") OrElse txtClientWebSite.Text.StartsWith("https://") OrElse txtClientWebSite.Text.StartsWith("ftp://") Then
                     mParentClass.Client.WebSite = New System.Uri(txtClientWebSite.Text)
                 Else
                     mParentClass.Client.WebSite = New System.Uri("http://" & txtClientWebSite.Text)
