@@ -121,7 +121,7 @@ Partial Public Class GeneralitiesDetail
                     Return True
 
                 Case GetType(ObvaNex.Library.ControlToView)
-                    Return CType(CType(Me.mFocusedControl, ObvaNex.Library.ControlToView).Data, ObvaNex.Library.ITable).ReadOnly
+                    Return Not CType(CType(Me.mFocusedControl, ObvaNex.Library.ControlToView).Data, ObvaNex.Library.ITable).ReadOnly
 
             End Select
 
@@ -219,7 +219,9 @@ Partial Public Class GeneralitiesDetail
                 My.Computer.Clipboard.Clear()
                 ' Puts only the current cell's value on the clipboard. The cell itself is left as
                 ' it is.
-                My.Computer.Clipboard.SetText(mDataGrid.CurrentCell.Value)
+                If mDataGrid.CurrentCell IsNot Nothing AndAlso Not String.IsNullOrEmpty(Convert.ToString(mDataGrid.CurrentCell.Value)) Then
+                    My.Computer.Clipboard.SetText(Convert.ToString(mDataGrid.CurrentCell.Value))
+                End If
 
             Case GetType(System.Windows.Forms.NumericUpDown), _
               GetType(ObvaNex.Library.NumericBox), _
@@ -251,7 +253,9 @@ Partial Public Class GeneralitiesDetail
                 Dim mDataGrid As DataGridView
                 mDataGrid = Me.mFocusedControl
                 My.Computer.Clipboard.Clear()
-                My.Computer.Clipboard.SetText(mDataGrid.CurrentCell.Value)
+                If mDataGrid.CurrentCell IsNot Nothing AndAlso Not String.IsNullOrEmpty(Convert.ToString(mDataGrid.CurrentCell.Value)) Then
+                    My.Computer.Clipboard.SetText(Convert.ToString(mDataGrid.CurrentCell.Value))
+                End If
 
             Case GetType(System.Windows.Forms.NumericUpDown), _
               GetType(ObvaNex.Library.NumericBox), _
@@ -283,8 +287,11 @@ Partial Public Class GeneralitiesDetail
               GetType(ObvaNex.Library.RichTextForm)
                 Me.mFocusedControl.SelectAll()
 
-            Case GetType(System.Windows.Forms.NumericUpDown), _
-              GetType(ObvaNex.Library.NumericBox), _
+            Case GetType(System.Windows.Forms.NumericUpDown)
+                Dim mNumeric As NumericUpDown = Me.mFocusedControl
+                mNumeric.Select(0, mNumeric.Text.Length)
+
+            Case GetType(ObvaNex.Library.NumericBox), _
               GetType(ObvaNex.Library.FormulaBox)
                 Me.mFocusedControl.SelectAll()
 
