@@ -422,7 +422,7 @@ Partial Class GeneralitiesDetail
         resources.ApplyResources(Me.tlpClient, "tlpClient")
         Me.tlpClient.Controls.Add(Me.txtClientInterlocutor, 3, 5)
         Me.tlpClient.Controls.Add(Me.cmbClientCivility, 2, 5)
-        Me.tlpClient.Controls.Add(Me.btClientAddCivilities, 0, 5)
+        Me.tlpClient.Controls.Add(Me.btClientAddCivilities, 1, 5)
         Me.tlpClient.Controls.Add(Me.lblClientInterlocutor, 0, 5)
         Me.tlpClient.Controls.Add(Me.btClientAddCities, 1, 2)
         Me.tlpClient.Controls.Add(Me.txtClientAddress, 1, 1)
