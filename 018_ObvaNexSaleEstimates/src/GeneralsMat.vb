@@ -357,7 +357,7 @@ Friend Module GeneralsMat
 
 #Region "Gestione Dipendenza non contenibile direttamente in C#"
     ''' <summary>
-    ''' The handle is attached to a NativeWindow, not created, so a native window can be passed as
+    ''' The handle is only wrapped, not attached or created, so a native window can be passed as
     ''' the owner of Windows Forms dialogs.
     ''' </summary>
     Friend Function GetWindowFromHwnd(ByVal hwnd As Integer) As System.Windows.Forms.IWin32Window
@@ -365,14 +365,25 @@ Friend Module GeneralsMat
         Dim MyHwnd As New IntPtr(hwnd)
 
         Try
-            Dim window As New System.Windows.Forms.NativeWindow
-            window.AssignHandle(MyHwnd)
-            Result = window
+            Result = New HandleWindow(MyHwnd)
 
         Finally
             MyHwnd = IntPtr.Zero
         End Try
         Return Result
     End Function
+
+    Private Class HandleWindow
+        Implements System.Windows.Forms.IWin32Window
+        Private ReadOnly mHandle As IntPtr
+        Public Sub New(ByVal hwnd As IntPtr)
+            mHandle = hwnd
+        End Sub
+        Public ReadOnly Property Handle() As IntPtr Implements System.Windows.Forms.IWin32Window.Handle
+            Get
+                Return mHandle
+            End Get
+        End Property
+    End Class
 #End Region
 End Module
