@@ -27,9 +27,9 @@ Imports ObvaNex.Library
         End If
 
         mCodeQuantity = NewCodeQuantity
-        ' The quantity code is converted only when the target delimiter is non-empty. CodeQuantity
+        ' The quantity code is converted only when the origin delimiter is non-empty. CodeQuantity
         ' reads mCodeQuantity set just above.
-        If mParent.Sales.Quantitative IsNot Nothing AndAlso mParent.Sales.Quantitative.CodeDelimitation.Length > 0 Then
+        If mParent.Sales.Quantitative IsNot Nothing AndAlso mParent.CodeDelimitationOfQuantitativeOrigine.Length > 0 Then
             mCodeQuantity = MakeFormatCode(CodeQuantity.Replace(mParent.CodeDelimitationOfQuantitativeOrigine, mParent.Sales.Quantitative.CodeDelimitation), mParent.Sales.Quantitative.sData)
         End If
 
