@@ -23,6 +23,11 @@ Friend Class GeneratorSaleTaskEstimated : Implements IDisposable
         Me.Worker = Worker
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' A running job is only asked to cancel and keeps the data it still works on.
+        If Worker IsNot Nothing AndAlso Worker.IsBusy Then
+            Worker.CancelAsync()
+            Return
+        End If
         If Items IsNot Nothing Then
             Items = Nothing
             Items = Nothing
