@@ -199,16 +199,16 @@ Public Class LocationsDefinition
     ''' </summary>
     ReadOnly Property IsSynch() As Boolean Implements IElements(Of LocationDefinition).IsSynch, _LocationsDefinition.IsSynch
         Get
-            ' True when no background refresh exists or it is not in the Running state.
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            ' True when no background refresh exists or it has finished.
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
     ''' <summary>
     ''' Waits until all the controls managed in asynchronous way terminates and synchronizes the collection.
     ''' </summary>
     Public Sub WaitSynch() Implements IElements(Of LocationDefinition).WaitSynch, _LocationsDefinition.WaitSynch
-        ' Blocks the caller only while the background refresh is Running.
-        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Join()
+        ' Blocks the caller only while the background refresh is still alive.
+        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then tResfreshAsynch.Join()
     End Sub
     Public Sub Add(ByVal Code As String) Implements IElements(Of LocationDefinition).Add, _LocationsDefinition.Add
         Add(New LocationDefinition(mParent, Code, Nothing))
@@ -453,7 +453,7 @@ Public Class LocationsDefinition
         If mParent.EstimatedSpecifications.sDataQuantitativeLink Is Nothing Then Return
 
         Using Filters As New FiltersDefinition(mParent.EstimatedSpecifications.sDataQuantitativeLink.Columns)
-            Filters.Add(FilterCondition.None, "Location", FilterOperator.Equal, mKeys(0))
+            Filters.Add(FilterCondition.None, "CodeLocation", FilterOperator.Equal, mKeys(0))
             Using Values As New ValuesDefinition(mParent.EstimatedSpecifications.sDataQuantitativeLink.Columns)
                 Values.Add("CodeLocation", Result(mKeys(0)))
                 For i As Integer = 0 To mKeys.Length - 1
