@@ -193,8 +193,7 @@ Public Class PluginDefine
             LogErr = ex
         End Try
         Try
-            ' Errors from closing and reopening are swallowed and are neither reported nor
-            ' rethrown.
+            ' Errors from closing are swallowed and are neither reported nor rethrown.
             mParent.Close()
         Catch ex As Exception
         End Try
@@ -203,6 +202,9 @@ Public Class PluginDefine
             ' kept.
             mParent.Open(mPlugin.ReadOnly)
         Catch ex As Exception
+            ' Open has already reported its error.
+            If LogErr Is Nothing Then LogErr = ex
+            Throw LogErr
         End Try
         ' Runs only after the reopen, before the repair.
         mParent.Dimensions.CheckTable()
