@@ -107,7 +107,7 @@ Public Class ProjectBatchAllocations
 
         For i = 0 To codes.Length - 1
           ' The prefix test matches the allocated code itself and the codes under it.
-          If codes(i).StartsWith(CodeEstimate) Then
+          If codes(i) = CodeEstimate OrElse codes(i).StartsWith(CodeEstimate & Me.mParent.Parent.EstimatedSpecifications.CodeDelimitation) Then
             ' Folders are skipped. Only leaf specifications get a contractor link.
             If Not Generals.IsFolder(codes, codes(i), Me.mParent.Parent.EstimatedSpecifications.CodeDelimitation) Then
               Dim specification As EstimatedSpecificationDefinition
