@@ -177,7 +177,7 @@ Public Class QuantitativeDefinition
     ''' </summary>
     Sub RefreshAsynch() Implements IElements(Of QuantityDefinition).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort() : tResfreshAsynch.Join()
             tResfreshAsynch = Nothing
         End If
         tResfreshAsynch = New Threading.Thread(New Threading.ThreadStart(AddressOf Refresh))
@@ -186,7 +186,7 @@ Public Class QuantitativeDefinition
 
     ReadOnly Property IsSynch() As Boolean Implements IElements(Of QuantityDefinition).IsSynch
         Get
-            IsSynch = Not (Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running)
+            IsSynch = Not (Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive)
         End Get
     End Property
 
@@ -195,7 +195,7 @@ Public Class QuantitativeDefinition
     ''' running.
     ''' </summary>
     Sub WaitSynch() Implements IElements(Of QuantityDefinition).WaitSynch
-        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Join()
+        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive Then tResfreshAsynch.Join()
     End Sub
 
     Overloads Sub Add(ByVal Code As String) Implements IElements(Of QuantityDefinition).Add
