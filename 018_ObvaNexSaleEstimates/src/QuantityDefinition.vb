@@ -209,7 +209,7 @@ Public Class QuantityDefinition
                     Row.Value("Quantity") = oFormula.Value
                     Row.Value("Formula2") = oFormula.TextWithoutVariable
                 Else
-                    Row.Value("Formula2") = Row.Value("Formula")
+                    Row.Value("Formula2") = value
                 End If
                 Row.Value("Formula") = value
             Else
