@@ -66,40 +66,54 @@ Partial Friend Class RPArticles
     Dim Idx1 As Integer
     Dim Folder As RPFolderA
     Dim Idx2 As Integer
+    ' Local references keep the job on the same data if Dispose clears the fields meanwhile.
+    Dim AllKeys As String() = Me.Keys
+    Dim BgWorker As System.ComponentModel.BackgroundWorker = Me.Worker
+    Dim Root As RPItemA
 
     ' A single key is one article and is calculated directly. Progress shows 50 until it is done.
-    If Me.Keys.Length = 1 Then
-      Me.mItem = New RPWorkA(Me.Estimate, Me.Articles, Me.Keys(0))
-      Me.Worker.ReportProgress(50)
+    If AllKeys.Length = 1 Then
+      Root = New RPWorkA(Me.Estimate, Me.Articles, AllKeys(0))
+      Me.mItem = Root
+      BgWorker.ReportProgress(50)
     Else
       ' Keys(0) is the root folder. Each later key is split by the delimiter: the first segment
       ' stands for the root and is skipped, the middle ones walk down folders already added, and
       ' the last one names the new child. A parent must therefore come before its children in
       ' Keys.
-      Me.mItem = New RPFolderA(Me.Estimate, Me.Articles, Me.Keys(0))
-      For Idx0 = 1 To Me.Keys.Length - 1
-        Code = Me.Keys(Idx0).Split(Me.Articles.CodeDelimitation)
-        If Generals.IsFolder(Me.Keys, Idx0, Me.Articles.CodeDelimitation) Then
-          Folder = Me.mItem
+      Root = New RPFolderA(Me.Estimate, Me.Articles, AllKeys(0))
+      Me.mItem = Root
+      For Idx0 = 1 To AllKeys.Length - 1
+        If BgWorker.CancellationPending Then
+          e.Cancel = True
+          Exit Sub
+        End If
+        Code = AllKeys(Idx0).Split(Me.Articles.CodeDelimitation)
+        If Generals.IsFolder(AllKeys, Idx0, Me.Articles.CodeDelimitation) Then
+          Folder = Root
           For Idx1 = 1 To Code.Length - 2
             Folder = Folder.Items(Code(Idx1))
           Next
-          Folder.Items.Add(Code(Code.Length - 1), New RPFolderA(Me.Estimate, Me.Articles, Me.Keys(Idx0)))
+          Folder.Items.Add(Code(Code.Length - 1), New RPFolderA(Me.Estimate, Me.Articles, AllKeys(Idx0)))
         Else
-          Folder = Me.mItem
+          Folder = Root
           For Idx2 = 1 To Code.Length - 2
             Folder = Folder.Items(Code(Idx2))
           Next
-          Folder.Items.Add(Code(Code.Length - 1), New RPWorkA(Me.Estimate, Me.Articles, Me.Keys(Idx0)))
+          Folder.Items.Add(Code(Code.Length - 1), New RPWorkA(Me.Estimate, Me.Articles, AllKeys(Idx0)))
         End If
         ' Example: with 5 keys, progress goes 20, 40, 60, 80. It reaches 100 only after the prices
         ' are calculated.
-        Me.Worker.ReportProgress(CInt(Idx0 / Me.Keys.Length * 100.0#))
+        BgWorker.ReportProgress(CInt(Idx0 / AllKeys.Length * 100.0#))
       Next
     End If
+    If BgWorker.CancellationPending Then
+      e.Cancel = True
+      Exit Sub
+    End If
     ' Prices are calculated only once the whole tree is built.
-    Me.mItem.Calcul()
-    Me.Worker.ReportProgress(100)
+    Root.Calcul()
+    BgWorker.ReportProgress(100)
   End Sub
 End Class
 End Namespace
