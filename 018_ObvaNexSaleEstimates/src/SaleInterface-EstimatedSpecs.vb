@@ -321,6 +321,7 @@ Partial Public Class SaleInterface
                     ' Clamped to the last key when the removed lines were at the end. Example:
                     ' with 5 keys, selected index 4, and 3 keys left, index 2 is selected.
                     If i > Keys.Length - 1 Then i = Keys.Length - 1
+                    If i < 0 Then i = 0
                     ' The key at that position may already be the selected one; the view is then
                     ' refreshed explicitly instead of reassigning the same node.
                     If cvBuildingContract.SelectedNode = Keys(i) Then
