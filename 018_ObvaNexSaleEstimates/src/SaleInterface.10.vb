@@ -314,7 +314,7 @@ Partial Public Class SaleInterface
             ' It stops at the first code for which GetCodeOfUnit returns an empty string.
             Dim CodeUnit As String = "§AAA"
             While Len(mSaleEstimates.Dimensions.GetCodeOfUnit(CodeUnit)) > 0
-                CodeUnit = Generals.GetNextCode(CodeUnit, "####", ".", False, True)
+                CodeUnit = Generals.GetNextCode(CodeUnit, ".", "####", False, True)
             End While
             Using mElement As New DimensionDefinition(mSaleEstimates, Code, "", CodeUnit)
                 If mElement Is Nothing Then Throw New ExceptionTranslated(Translation.Message.NewNotInstanced, "mElement")
