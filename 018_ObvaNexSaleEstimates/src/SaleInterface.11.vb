@@ -67,10 +67,6 @@ Partial Public Class SaleInterface
 
 			If MsgBox(Translator.Translate(Translation.Message.F52337_SureToRemove), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
-				' The check is on how many rates exist, not on how many are selected. With a
-				' single rate, removal is refused.
-				If mSaleEstimates.VATs.Count < 2 Then Throw New ExceptionTranslated(Translation.Message.F52352_MustAddVAT)
-
 				' The position is taken before removal so that selection can move to whichever
 				' rate then sits at that position.
 				Dim LastIndex As Integer = mSaleEstimates.VATs.IndexOf(cvVATS.SelectedNode)
@@ -83,6 +79,10 @@ Partial Public Class SaleInterface
 				Else
 					Codes = cvVATS.Selections.Keys
 				End If
+
+				' The check compares how many rates exist with how many are to be removed, so at
+				' least one rate always remains.
+				If mSaleEstimates.VATs.Count - Codes.Length < 1 Then Throw New ExceptionTranslated(Translation.Message.F52352_MustAddVAT)
 
                 ' The group is opened before any row is recorded, so the whole removal,
                 ' specification rows included, is undone as one step.
