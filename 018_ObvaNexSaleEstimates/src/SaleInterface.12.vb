@@ -415,7 +415,7 @@ tryagain:
             ' Drops keys at or below the source level that start with the key before them, since a
             ' moved or copied parent already carries its children. i is stepped back after a
             ' removal so the next key is checked against the same parent.
-            While i < AllKeysSelected.Count - 1
+            While i < AllKeysSelected.Count
                 If GetLevelCode(CStr(AllKeysSelected(i)), sDelimitation) >= LevelOrigne AndAlso CStr(AllKeysSelected(i)).StartsWith(CStr(AllKeysSelected(i - 1))) Then
                     AllKeysSelected.RemoveAt(i)
                     i -= 1
@@ -514,9 +514,11 @@ tryagain:
                     Case TableOfSaleEstimates.Name.Dimensions
                         Dim ex1 As New Exception("This function is not disponible with dimension.")
                         SendMessageBox(mSaleEstimates, MsgBoxStyle.Exclamation, ex1)
+                        Return False
                     Case TableOfSaleEstimates.Name.VAT
                         Dim ex1 As New Exception("This function is not disponible with VAT.")
                         SendMessageBox(mSaleEstimates, MsgBoxStyle.Exclamation, ex1)
+                        Return False
                     Case Else
                         Dim ex As New Exception("Undetermined Tool")
                         SendMessageBox(mSaleEstimates, MsgBoxStyle.Critical, ex)
