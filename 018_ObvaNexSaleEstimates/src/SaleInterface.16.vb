@@ -319,7 +319,7 @@ Partial Public Class SaleInterface
     ''' </summary>
     Public Function GetElementsSelectedInQuantitiesCOM() As Object
         Dim elementsSelected As New SelectionsDefinition(cvQuantitative.Data)
-        If cvQuantitative.Data.Count > 0 Then
+        If cvQuantitative.Data IsNot Nothing AndAlso cvQuantitative.Data.Count > 0 Then
             If cvQuantitative.Selections.Count > 0 Then
                 Dim Keys As String() = cvQuantitative.Selections.KeysFullSelected
                 Dim QuantitiesType As QuantityType
