@@ -159,7 +159,7 @@ SkipApply:
         End Try
         ' Both strips are reset to the origin and tsMain ends up on whatever panel tsActions has.
         ' This replaces the Left and Top values restored above.
-        If (tsMain.Renderer IsNot Nothing) Then
+        If (TypeOf tsMain.Renderer Is ToolStripRenderAPC) Then
             tsActions.Renderer = tsMain.Renderer
             tscContainer.LeftToolStripPanel.Renderer = tsMain.Renderer
             ' The status strip and bottom panel get their own Status renderer. The action strip
@@ -188,7 +188,7 @@ SkipApply:
             If tInitAsynch IsNot Nothing Then
                 ' A worker still running is aborted before it is replaced, so only one deferred
                 ' load runs at a time.
-                If tInitAsynch.ThreadState = Threading.ThreadState.Running Then
+                If tInitAsynch.IsAlive Then
                     tInitAsynch.Abort()
                     tInitAsynch = Nothing
                 End If
