@@ -345,7 +345,7 @@ Partial Public Class SaleInterface
 
                     ' With a renderer set, only the style flag 1 is written, and any toolbar
                     ' positions already stored are left as they were.
-                    If Not Me.tsMain.Renderer Is Nothing Then
+                    If Me.tsMain.RenderMode = System.Windows.Forms.ToolStripRenderMode.Custom Then
                         regKey.SetValue(Me.Name & "_STYLE_APC", 1)
                     Else
                         ' Toolbar positions are saved only in this branch, together with the style
