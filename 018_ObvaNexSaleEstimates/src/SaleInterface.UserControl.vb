@@ -72,6 +72,7 @@ Partial Public Class SaleInterface
         Dim strKeys() As String
 
         cvView = GetActiveCollectorView()
+        If cvView Is Nothing Then Exit Sub
 
         strKeys = cvView.GetKeys()
         ' On a folder the button toggles between opening and closing every node, based on whether
