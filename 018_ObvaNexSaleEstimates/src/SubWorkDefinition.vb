@@ -172,6 +172,7 @@ Public Class SubWorkDefinition
         If Not Row.ContainsKey("Price_Purchase") Then Row.Add3("Price_Purchase", 0.0#)
         If Not Row.ContainsKey("Price_Total") Then Row.Add3("Price_Total", 0.0#)
         If Not Row.ContainsKey("Quantity") Then Row.Add3("Quantity", 0.0#)
+        If Not Row.ContainsKey("Quantity_Multiple") Then Row.Add3("Quantity_Multiple", 0.0#)
         If Not Row.ContainsKey("Quantity_Total") Then Row.Add3("Quantity_Total", 0.0#)
     End Sub
 
@@ -353,9 +354,9 @@ Public Class SubWorkDefinition
 
                 ' Set Price_Purchase for articles in link
                 Dim nArticles() As String = Nothing
-                If Not Parent Is Nothing Then nArticles = Me.mArticlesLink.Keys
+                If Not Parent Is Nothing AndAlso Not Me.mArticlesLink Is Nothing Then nArticles = Me.mArticlesLink.Keys
                 Dim nWorks() As String = Nothing
-                If Not Parent Is Nothing Then nWorks = Me.mWorksLink.Keys
+                If Not Parent Is Nothing AndAlso Not Me.mWorksLink Is Nothing Then nWorks = Me.mWorksLink.Keys
                 Dim nPrice_Purchase As Double = 0.0#
                 If Not nArticles Is Nothing OrElse Not nWorks Is Nothing Then
                     If Not nArticles Is Nothing Then
@@ -540,7 +541,7 @@ Public Class SubWorkDefinition
             mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, ForLink.Code, ForLink.CodeArticle, "", ForLink.GetRow))
             Me.mArticlesLink.sData.Update(ForLink.Code, ForLink.CodeArticle, "Quantity_Total", nQuantity_Total)
             Using mArticle As ArticleDefinition = mParent.Parent.Articles.Item(ForLink.CodeArticle)
-                mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, ForLink.Code, ForLink.CodeArticle, "", ForLink.GetRow))
+                mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.Articles, mArticle.Code, mArticle.GetRow))
                 mArticle.Quantity = mArticle.Quantity - ForLink.Quantity_Total + nQuantity_Total
             End Using
         End If
@@ -556,7 +557,7 @@ Public Class SubWorkDefinition
             mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.EstimatedSpecifications, ForLink.Code, ForLink.CodeWork, "", ForLink.GetRow))
             Me.mWorksLink.sData.Update(ForLink.Code, ForLink.CodeWork, "Quantity_Total", nQuantity_Total)
             Using mWork As SubWorkDefinition = mParent.SubWork(ForLink.CodeWork)
-                mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.EstimatedSpecifications, ForLink.Code, ForLink.CodeWork, "", ForLink.GetRow))
+                mParent.Parent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Edited, TableOfSaleEstimates.Name.EstimatedSpecifications, mWork.Code, mWork.GetRow))
                 ' Setting the sub-work's Quantity runs its own setter, which recomputes its totals
                 ' and its links in turn.
                 mWork.Quantity = mWork.Quantity - ForLink.Quantity_Total + nQuantity_Total
