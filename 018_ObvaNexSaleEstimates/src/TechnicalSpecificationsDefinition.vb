@@ -37,7 +37,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -155,7 +155,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of TechnicalSpecificationDefinition).RefreshAsynch
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -166,13 +166,13 @@ Public Class TechnicalSpecificationsDefinition
 
     Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of TechnicalSpecificationDefinition).IsSynch
         Get
-            ' True when no refresh thread exists or its state is not Running.
-            Return tResfreshAsynch Is Nothing OrElse Not (tResfreshAsynch.ThreadState = Threading.ThreadState.Running)
+            ' True when no refresh thread exists or it has ended.
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
 
     Public Sub WaitSynch() Implements IElements(Of TechnicalSpecificationDefinition).WaitSynch
-        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
@@ -198,6 +198,7 @@ Public Class TechnicalSpecificationsDefinition
         Dim mKeys As String() = sData.Keys
         GeneralsMat.AddCode(mKeys, sData.CodeDelimitation, sData.CodeFormat, sData.AutoResizeCodeFormat, NewCode)
         sData.Add(NewCode, NewItem.GetRow)
+        mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Add, TableOfSaleEstimates.Name.TechnicalSpecifications, NewCode, sData.Rows(NewCode)))
         SetFolderParameters(GetParentCode(NewCode))
         RefreshControlView()
     End Sub
