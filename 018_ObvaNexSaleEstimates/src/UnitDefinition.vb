@@ -416,8 +416,8 @@ Public Class UnitDefinition
                                                     ' Each linked quantity is rounded again by the
                                                     ' plugin under this unit's code. Every touched work
                                                     ' item is collected once in Qs.
-                                                    Quantity = .Plugin.ArroundQuantity.GetRounded(Quantity, Row.Item1("Unit"))
                                                     .Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Update, TableOfSaleEstimates.Name.EstimatedSpecifications, TableOfSaleEstimates.Name.Articles, KeysQ(Key2).Code, KeysQ(Key2).Code2, "", "Quantity", Quantity))
+                                                    Quantity = .Plugin.ArroundQuantity.GetRounded(Quantity, Row.Item1("Unit"))
                                                     .EstimatedSpecifications.sDataArticlesLink.Update(KeysQ(Key2).Code, KeysQ(Key2).Code2, "Quantity", Quantity)
                                                     If Not Qs.Contains(KeysQ(Key2).Code) Then Qs.Add(KeysQ(Key2).Code)
                                                 Next
@@ -511,8 +511,8 @@ Public Class UnitDefinition
                             End If
                             'Actualitzar partides que no han estat Actualitzades encara
                             If Qs.Count > 0 Then
-                                For Key = 0 To UBound(Keys)
-                                    Using SpecificationFormula As EstimatedSpecificationDefinition = .EstimatedSpecifications.Item(Keys(Key))
+                                For Each CodeQ As String In Qs
+                                    Using SpecificationFormula As EstimatedSpecificationDefinition = .EstimatedSpecifications.Item(CodeQ)
                                         .Undo.AddRow(New UndoRow(UndoRow.TypeUndo.Update, TableOfSaleEstimates.Name.EstimatedSpecifications, SpecificationFormula.Code, SpecificationFormula.GetRow))
                                         SpecificationFormula.Formula = SpecificationFormula.Formula
                                     End Using
