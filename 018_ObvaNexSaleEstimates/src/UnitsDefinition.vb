@@ -34,7 +34,7 @@ Imports ObvaNex.Library.Translation
     End Function
 
     Public Overloads Sub Remove(ByVal Code As String, ByVal UpdateToOlderUnit As String)
-        If Len(Code) <> 0 Then Throw New ExceptionTranslated(Message.Parameter_0_is_Nothing, "Code")
+        If Len(Code) = 0 Then Throw New ExceptionTranslated(Message.Parameter_0_is_Nothing, "Code")
         Dim nameArray() As String = Split(Code, mParent.Parent.CodeDelimitation)
         Code = mParent.Code & mParent.Parent.CodeDelimitation & nameArray(nameArray.Length - 1)
 
