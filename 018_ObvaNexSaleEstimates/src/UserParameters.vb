@@ -38,7 +38,7 @@ Public Class UserParameters
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -157,9 +157,8 @@ Public Class UserParameters
 
     Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of IUserParameter).IsSynch
         Get
-            ' True when no background refresh was started or its thread is no longer in the
-            ' Running state.
-            If tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> System.Threading.ThreadState.Running Then
+            ' True when no background refresh was started or its thread has ended.
+            If tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive Then
                 Return True
             Else
                 Return False
@@ -224,12 +223,12 @@ Public Class UserParameters
     End Sub
 
     ''' <summary>
-    ''' Any refresh still in the Running state is stopped before a new one starts, so only one
+    ''' Any refresh still alive is stopped before a new one starts, so only one
     ''' refresh thread is ever tracked.
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of IUserParameter).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -243,7 +242,7 @@ Public Class UserParameters
     ''' </summary>
     Public Sub WaitSynch() Implements IElements(Of IUserParameter).WaitSynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Join()
             End If
         End If
