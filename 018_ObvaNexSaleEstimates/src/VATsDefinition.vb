@@ -117,7 +117,7 @@ Public Class VATsDefinition
 
                             ' Each catalogue item is disposed once its row has been added.
                             Using Item As ObvaNex.Materials.VATDefinition = Me.mParent.Materials.VATs.Item(Keys(Cnt))
-                                Me.sData.Add(Item.Code, Item.GetRow)
+                                Me.sData.Add(Item.Code, Item.GetRow.Clone)
                             End Using
 
                         Next
@@ -410,7 +410,7 @@ Public Class VATsDefinition
         ' with only {"0"}, it throws.
         If Keys.Length - 1 = 0 Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52352_LastElement_VAT)
         If Array.IndexOf(Keys, CStr(Code)) < 0 Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52347_NotFound, Code)
-        If Array.IndexOf(Keys, CStr(UpdateToOlderVAT)) < 0 Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52347_NotFound, UpdateToOlderVAT)
+        If UpdateToOlderVAT = Code OrElse Array.IndexOf(Keys, CStr(UpdateToOlderVAT)) < 0 Then Throw New ObvaNex.Library.ExceptionTranslated(ObvaNex.Library.Translation.Message.M52347_NotFound, UpdateToOlderVAT)
 
         For Cnt As Integer = Array.IndexOf(Keys, CStr(Code)) To Keys.Length - 1 - 1
             Keys(Cnt) = Keys(Cnt + 1)
