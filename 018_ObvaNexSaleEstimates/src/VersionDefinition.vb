@@ -10,6 +10,7 @@ Option Strict On
     Private mVersion As System.Version
 
     Public Sub New()
+        mVersion = New System.Version(0, 0, 0, 0)
     End Sub
 
     Public Sub New(ByVal ThisVersion As System.Version)
