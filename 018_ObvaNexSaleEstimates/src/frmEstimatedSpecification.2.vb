@@ -254,7 +254,7 @@ Partial Friend Class frmEstimatedSpecification
     mnuArticleModify.Enabled = False
     If Articles.Count > 0 Then mnuArticleModify.Enabled = (Articles.SelectedIndex >= 0)
     mnuArticleAddArticle.Enabled = btOK.Enabled AndAlso Not ParentClass.Articles.ReadOnly
-    mnuArticleAddWork.Enabled = mnuArticleAddArticle.Enabled
+    mnuArticleAddWork.Enabled = mnuArticleAddArticle.Enabled AndAlso ParentClass.Materials IsNot Nothing AndAlso ParentClass.Materials.Works IsNot Nothing AndAlso ParentClass.EstimatedSpecifications.sDataWorksLink IsNot Nothing
     mnuArticleRemove.Enabled = mnuArticleAddArticle.Enabled AndAlso mnuArticleModify.Enabled
     '----
     mnuContractorModify.Enabled = False
@@ -371,7 +371,7 @@ Partial Friend Class frmEstimatedSpecification
               .FolderIsSelectable = False
               ParentClass.Materials.Articles.SetToControlView(lfrmSelection2.LibraryView)
               If lfrmSelection2.ShowDialog(False) = System.Windows.Forms.DialogResult.OK Then
-                Dim lArticle As ObvaNex.Materials.ArticleDefinition = ParentClass.Materials.Articles(lfrmSelection2.SelectedCode)
+                Using lArticle As ObvaNex.Materials.ArticleDefinition = ParentClass.Materials.Articles(lfrmSelection2.SelectedCode)
 
                 ' The Materials code is rewritten with this estimate's delimiter and format. It is
                 ' then advanced with GetNextCode until no local article uses it.
@@ -404,6 +404,7 @@ Partial Friend Class frmEstimatedSpecification
                   End If
                 Next
                 ParentClass.Articles.Add(lArticleCode, lArticle, 0)
+                End Using
               End If
               .Close()
             End With
