@@ -60,6 +60,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
         mColumns.Add("Description")
         mColumns.Add("Total")
         mColumns.Add("TotalTTC")
+        mColumns.Add("TotalReserved")
         mColumns.Add("TotalTTCReserved")
 
         mRows = New Dictionary(Of KeyDefinition2, Library.Row)
