@@ -473,9 +473,12 @@ LabelAfterIsItSimplified:
 
             'Duplicate the template file
             Dim FileName As String = My.Computer.FileSystem.GetTempFileName
-            IO.File.Copy(fConfig.txtTemplate.Text, FileName, True)
-            TempDoc.Initialize(FileName)
-            IO.File.Delete(FileName)
+            Try
+                IO.File.Copy(fConfig.txtTemplate.Text, FileName, True)
+                TempDoc.Initialize(FileName)
+            Finally
+                IO.File.Delete(FileName)
+            End Try
 
             If TempDoc.WorkSheets.NamedCellules Is Nothing Then
                 Throw New Library.ExceptionTranslated(Library.Translation.Message.GODS_NotTemplateIs_197, fConfig.txtTemplate.Text)
@@ -529,6 +532,7 @@ LabelAfterIsItSimplified:
             DSH = New DefStructureHeader
             DSH.Generate(Me, "", True, Nothing)
             Buff.AddRange(DSH.GetParameters(Before & "   "))
+            DSH.Dispose()
             DSH = Nothing
             Buff.AddRange(DefSt.GetParameters(Before & "   "))
             'End Template
@@ -537,10 +541,11 @@ LabelAfterIsItSimplified:
 
             'Summary
             Buff.Add("")
-            Buff.Add("<----SUMMARY WORKSHEET---->")
+            Buff.Add(Before & "<----SUMMARY WORKSHEET---->")
             DSH = New DefStructureHeader
             DSH.Generate(Me, "Summary_", True, Nothing)
             Buff.AddRange(DSH.GetParameters(Before & "   "))
+            DSH.Dispose()
             DSH = Nothing
         End Using
 
