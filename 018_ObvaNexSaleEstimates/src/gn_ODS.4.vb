@@ -391,11 +391,11 @@ Partial Public Class gn_ODS
                     End If
                 Case ColumnTypeDefinition.DATE
                     ' A cell already typed as a date gets the XML text form.
-                    ' XmlDateTimeSerializationMode.Utc treats a local or unspecified time as local
-                    ' and shifts it, so 10:00 at UTC+2 is written as 08:00Z. Other cells go
+                    ' XmlDateTimeSerializationMode.Unspecified writes the time as is, with no
+                    ' zone, so 10:00 is written as 10:00. Other cells go
                     ' through SetValueDate with the value as is.
                     If Cellule.ValueType = odsValueType.DateTime Or Cellule.ValueType = odsValueType.Date Then
-                        Cellule.Value = System.Xml.XmlConvert.ToString(CDate(Value), System.Xml.XmlDateTimeSerializationMode.Utc)
+                        Cellule.Value = System.Xml.XmlConvert.ToString(CDate(Value), System.Xml.XmlDateTimeSerializationMode.Unspecified)
                     Else
                         Cellule.SetValueDate(CDate(Value))
                     End If
