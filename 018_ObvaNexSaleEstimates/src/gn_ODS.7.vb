@@ -61,7 +61,7 @@ Partial Public Class gn_ODS
                         If Value.ToString.Length > 0 Then IsEmpty = False
                     Else
                         Cellule.Value = CStr(Value)
-                        If Value.ToString.Length > 0 Then IsEmpty = False
+                        If CStr(Value).Length > 0 Then IsEmpty = False
                     End If
                 End If
             Else
