@@ -88,7 +88,7 @@ Partial Public Class gn_ODS : Implements Library.IGenerate
                         End If
                         Exit Sub
                     Else
-                        Key = Me.Parent.gODS.mSale.Dimensions.GetCodeOfUnit(Me.Parent.Data.Rows(Key, "Price_CodeVAT"))
+                        Key = Me.Parent.Data.Rows(Key, "Price_CodeVAT")
                         Call WriteElementVertical(Worker, StartRow, inRow, Key, WriteIn)
                         Exit Sub
                     End If
@@ -111,7 +111,7 @@ Partial Public Class gn_ODS : Implements Library.IGenerate
                         Exit Sub
                     End Using
                 ElseIf Me.What = TableName.BuildingContract Then
-                    Key = Me.Parent.gODS.mSale.Dimensions.GetCodeOfUnit(Me.Parent.Data.Rows(Key, "BuildingContract_CodeAffected"))
+                    Key = Me.Parent.Data.Rows(Key, "BuildingContract_CodeAffected")
                     Call WriteElementVertical(Worker, StartRow, inRow, Key, WriteIn)
                     Exit Sub
                 ElseIf Me.Parent.What = TableName.BatchAllocation Then
@@ -333,7 +333,7 @@ Partial Public Class gn_ODS : Implements Library.IGenerate
                             Next
                         End If
                     Else
-                        Key = Me.Parent.gODS.mSale.Dimensions.GetCodeOfUnit(Me.Parent.Data.Rows(Key, "Price_CodeVAT"))
+                        Key = Me.Parent.Data.Rows(Key, "Price_CodeVAT")
                         _isCellule = True
                         Call WriteElementHorizontal(Worker, firstCelluleRowPosition, _row, inCol, Key, WriteIn)
                     End If
@@ -353,7 +353,7 @@ Partial Public Class gn_ODS : Implements Library.IGenerate
                         End If
                     End Using
                 ElseIf Me.What = TableName.BuildingContract Then
-                    Key = Me.Parent.gODS.mSale.Dimensions.GetCodeOfUnit(Me.Parent.Data.Rows(Key, "BuildingContract_CodeAffected"))
+                    Key = Me.Parent.Data.Rows(Key, "BuildingContract_CodeAffected")
                     _isCellule = True
                     Call WriteElementHorizontal(Worker, firstCelluleRowPosition, _row, inCol, Key, WriteIn)
                 ElseIf Me.Parent.What = TableName.BatchAllocation Then
