@@ -302,7 +302,7 @@ Partial Public Class gn_ODS
                             RenameCellule(names(cpt), "EstimatedSpecifications_Price_UnitVAT")
                         Else
                             ' Outside BuildingContract, TVAReel is renamed to this name.
-                            RenameCellule(names(cpt), "EstimatedSpecifications_UnitVAT")
+                            RenameCellule(names(cpt), "Price_UnitVAT")
                         End If
                     Case "PrixVenteTTC"
                         If (frmODS_Con.What1 = TableOfSaleEstimates.Name.BuildingContract) Then
@@ -633,6 +633,7 @@ Partial Public Class gn_ODS
             If regK Is Nothing Then regK = My.Computer.Registry.CurrentUser.CreateSubKey(SaleEstimates_Class.RegKey)
             'on sauvegarde dans le registre les modifs
             If Not (regK Is Nothing) Then regK.SetValue(fConfig.Name & "_Template", frmODS_Con.SaveAs)
+            If Not (regK Is Nothing) Then regK.Close()
 
 
         End Using
