@@ -176,7 +176,9 @@ Public Class DefinePluginProject
         If FileName.Length = 0 Then Throw New Exception("The project file name is empty.")
         If Not File.Exists(FileName) Then Throw New Exception("The project file don't exist :" & FileName)
         If TemplateFileName = FileName Then Throw New Exception("You cannot open the template. Create new project and save it in the template.")
-        mIsTemplate = False
+        ' The same file is opened again after a compaction (PluginDefine.VerificationAndCompact).
+        If mFileName.Length > 0 AndAlso FileName <> mFileName Then Throw New Exception("You cannot reuse this plugin for another project.")
+        If FileName <> mFileName Then mIsTemplate = False
         SetConnexion(FileName)
         mFileName = FileName
     End Sub
@@ -269,6 +271,7 @@ Public Class DefinePluginProject
             ' Every failure is reported through SendErrorEx and then rethrown. The connection is
             ' cleared so later calls see no open database.
             SendErr(ex)
+            If mConnexion IsNot Nothing Then mConnexion.Dispose()
             mConnexion = Nothing
             Throw ex
         End Try
@@ -302,6 +305,7 @@ Public Class DefinePluginProject
 
             'D'abort, compactage de la base de données
             Dim D As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\tempdb.mdb"
+            If File.Exists(D) Then File.Delete(D)
             ' Created by ProgID and called through reflection, so no compile-time reference to JRO
             ' is needed.
             Dim jro As Object = Activator.CreateInstance(Type.GetTypeFromProgID("JRO.JetEngine"))
@@ -328,7 +332,7 @@ Public Class DefinePluginProject
         End Try
     End Sub
     Public Sub Close() Implements IDefinePluginProject.Close
-        mConnexion.Close()
+        If mConnexion IsNot Nothing Then mConnexion.Close()
     End Sub
     Friend Sub SendErr(ByVal Message As String)
         RaiseEvent SendError(NameOfAssembly, Message)
