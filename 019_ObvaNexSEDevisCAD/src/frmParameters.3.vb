@@ -17,6 +17,14 @@ Partial Friend Class frmParameters
                 ' The same connection carries BEGIN, every update and COMMIT or ROLLBACK, so all
                 ' updates fall inside one transaction.
                 Dim Cnx As Object = mPlugin.Connexion(0)
+                Dim tsE As UpdateEstimatedSpecifications = Nothing
+                Dim tsA As UpdateArticles = Nothing
+                Dim tsB As UpdateBuildingContracts = Nothing
+                Dim tsS As UpdateTechnicalSpecifications = Nothing
+                Dim tsC As UpdateContractors = Nothing
+                Dim tsQ As UpdateQuantities = Nothing
+                Dim tsL As UpdateLocations = Nothing
+                Dim tsU As UpdateUserParameters = Nothing
                 Try
 
                     ' Déclaration de la transaction
@@ -29,14 +37,14 @@ Partial Friend Class frmParameters
                     End If
 
                     ' Mise à jour des parametres
-                    Dim tsE As New UpdateEstimatedSpecifications(Cnx, txtWorksDelimitation.Tag, txtWorksDelimitation.Text, txtWorksFormat.Tag, txtWorksFormat.Text, chkWorksAutoResize.Checked)
-                    Dim tsA As New UpdateArticles(Cnx, txtArticlesDelimitation.Tag, txtArticlesDelimitation.Text, txtArticlesFormat.Tag, txtArticlesFormat.Text, chkArticlesAutoResize.Checked)
-                    Dim tsB As New UpdateBuildingContracts(Cnx, txtBuildDelimitation.Tag, txtBuildDelimitation.Text, txtBuildFormat.Tag, txtBuildFormat.Text, chkBuildAutoResize.Checked)
-                    Dim tsS As New UpdateTechnicalSpecifications(Cnx, txtTechDelimitation.Tag, txtTechDelimitation.Text, txtTechFormat.Tag, txtTechFormat.Text, chkTechAutoResize.Checked)
-                    Dim tsC As New UpdateContractors(Cnx, txtContractorsDelimitation.Tag, txtContractorsDelimitation.Text, txtContractorsFormat.Tag, txtContractorsFormat.Text, chkContractorsAutoResize.Checked)
-                    Dim tsQ As New UpdateQuantities(Cnx, txtQuantitiesDelimitation.Tag, txtQuantitiesDelimitation.Text, txtQuantitiesFormat.Tag, txtQuantitiesFormat.Text, chkQuantitiesAutoResize.Checked)
-                    Dim tsL As New UpdateLocations(Cnx, txtLocationsDelimitation.Tag, txtLocationsDelimitation.Text, txtLocationsFormat.Tag, txtLocationsFormat.Text, chkLocationsAutoResize.Checked)
-                    Dim tsU As New UpdateUserParameters(Cnx, txtUserDelimitation.Tag, txtUserDelimitation.Text, txtUserFormat.Tag, txtUserFormat.Text, chkUserAutoResize.Checked)
+                    tsE = New UpdateEstimatedSpecifications(Cnx, txtWorksDelimitation.Tag, txtWorksDelimitation.Text, txtWorksFormat.Tag, txtWorksFormat.Text, chkWorksAutoResize.Checked)
+                    tsA = New UpdateArticles(Cnx, txtArticlesDelimitation.Tag, txtArticlesDelimitation.Text, txtArticlesFormat.Tag, txtArticlesFormat.Text, chkArticlesAutoResize.Checked)
+                    tsB = New UpdateBuildingContracts(Cnx, txtBuildDelimitation.Tag, txtBuildDelimitation.Text, txtBuildFormat.Tag, txtBuildFormat.Text, chkBuildAutoResize.Checked)
+                    tsS = New UpdateTechnicalSpecifications(Cnx, txtTechDelimitation.Tag, txtTechDelimitation.Text, txtTechFormat.Tag, txtTechFormat.Text, chkTechAutoResize.Checked)
+                    tsC = New UpdateContractors(Cnx, txtContractorsDelimitation.Tag, txtContractorsDelimitation.Text, txtContractorsFormat.Tag, txtContractorsFormat.Text, chkContractorsAutoResize.Checked)
+                    tsQ = New UpdateQuantities(Cnx, txtQuantitiesDelimitation.Tag, txtQuantitiesDelimitation.Text, txtQuantitiesFormat.Tag, txtQuantitiesFormat.Text, chkQuantitiesAutoResize.Checked)
+                    tsL = New UpdateLocations(Cnx, txtLocationsDelimitation.Tag, txtLocationsDelimitation.Text, txtLocationsFormat.Tag, txtLocationsFormat.Text, chkLocationsAutoResize.Checked)
+                    tsU = New UpdateUserParameters(Cnx, txtUserDelimitation.Tag, txtUserDelimitation.Text, txtUserFormat.Tag, txtUserFormat.Text, chkUserAutoResize.Checked)
 
                     ' Each update's Worker is queued in this order under the progress dialog.
                     ' Nothing runs until ShowDialog below.
@@ -80,6 +88,14 @@ Partial Friend Class frmParameters
                     End If
 
                 Catch ex As Exception
+                    If tsU IsNot Nothing Then tsU.Dispose()
+                    If tsL IsNot Nothing Then tsL.Dispose()
+                    If tsQ IsNot Nothing Then tsQ.Dispose()
+                    If tsC IsNot Nothing Then tsC.Dispose()
+                    If tsS IsNot Nothing Then tsS.Dispose()
+                    If tsB IsNot Nothing Then tsB.Dispose()
+                    If tsA IsNot Nothing Then tsA.Dispose()
+                    If tsE IsNot Nothing Then tsE.Dispose()
                     ' Déclaration de la transaction
                     If mSale.Plugin.IsTransactionable Then
                         Using Cmd As System.Data.Common.DbCommand = DirectCast(Plugin_DB.GetCommand("ROLLBACK TRANSACTION", Cnx), System.Data.Common.DbCommand)
@@ -99,15 +115,15 @@ Partial Friend Class frmParameters
             End Using
             Try
 
-                ' The sale is closed and disposed before the working file is copied. The copy
-                ' overwrites any existing template (True).
+                ' The sale is closed before the working file is copied; the dialog's Dispose
+                ' disposes it. The copy overwrites any existing template (True).
                 mSale.Close()
-                mSale.Dispose()
                 IO.File.Copy(tFileName, mTemplateFileName, True)
 
             Catch ex As Exception
-                ' SendMessageBox dereferences the sale, so it is rebuilt first when it is Nothing.
-                If mSale Is Nothing Then Call Me.Initialize(True)
+                ' The sale was closed above, so it is opened again on the working file, as the
+                ' dialog stays open.
+                Call Me.Initialize(True)
                 SendMessageBox(mSale, MsgBoxStyle.Exclamation, ex)
                 e.Cancel = True
             End Try
@@ -169,6 +185,7 @@ Partial Friend Class frmParameters
                 Else
                     keys = cvVATS.Selections.Keys
                 End If
+                If keys.Length >= mSale.VATs.Count Then Throw New ExceptionTranslated(52352)
                 mSale.VATs.Remove(keys)
 
                 keys = mSale.VATs.Keys
