@@ -185,10 +185,10 @@ Partial Friend Class frmParameters
     End Sub
 
     ''' <summary>
-    ''' This value is saved when the mouse pointer leaves the check box, not when the control is
+    ''' This value is saved when the mouse pointer leaves the check box and when the control is
     ''' validated.
     ''' </summary>
-    Private Sub chkLocationsAutoResize_MouseLeave(sender As Object, e As EventArgs) Handles chkLocationsAutoResize.MouseLeave
+    Private Sub chkLocationsAutoResize_MouseLeave(sender As Object, e As EventArgs) Handles chkLocationsAutoResize.MouseLeave, chkLocationsAutoResize.Validating
         Try
             mPlugin.SetParameter("AutoResizeFormatCodeLocation", CStr(Me.chkLocationsAutoResize.Checked))
         Catch ex As Exception
