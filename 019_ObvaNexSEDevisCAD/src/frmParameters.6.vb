@@ -30,10 +30,9 @@ Partial Friend Class frmParameters
             If Worker.CancellationPending Then
                 ' Cancel Pending
                 e.Cancel = True
-                ' This throw is outside the Try, so it is not swallowed. BackgroundWorker reports
-                ' it as an error rather than as a cancellation. The TechnicalSpecifications worker
-                ' exits quietly here instead.
-                Throw New ExceptionTranslated(Message.Err_Canceling)
+                ' Leaving with e.Cancel set makes the completion handler see Cancelled without an
+                ' Error, as the TechnicalSpecifications worker does.
+                Exit Sub
             End If
 
 #End Region
@@ -447,9 +446,9 @@ Partial Friend Class frmParameters
             If Worker.CancellationPending Then
                 ' Cancel Pending
                 e.Cancel = True
-                ' This throw is outside the Try and reaches the completion handler as an error,
-                ' not as a cancellation.
-                Throw New ExceptionTranslated(Message.Err_Canceling)
+                ' Leaving with e.Cancel set makes the completion handler see Cancelled without an
+                ' Error.
+                Exit Sub
             End If
 
 #End Region
