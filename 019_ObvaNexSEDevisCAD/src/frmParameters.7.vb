@@ -112,6 +112,8 @@ Partial Friend Class frmParameters
             MyBase.Dispose()
         End Sub
         Private Sub Work_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Worker.DoWork
+            ' The sender stays valid even if Dispose clears the field.
+            Dim Worker As BackgroundWorker = CType(sender, BackgroundWorker)
             If Worker.CancellationPending Then
                 e.Cancel = True
                 Throw New ExceptionTranslated(Message.UserCancelledOperation)
@@ -131,7 +133,7 @@ Partial Friend Class frmParameters
                         'Try updating the children
                         Dim ConcernedListBefore As String() = Nothing
                         Dim ConcernedListAfter As String() = Nothing
-                        CreateListFormatedCode(Me.Worker, e, ConcernedListBefore, ConcernedListAfter, "Locations", "Code")
+                        CreateListFormatedCode(Worker, e, ConcernedListBefore, ConcernedListAfter, "Locations", "Code")
                         If e.Cancel Then Throw New ExceptionTranslated(Message.UserCancelledOperation)
                         For iRow As Integer = 0 To ConcernedListBefore.Length - 1
                             If ConcernedListBefore(iRow) <> ConcernedListAfter(iRow) Then
@@ -180,6 +182,8 @@ Partial Friend Class frmParameters
             MyBase.Dispose()
         End Sub
         Private Sub Work_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Worker.DoWork
+            ' The sender stays valid even if Dispose clears the field.
+            Dim Worker As BackgroundWorker = CType(sender, BackgroundWorker)
             If Worker.CancellationPending Then
                 e.Cancel = True
                 Throw New ExceptionTranslated(Message.UserCancelledOperation)
@@ -199,7 +203,7 @@ Partial Friend Class frmParameters
                         'Try updating the children
                         Dim ConcernedListBefore As String() = Nothing
                         Dim ConcernedListAfter As String() = Nothing
-                        CreateListFormatedCode(Me.Worker, e, ConcernedListBefore, ConcernedListAfter, "UserParameters", "Code")
+                        CreateListFormatedCode(Worker, e, ConcernedListBefore, ConcernedListAfter, "UserParameters", "Code")
                         If e.Cancel Then Throw New ExceptionTranslated(Message.UserCancelledOperation)
                         For iRow As Integer = 0 To ConcernedListBefore.Length - 1
                             If ConcernedListBefore(iRow) <> ConcernedListAfter(iRow) Then
