@@ -371,9 +371,10 @@ Public Class DefinePlugin
     ''' <returns>True si les paramètres sont sauvegardés, sinon False.</returns>
     ''' <remarks></remarks>
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePluginLibrary.ShowParameters
-        Dim tFrm As New frmOption(Me)
-        ' True only when the dialog closes with OK, which needs the connection to open.
-        Return tFrm.ShowDialog = Windows.Forms.DialogResult.OK
+        Using tFrm As New frmOption(Me)
+            ' True only when the dialog closes with OK, which needs the connection to open.
+            Return tFrm.ShowDialog = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     ''' <summary>
