@@ -221,7 +221,7 @@ Public Class Works : Inherits Library.Plugin_DB
 			
 			Dim Value As Object
 			If NameOfColumn = "Unit" Then
-				Dim Unit As String = CStr(MyBase.Rows(CodeProduct, NameOfColumn))
+				Dim Unit As String = Convert.ToString(MyBase.Rows(CodeProduct, NameOfColumn))
 				Try
 					' A unit without a mapping is returned unchanged.
 					Unit = mUnitConvertion.Item(Unit)
@@ -289,7 +289,7 @@ Public Class Works : Inherits Library.Plugin_DB
 				Row.Remove("Code")
 				Row.Add1("Code", Code)
 				Row.Item("Title") = Row.Item1("Title").ToLower
-				Dim Unit As String = CStr(Row.Item("Unit"))
+				Dim Unit As String = Convert.ToString(Row.Item("Unit"))
 				Try
 					Unit = mUnitConvertion.Item(Unit)
 				Catch ex As Exception
