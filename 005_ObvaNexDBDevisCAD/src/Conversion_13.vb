@@ -796,6 +796,8 @@ Reboucle1:
                                 If CodesDIMENSION(x).StartsWith(CodeDIMENSION_Bis) Then Remove(ConnexionDest, "Dimensions", "Code", CodesDIMENSION(x))
                             End If
                         Next
+                        SetValue(ConnexionDest, "Dimensions", "Code", Datas(i).Code, "Factor", Datas(i).Factor)
+                        SetValue(ConnexionDest, "Dimensions", "Code", Datas(i).Code, "Editable", False)
                     Else
                         Using command As OleDbCommand = GetCommand("INSERT INTO [Dimensions] ([Code], [Title], [Unit], [Factor], [Arround], [Hidden], [Editable]) VALUES (" & _
                                                SQL.GetStringForDB(Datas(i).Code) & ", " & _
