@@ -130,4 +130,15 @@ Public Class PluginsATests
         End With
     End Sub
 
+    <Xunit.Fact>
+    Public Sub ArtproFileRepeatingACode_CanBeCorrectedAfterTheFailedLoad()
+        Dim FileName As String = WriteFile("prices.asc", 858,
+            """A1"",""Parpaing creux, 20 cm"",""m2"",""12.50""",
+            """A1"",""Parpaing plein"",""m2"",""14""")
+
+        ' The load fails on the repeated code; the user then corrects the file.
+        OpenCatalogue("ARTPRO", FileName)
+        WriteFile("prices.asc", 858, """A1"",""Parpaing creux, 20 cm"",""m2"",""12.50""")
+    End Sub
+
 End Class
