@@ -106,7 +106,10 @@ Public Class DefinePlugin
             Try
                 Using ms As New MemoryStream()
                     My.Resources.devisoc.Save(ms)
-                    Return System.Drawing.Image.FromStream(ms, True, True)
+                    ms.Position = 0
+                    Using img As System.Drawing.Image = System.Drawing.Image.FromStream(ms, True, True)
+                        Return New System.Drawing.Bitmap(img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.devisoc.ToBitmap
