@@ -111,7 +111,10 @@ Public Class DefinePlugin
                 ' plain bitmap conversion is used instead.
                 Using img As New System.IO.MemoryStream
                     My.Resources.solrirex.Save(img)
-                    Return Drawing.Image.FromStream(img, True, True)
+                    img.Position = 0
+                    Using LogoImage As Drawing.Image = Drawing.Image.FromStream(img, True, True)
+                        Return New Drawing.Bitmap(LogoImage)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.solrirex.ToBitmap
