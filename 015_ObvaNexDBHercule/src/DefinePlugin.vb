@@ -138,7 +138,10 @@ Public Class DefinePlugin : Implements ObvaNex.Library.IDefinePluginLibrary
             Try
                 Using ImageMemory As New System.IO.MemoryStream
                     My.Resources.hercule.Save(ImageMemory)
-                    Return System.Drawing.Image.FromStream(ImageMemory, True, True)
+                    ImageMemory.Position = 0
+                    Using Img As System.Drawing.Image = System.Drawing.Image.FromStream(ImageMemory, True, True)
+                        Return New System.Drawing.Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.hercule.ToBitmap
