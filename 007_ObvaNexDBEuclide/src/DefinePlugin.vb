@@ -361,8 +361,9 @@ Partial Public Class DefinePlugin
     ''' result means SetConnexion succeeded.
     ''' </summary>
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements ObvaNex.Library.IDefinePlugin.ShowParameters
-        Dim frmOpt As New frmOption(Me)
-        Return frmOpt.ShowDialog = System.Windows.Forms.DialogResult.OK
+        Using frmOpt As New frmOption(Me)
+            Return frmOpt.ShowDialog = System.Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     ''' <summary>
