@@ -330,8 +330,9 @@ Public Class DefinePlugin
         End Try
     End Function
     Public Function ShowParameters(ByVal ProductKeyOrelseSerialDongle As String) As Boolean Implements IDefinePlugin.ShowParameters
-        Dim FormParam As frmOption = New frmOption(Me)
-        Return (FormParam.ShowDialog = DialogResult.OK)
+        Using FormParam As frmOption = New frmOption(Me)
+            Return (FormParam.ShowDialog = DialogResult.OK)
+        End Using
     End Function
 
 #End Region
