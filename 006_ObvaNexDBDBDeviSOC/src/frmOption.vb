@@ -48,7 +48,7 @@ Public Class frmOption
     End Property
 
     Private Sub btChangeFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btChangeFile.Click
-        Dim aFileDialog As New OpenFileDialog
+        Using aFileDialog As New OpenFileDialog
         aFileDialog.AddExtension = True
 
         aFileDialog.Filter = "File DeviSOC(*.txt)|*.txt"
@@ -69,6 +69,7 @@ Public Class frmOption
                 MsgBox(ex.Message)
             End Try
         End If
+        End Using
 
     End Sub
 
