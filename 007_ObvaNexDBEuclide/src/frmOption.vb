@@ -49,7 +49,7 @@ Public Class frmOption
     End Property
 
     Private Sub btChangeFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btChangeFile.Click
-        Dim fd As New OpenFileDialog
+        Using fd As New OpenFileDialog
         fd.AddExtension = True
         fd.Filter = "File Euclide(*.xml)|*.xml"
         If Len(Me.txtFile.Text) > 0 Then
@@ -71,5 +71,6 @@ Public Class frmOption
             End Try
 
         End If
+        End Using
     End Sub
 End Class
