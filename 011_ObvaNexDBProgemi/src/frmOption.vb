@@ -89,7 +89,7 @@ Public Class frmOption
         End Get
     End Property
     Private Sub btChangeFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btChangeFile.Click
-        Dim browse As New OpenFileDialog
+        Using browse As New OpenFileDialog
         browse.AddExtension = True
         browse.Filter = "File Progemi(PROART??.d)|PROART??.d"
         If Len(Me.txtFile.Text) > 0 Then
@@ -111,6 +111,7 @@ Public Class frmOption
                 MsgBox(ex.Message)
             End Try
         End If
+        End Using
     End Sub
     Private Sub chkUseBordereaux_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseBordereaux.CheckedChanged
         ' The list can be edited only while the option is ticked.
