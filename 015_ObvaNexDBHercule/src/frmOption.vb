@@ -59,7 +59,7 @@ Public Class frmOption
 
     Private Sub btChangeFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btChangeFile.Click
         hLblMessage.Text = ""
-        Dim dlg As New OpenFileDialog()
+        Using dlg As New OpenFileDialog()
         With dlg
             .AddExtension = True
             .Filter = "File Hercule(*.fdb)|*.fdb"
@@ -72,6 +72,7 @@ Public Class frmOption
                 txtFile.Text = .FileName
             End If
         End With
+        End Using
     End Sub
 
 End Class
