@@ -188,4 +188,19 @@ Public Class PluginsBTests
             End Try
         End Using
     End Sub
+
+    <Xunit.Fact>
+    Public Sub DeviSocFileWhoseFirstLineHasNoCodeGivesTheWorksAfterIt()
+        ' A description line with no code before any coded line has no work to describe.
+        Dim FileName As String = WriteFile("devisoc.txt", Join(New String() {
+            "Code" & vbTab & "Title" & vbTab & "Description" & vbTab & "Unit",
+            "" & vbTab & "" & vbTab & "Lot gros oeuvre" & vbTab & "",
+            "GO" & vbTab & "Gros oeuvre" & vbTab & "" & vbTab & "1",
+            "GO1" & vbTab & "Beton" & vbTab & "" & vbTab & "m3"}, vbCrLf), Text.Encoding.ASCII)
+
+        With OpenCatalogue("DeviSOC", FileName).Works
+            Xunit.Assert.Equal(New String() {"GO", "GO.1"}, .Keys)
+            Xunit.Assert.Equal("m³", .GetStringValue("GO.1", "Unit"))
+        End With
+    End Sub
 End Class
