@@ -64,8 +64,8 @@ Public Class ArticlesDefinition
 
         ' -- Interrompt le thread toujours en cours
         If tResfreshAsynch IsNot Nothing Then
-            ' Only a thread in the Running state is aborted. The reference is dropped either way.
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            ' A thread that is still alive is aborted. The reference is dropped either way.
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
