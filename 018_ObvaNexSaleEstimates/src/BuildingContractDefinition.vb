@@ -40,7 +40,7 @@ Public Class BuildingContractDefinition
     ' After Dispose, mParent and sData are Nothing, so any further member call on this instance
     ' fails.
     If tResfreshAsynch IsNot Nothing Then
-      If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+      If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
       tResfreshAsynch = Nothing
     End If
     If mUpdateControlView IsNot Nothing Then
@@ -244,7 +244,7 @@ Public Class BuildingContractDefinition
     If tResfreshAsynch IsNot Nothing Then
       ' A refresh still running is aborted before a new one starts, so only one background
       ' refresh thread is kept at a time.
-      If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+      If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
       tResfreshAsynch = Nothing
     End If
     tResfreshAsynch = New Thread(AddressOf Refresh)
