@@ -32,7 +32,7 @@ Public Class ContractorsDefinition
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
 
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -191,7 +191,7 @@ Public Class ContractorsDefinition
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of ContractorDefinition).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -205,7 +205,7 @@ Public Class ContractorsDefinition
     ''' </summary>
     Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of ContractorDefinition).IsSynch
         Get
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
 
