@@ -21,9 +21,8 @@ Public Class DimensionsDefinition
     Public Sub Dispose() Implements IDisposable.Dispose
         If (Not IsNothing(Me.tResfreshAsynch)) Then
             ' Worker threads are stopped before sData and mParent are cleared, because both
-            ' threads read them. The refresh thread is aborted only in the exact Running state,
-            ' the check thread whenever it is alive.
-            If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
+            ' threads read them. Each is aborted whenever it is alive.
+            If (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
         If (Not IsNothing(Me.thCheck)) Then
@@ -409,7 +408,7 @@ Public Class DimensionsDefinition
     Private tResfreshAsynch As Threading.Thread
     Public Sub RefreshAsynch() Implements Library.IElements(Of DimensionDefinition).RefreshAsynch
         If (Not IsNothing(Me.tResfreshAsynch)) Then
-            If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
+            If (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
         ' A running refresh is aborted before a new one starts, so only one refresh thread is
@@ -419,8 +418,8 @@ Public Class DimensionsDefinition
     End Sub
     Public ReadOnly Property IsSynch() As Boolean Implements IElements(Of DimensionDefinition).IsSynch
         Get
-            ' True when no refresh thread exists or its state is not exactly Running.
-            Return Me.tResfreshAsynch Is Nothing OrElse Me.tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            ' True when no refresh thread exists or it has ended.
+            Return Me.tResfreshAsynch Is Nothing OrElse Not Me.tResfreshAsynch.IsAlive
         End Get
     End Property
     Public Sub WaitSynch() Implements Library.IElements(Of DimensionDefinition).WaitSynch
