@@ -86,8 +86,8 @@ Imports System.Drawing.Printing
     ''' </summary>
     Public Sub Dispose() Implements _EstimatedSpecificationsDefinition.Dispose, IElementsPrice(Of EstimatedSpecificationDefinition).Dispose
         If Not tResfreshAsynch Is Nothing Then
-            ' Only a thread whose state is exactly Running is aborted.
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            ' A thread that is still alive is aborted.
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         If Not mUpdateControlView Is Nothing Then
@@ -262,25 +262,25 @@ Imports System.Drawing.Printing
     ''' </summary>
     Public Sub RefreshAsynch() Implements _EstimatedSpecificationsDefinition.RefreshAsynch, IElementsPrice(Of EstimatedSpecificationDefinition).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         tResfreshAsynch = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Refresh))
         tResfreshAsynch.Start()
     End Sub
     ''' <summary>
-    ''' True when no refresh thread exists or when that thread is not in the Running state.
+    ''' True when no refresh thread exists or when that thread has ended.
     ''' </summary>
     Public ReadOnly Property IsSynch As Boolean Implements _EstimatedSpecificationsDefinition.IsSynch, IElementsPrice(Of EstimatedSpecificationDefinition).IsSynch
         Get
-            Return tResfreshAsynch Is Nothing OrElse Not (tResfreshAsynch.ThreadState = Threading.ThreadState.Running)
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
     ''' <summary>
     ''' Blocks until the running refresh thread ends; returns at once if none is running.
     ''' </summary>
     Public Sub WaitSynch() Implements _EstimatedSpecificationsDefinition.WaitSynch, IElementsPrice(Of EstimatedSpecificationDefinition).WaitSynch
-        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
