@@ -70,4 +70,25 @@ Public Class SaleEstimatesTests
         Assert.Equal("""01.01""" & vbTab & """Brick wall""" & vbTab & """2""" & vbTab & """m2""" & vbTab & """10""" & vbTab & """20""" & vbTab & """R1""", Lines(2))
     End Sub
 
+    <Fact>
+    Public Sub RemovingADimension_GivesItsUnitsReplacement_ToEveryLineOfAnyOfItsUnits()
+        Dim Sale As SaleEstimates_Class = NewSale()
+        Dim Estimate As New MemoryTable("EstimatedSpecifications", "01;Title=Walls", "01.01;Title=Brick wall;Unit=m2", "01.02;Title=Tiling;Unit=cm2", "01.03;Title=Door;Unit=u")
+        SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, Nothing, Nothing, Nothing, Nothing, Nothing))
+        SetField(Sale, "mDimensions", New SaleEstimates.DimensionsDefinition(Sale, New MemoryTable("Dimensions", "SURF;Title=Surface;Unit=m2", "SURF.M2;Title=Square meter;Unit=m2", "SURF.CM2;Title=Square centimeter;Unit=cm2")))
+        Sale.Dimensions.Remove("SURF", "u")
+        Assert.Equal("u", Estimate.Rows("01.01", "Unit"))
+        Assert.Equal("u", Estimate.Rows("01.02", "Unit"))
+        Assert.Equal("u", Estimate.Rows("01.03", "Unit"))
+    End Sub
+
+    <Fact>
+    Public Sub BuildingContract_ListsTheCodesOfTheLinesLinkedToIt_AndNoneForTheOthers()
+        Dim Sale As SaleEstimates_Class = NewSale()
+        Dim Estimate As New MemoryTable("EstimatedSpecifications", "01;Title=Walls", "01.01;Title=Brick wall;BuildingContract_CodeAffected=01;BuildingContract_CodeEnd=03", "01.02;Title=Tiling")
+        SetField(Sale, "mEstimatedSpecifications", New EstimatedSpecificationsDefinition(Sale, Estimate, Nothing, Nothing, Nothing, Nothing, Nothing))
+        SetField(Sale, "mBuildingContract", New SaleEstimates.BuildingContractDefinition(Sale, New MemoryTable("BuildingContract", "01;Title=Masonry")))
+        Assert.Equal(New String() {"01", "01.03"}, Sale.BuildingContract.KeysComplet)
+    End Sub
+
 End Class
