@@ -182,11 +182,12 @@ Public Class LocationsDefinition
     ''' Updates information of the collection asynchronously.
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of LocationDefinition).RefreshAsynch, _LocationsDefinition.RefreshAsynch
-        ' Only one background refresh is tracked. A running one is aborted before its replacement
-        ' starts.
+        ' Only one background refresh is tracked. One still alive is aborted and awaited before
+        ' its replacement starts.
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
+                tResfreshAsynch.Join()
             End If
             tResfreshAsynch = Nothing
         End If
