@@ -322,6 +322,36 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     <Xunit.Fact>
+    Public Sub BatchAllocation_GivesTheContractorToTheWorksOfThatBatchOnly()
+        ' Batch 1 and batch 10: the code of the one begins the code of the other.
+        Dim Estimate As New MemoryTable("1;Title=Walls", "1.01;Title=Brick wall", "10;Title=Roof", "10.01;Title=Tiles")
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate)
+            SetField(Sale, "mContractors", New SaleEstimates.ContractorsDefinition(Sale, New MemoryTable("M;Title=Mason")))
+            GetType(SaleEstimates.Undo).GetMethod("AddGroupe", Flags).Invoke(Sale.Undo, New Object() {"Allocation"})
+            Sale.Generalities.BatchAllocations.Allocation("1") = "M"
+            Using Work As SaleEstimates.EstimatedSpecificationDefinition = Sale.EstimatedSpecifications("1.01")
+                Xunit.Assert.Equal(1, Work.ContractorsLink.Count)
+            End Using
+            Using Work As SaleEstimates.EstimatedSpecificationDefinition = Sale.EstimatedSpecifications("10.01")
+                Xunit.Assert.Equal(0, Work.ContractorsLink.Count)
+            End Using
+        End Using
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub NewQuantity_NotCalculated_KeepsTheFormulaTyped()
+        Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=2*3;Unit=m2")
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls"), Quantitative)
+            ' What the window of a new quantity does: the formula typed, then the quantity added.
+            Dim Quantity As New SaleEstimates.QuantityDefinition(Sale, "B", Nothing)
+            Quantity.Formula = "[A]+1"
+            Sale.Quantitative.Add(Quantity)
+            Xunit.Assert.Equal("[A]+1", Quantitative.Rows("B", "Formula"))
+            Xunit.Assert.Equal("[A]+1", Quantitative.Rows("B", "Formula2"))
+        End Using
+    End Sub
+
+    <Xunit.Fact>
     Public Sub Undo_GivesBackTheCodeOfARenamedBatch_AndRedoRenamesItAgain()
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")
         Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate)
