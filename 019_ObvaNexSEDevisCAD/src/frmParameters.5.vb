@@ -18,13 +18,13 @@ Partial Friend Class frmParameters
 
 
         ''' <summary>
-        ''' Runs on the worker thread. This first throw is outside the Try, so the Catch below does
-        ''' not swallow it and the worker receives it as an error.
+        ''' Runs on the worker thread. Cancelled before it starts, it leaves with e.Cancel set, so
+        ''' the worker is reported as cancelled.
         ''' </summary>
         Private Sub Work_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles Worker.DoWork
             If Worker.CancellationPending Then
                 e.Cancel = True
-                Throw New ExceptionTranslated(Message.CANCELED_BY_USER)
+                Exit Sub
             End If
 
             Try
@@ -163,7 +163,7 @@ Partial Friend Class frmParameters
         Private Sub Work_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles Worker.DoWork
             If Worker.CancellationPending Then
                 e.Cancel = True
-                Throw New ExceptionTranslated(Message.CANCELED_BY_USER)
+                Exit Sub
             End If
 
             Try
