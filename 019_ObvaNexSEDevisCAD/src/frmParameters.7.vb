@@ -16,9 +16,8 @@ Partial Friend Class frmParameters
         Private Sub Work_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Worker.DoWork
             If Worker.CancellationPending Then
                 e.Cancel = True
-                ' This throw is outside the Try below, so it is not swallowed and the worker
-                ' reports it as an error.
-                Throw New ExceptionTranslated(Message.UserCancelledOperation)
+                ' Leaving with e.Cancel set makes the worker report a cancellation, not an error.
+                Exit Sub
             End If
             Try
                 If FormatCodeAfter <> FormatCodeBefore OrElse SeparatorAfter <> SeparatorBefore Then
@@ -116,7 +115,7 @@ Partial Friend Class frmParameters
             Dim Worker As BackgroundWorker = CType(sender, BackgroundWorker)
             If Worker.CancellationPending Then
                 e.Cancel = True
-                Throw New ExceptionTranslated(Message.UserCancelledOperation)
+                Exit Sub
             End If
             Try
                 If FormatCodeAfter <> FormatCodeBefore OrElse SeparatorAfter <> SeparatorBefore Then
@@ -186,7 +185,7 @@ Partial Friend Class frmParameters
             Dim Worker As BackgroundWorker = CType(sender, BackgroundWorker)
             If Worker.CancellationPending Then
                 e.Cancel = True
-                Throw New ExceptionTranslated(Message.UserCancelledOperation)
+                Exit Sub
             End If
             Try
                 If FormatCodeAfter <> FormatCodeBefore OrElse SeparatorAfter <> SeparatorBefore Then
