@@ -108,7 +108,10 @@ Public Class DefinePlugin
             Try
                 Using ms As MemoryStream = New MemoryStream()
                     My.Resources.artprot.Save(ms)
-                    Return System.Drawing.Image.FromStream(ms, True, True)
+                    ms.Position = 0
+                    Using Img As System.Drawing.Image = System.Drawing.Image.FromStream(ms, True, True)
+                        Return New System.Drawing.Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.artprot.ToBitmap
