@@ -182,7 +182,10 @@ Public Class DefinePlugin
             Try
                 Using Ms As New MemoryStream
                     My.Resources.Resources.CBATI.Save(Ms)
-                    Return Image.FromStream(Ms, True, True)
+                    Ms.Position = 0
+                    Using Img As Image = Image.FromStream(Ms, True, True)
+                        Return New Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.Resources.CBATI.ToBitmap
