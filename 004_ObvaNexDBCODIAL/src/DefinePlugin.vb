@@ -107,7 +107,10 @@ Public Class DefinePlugin
                 ' bitmap conversion is returned instead.
                 Using rStream As New IO.MemoryStream
                     My.Resources.CODIAL.Save(rStream)
-                    Return System.Drawing.Image.FromStream(rStream, True, True)
+                    rStream.Position = 0
+                    Using Img As System.Drawing.Image = System.Drawing.Image.FromStream(rStream, True, True)
+                        Return New System.Drawing.Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.CODIAL.ToBitmap
