@@ -162,7 +162,10 @@ Public Class DefinePlugin
             Try
                 Using msLogo As New System.IO.MemoryStream
                     My.Resources.DevisCAD2.Save(msLogo)
-                    Return Image.FromStream(msLogo, True, True)
+                    msLogo.Position = 0
+                    Using Img As Image = Image.FromStream(msLogo, True, True)
+                        Return New Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Logo = My.Resources.DevisCAD2.ToBitmap
