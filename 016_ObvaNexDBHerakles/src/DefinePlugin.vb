@@ -85,7 +85,10 @@ Public Class DefinePlugin
                 ' The icon is re-encoded through a stream; if that fails its bitmap is returned.
                 Using ms As New IO.MemoryStream
                     My.Resources.Herakles.Save(ms)
-                    Return System.Drawing.Image.FromStream(ms, True, True)
+                    ms.Position = 0
+                    Using Img As System.Drawing.Image = System.Drawing.Image.FromStream(ms, True, True)
+                        Return New System.Drawing.Bitmap(Img)
+                    End Using
                 End Using
             Catch ex As Exception
                 Return My.Resources.Herakles.ToBitmap
