@@ -33,7 +33,7 @@ Public Class VATsDefinition
         ' Stops the background refresh and check threads before the table and parent they use are
         ' released.
         If Not Me.tResfreshAsynch Is Nothing Then
-            If Me.tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+            If Me.tResfreshAsynch.IsAlive Then
                 Me.tResfreshAsynch.Abort()
             End If
             Me.tResfreshAsynch = Nothing
@@ -279,7 +279,7 @@ Public Class VATsDefinition
     ''' </summary>
     Public Sub RefreshAsynch() Implements ObvaNex.Library.IElements(Of VATDefinition).RefreshAsynch
         If Not Me.tResfreshAsynch Is Nothing Then
-            If Me.tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+            If Me.tResfreshAsynch.IsAlive Then
                 Me.tResfreshAsynch.Abort()
             End If
             Me.tResfreshAsynch = Nothing
@@ -290,12 +290,12 @@ Public Class VATsDefinition
     End Sub
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of VATDefinition).IsSynch
         Get
-            If Me.tResfreshAsynch Is Nothing OrElse Me.tResfreshAsynch.ThreadState <> System.Threading.ThreadState.Running Then Return True
+            If Me.tResfreshAsynch Is Nothing OrElse Not Me.tResfreshAsynch.IsAlive Then Return True
             Return False
         End Get
     End Property
     Public Sub WaitSynch() Implements ObvaNex.Library.IElements(Of VATDefinition).WaitSynch
-        If Not Me.tResfreshAsynch Is Nothing AndAlso Me.tResfreshAsynch.ThreadState = System.Threading.ThreadState.Running Then
+        If Not Me.tResfreshAsynch Is Nothing AndAlso Me.tResfreshAsynch.IsAlive Then
             ' Blocks the caller until the background refresh ends.
             Me.tResfreshAsynch.Join()
         End If
