@@ -47,10 +47,10 @@ Partial Public Class gn_ODS
                     Cellule.Value = XmlConvert.ToString(Value)
                     IsEmpty = False
                 ElseIf TypeOf (Value) Is Date Then
-                    ' A cell already typed as date or time keeps its type and gets the UTC XML
-                    ' form directly; any other cell goes through SetValueDate.
+                    ' A cell already typed as date or time keeps its type and gets the XML form
+                    ' of the time as is, with no zone; any other cell goes through SetValueDate.
                     If Cellule.ValueType = odsValueType.odsDate Or Cellule.ValueType = odsValueType.odsTime Then
-                        Cellule.Value = XmlConvert.ToString(CDate(Value), XmlDateTimeSerializationMode.Utc)
+                        Cellule.Value = XmlConvert.ToString(CDate(Value), XmlDateTimeSerializationMode.Unspecified)
                     Else
                         Cellule.SetValueDate(CDate(Value))
                     End If
@@ -83,7 +83,7 @@ Partial Public Class gn_ODS
                         End If
                     Case ColumnTypeDefinition.Date
                         If Cellule.ValueType = odsValueType.odsDate Or Cellule.ValueType = odsValueType.odsTime Then
-                            Cellule.Value = XmlConvert.ToString(CDate(Value), XmlDateTimeSerializationMode.Utc)
+                            Cellule.Value = XmlConvert.ToString(CDate(Value), XmlDateTimeSerializationMode.Unspecified)
                         Else
                             Cellule.SetValueDate(CDate(Value))
                         End If
