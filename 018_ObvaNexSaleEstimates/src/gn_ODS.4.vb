@@ -16,9 +16,12 @@ Partial Public Class gn_ODS
             ' The template is read through a temporary copy, so the template file itself is never
             ' the one opened. The copy is deleted right after Initialize, so Initialize must be
             ' done with the file by then.
-            IO.File.Copy(fConfig.txtTemplate.Text, tmoFileName, True)
-            document.Initialize(tmoFileName)
-            IO.File.Delete(tmoFileName)
+            Try
+                IO.File.Copy(fConfig.txtTemplate.Text, tmoFileName, True)
+                document.Initialize(tmoFileName)
+            Finally
+                IO.File.Delete(tmoFileName)
+            End Try
             If document.WorkSheets.NamedCellules Is Nothing Then Throw New ExceptionTranslated(Translation.Message.MSG_001_Document_Empty, fConfig.txtTemplate.Text)
 
             '' Si la feuille des parametres dans le modele existe, on est dans une version < a la version 8, 8 necessite une compatibilite descendante
