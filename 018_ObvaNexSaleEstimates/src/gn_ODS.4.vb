@@ -87,6 +87,7 @@ Partial Public Class gn_ODS
             ' no named cells are read and nothing is written.
             DefStrucs.Generate(Me, "", True, Nothing)
             DefStrucs.GetParameters(TreeNodeChild)
+            DefStrucs.Dispose()
             DefStrucs = Nothing
 
             DefStrucTable.GetParameters(TreeNodeSale)
@@ -99,6 +100,7 @@ Partial Public Class gn_ODS
             ' The summary sheet lists the same header fields under the Summary_ prefix.
             DefStrucs.Generate(Me, "Summary_", True, Nothing)
             DefStrucs.GetParameters(TreeNodeSale)
+            DefStrucs.Dispose()
             DefStrucs = Nothing
 
         End Using
