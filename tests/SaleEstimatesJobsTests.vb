@@ -647,6 +647,18 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     <Xunit.Fact>
+    Public Sub Units_Remove_TakesTheUnitAway_AndGivesItsWorksTheUnitNamed()
+        Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Tiling;Unit=cm2")
+        Dim Dimensions As New MemoryTable("SURF;Title=Surface;Unit=m2", "SURF.M2;Unit=m2", "SURF.CM2;Unit=cm2")
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate)
+            SetField(Sale, "mDimensions", New SaleEstimates.DimensionsDefinition(Sale, Dimensions))
+            Sale.Dimensions("SURF").Units.Remove("CM2", "m2")
+            Xunit.Assert.Equal(New String() {"SURF", "SURF.M2"}, Dimensions.Keys)
+            Xunit.Assert.Equal("m2", Estimate.Rows("01.01", "Unit"))
+        End Using
+    End Sub
+
+    <Xunit.Fact>
     Public Sub CreatePDF_Define_ReadsBackTheMappingItSaved()
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
