@@ -58,7 +58,7 @@ Partial Public Class UserParameterList
         If CopyFromRow IsNot Nothing AndAlso CopyFromRow.Count > 0 Then
             Dim Keys As String() = CopyFromRow.Keys
             For k As Integer = 0 To Keys.Length - 1
-                If Keys(k) <> "Code" AndAlso Keys(k) <> "Code" Then
+                If Keys(k) <> "Code" AndAlso Keys(k) <> "TypeValue" Then
                     mRow.Add(Keys(k), CopyFromRow.Item(Keys(k)))
                 End If
             Next
