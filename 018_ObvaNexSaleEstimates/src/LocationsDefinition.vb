@@ -32,7 +32,7 @@ Public Class LocationsDefinition
         ' The background refresh is aborted before sData and mParent are cleared, so it does not
         ' keep running against a released table.
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
