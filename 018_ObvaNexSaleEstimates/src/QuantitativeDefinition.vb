@@ -40,7 +40,7 @@ Public Class QuantitativeDefinition
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         If Not mUpdateControlView Is Nothing Then
