@@ -548,6 +548,22 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
+    Public Sub Works_CodeChanged_KeepTheirSubWorkLinks_AndLeaveALongerSiblingCode()
+        Using Materials As Materials_Class = OpenCatalogue()
+            For Each Code As String In New String() {"1", "10", "2", "3"}
+                Materials.Works.Add(Code)
+            Next
+            Materials.Works("3").WorksLink.Add("2")
+            ' "2" is a sub-work of "3" and has none of its own.
+            Materials.Works.ChangeCode("2", "5")
+            Assert.Equal(New String() {"5"}, Materials.Works("3").WorksLink.Keys)
+            ' "3" is taken, so it moves along; "10" is a sibling of "1", not one of its children.
+            Materials.Works.ChangeCode("1", "3")
+            Assert.Equal(New String() {"10", "3", "4", "5"}, Materials.Works.Keys)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Window_WorkModifiedWithANewTitleReferenceAndPrice_ComesBackChanged()
         Using Materials As Materials_Class = OpenCatalogue()
             Dim Window As Windows.Forms.Form = ShowWindow(Materials)
