@@ -38,7 +38,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
     ''' </summary>
     Public Sub Dispose() Implements System.IDisposable.Dispose
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         If Not mUpdateControlView Is Nothing Then
@@ -155,13 +155,13 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         End Try
     End Sub
     ''' <summary>
-    ''' Only one background refresh is tracked. A thread still in the Running state is aborted and
+    ''' Only one background refresh is tracked. A thread that is still alive is aborted and
     ''' replaced by a new thread running Refresh.
     ''' </summary>
     Public Sub RefreshAsynch() Implements ObvaNex.Library.IElements(Of ArticleDefinition).RefreshAsynch
         'tResfreshAsynch s'il est en cours d'éxecution
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
         'Créer une tache asynchrone
