@@ -47,7 +47,7 @@ Imports ObvaNex.Library
         ' The background refresh is stopped before the table and parent are released, so it
         ' cannot go on working with references this method clears.
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
             End If
 
@@ -172,7 +172,7 @@ Imports ObvaNex.Library
     ''' </summary>
     Public Sub RefreshAsynch() Implements _BuildingContractDefinition.RefreshAsynch, ObvaNex.Library.IElements(Of BuildingContract_Line).RefreshAsynch
         If Not Me.tResfreshAsynch Is Nothing Then
-            If Me.tResfreshAsynch.ThreadState = ThreadState.Running Then Me.tResfreshAsynch.Abort()
+            If Me.tResfreshAsynch.IsAlive Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
 
@@ -186,7 +186,7 @@ Imports ObvaNex.Library
     ''' </summary>
     Public ReadOnly Property IsSynch() As Boolean Implements _BuildingContractDefinition.IsSynch, ObvaNex.Library.IElements(Of BuildingContract_Line).IsSynch
         Get
-            Return Me.tResfreshAsynch Is Nothing OrElse Not Me.tResfreshAsynch.ThreadState = ThreadState.Running
+            Return Me.tResfreshAsynch Is Nothing OrElse Not Me.tResfreshAsynch.IsAlive
         End Get
     End Property
 
