@@ -28,7 +28,7 @@ Public Class ContractorsDefinition
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
 
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -181,7 +181,7 @@ Public Class ContractorsDefinition
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of ContractorDefinition).RefreshAsynch
         If Not tResfreshAsynch Is Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -195,7 +195,7 @@ Public Class ContractorsDefinition
     ''' </summary>
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of ContractorDefinition).IsSynch
         Get
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
 
@@ -205,7 +205,7 @@ Public Class ContractorsDefinition
     ''' Returns at once when no refresh thread is running.
     ''' </summary>
     Public Sub WaitSynch() Implements IElements(Of ContractorDefinition).WaitSynch
-        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
