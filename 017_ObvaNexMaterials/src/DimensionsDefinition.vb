@@ -21,8 +21,8 @@ Public Class DimensionsDefinition
     Public Sub Dispose() Implements System.IDisposable.Dispose
         If (Not IsNothing(Me.tResfreshAsynch)) Then
             ' The refresh thread is stopped before sData and mParent are cleared, because it
-            ' reads them. Only a thread in the exact Running state is aborted.
-            If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
+            ' reads them. Only a thread that is still alive is aborted.
+            If (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
         Me.mInCheckingTable = False
@@ -339,7 +339,7 @@ Public Class DimensionsDefinition
     Private tResfreshAsynch As Threading.Thread
     Public Sub RefreshAsynch() Implements Library.IElements(Of DimensionDefinition).RefreshAsynch
         If (Not IsNothing(Me.tResfreshAsynch)) Then
-            If (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Abort()
+            If (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Abort()
             Me.tResfreshAsynch = Nothing
         End If
         ' A running refresh is aborted before a new one starts, so only one refresh thread is
@@ -349,14 +349,14 @@ Public Class DimensionsDefinition
     End Sub
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of DimensionDefinition).IsSynch
         Get
-            ' True when no refresh thread exists or its state is not exactly Running.
-            Return Me.tResfreshAsynch Is Nothing OrElse Me.tResfreshAsynch.ThreadState <> Threading.ThreadState.Running
+            ' True when no refresh thread exists or the thread has ended.
+            Return Me.tResfreshAsynch Is Nothing OrElse Not Me.tResfreshAsynch.IsAlive
         End Get
     End Property
     Public Sub WaitSynch() Implements Library.IElements(Of DimensionDefinition).WaitSynch
-        ' Join happens only while the state is exactly Running. In any other state this returns at
+        ' Join happens only while the thread is alive. Once it has ended this returns at
         ' once.
-        If (Not IsNothing(Me.tResfreshAsynch)) AndAlso (Me.tResfreshAsynch.ThreadState = Threading.ThreadState.Running) Then Me.tResfreshAsynch.Join()
+        If (Not IsNothing(Me.tResfreshAsynch)) AndAlso (Me.tResfreshAsynch.IsAlive) Then Me.tResfreshAsynch.Join()
     End Sub
 #End Region
 
