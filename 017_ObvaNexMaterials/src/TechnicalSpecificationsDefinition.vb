@@ -32,7 +32,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' </summary>
     Public Sub Dispose() Implements System.IDisposable.Dispose
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -144,7 +144,7 @@ Public Class TechnicalSpecificationsDefinition
     ''' </summary>
     Public Sub RefreshAsynch() Implements IElements(Of TechnicalSpecificationDefinition).RefreshAsynch
         If tResfreshAsynch IsNot Nothing Then
-            If tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+            If tResfreshAsynch.IsAlive Then
                 tResfreshAsynch.Abort()
             End If
             tResfreshAsynch = Nothing
@@ -155,13 +155,13 @@ Public Class TechnicalSpecificationsDefinition
 
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of TechnicalSpecificationDefinition).IsSynch
         Get
-            ' True when no refresh thread exists or its state is not Running.
-            Return tResfreshAsynch Is Nothing OrElse Not (tResfreshAsynch.ThreadState = Threading.ThreadState.Running)
+            ' True when no refresh thread exists or the thread has ended.
+            Return tResfreshAsynch Is Nothing OrElse Not (tResfreshAsynch.IsAlive)
         End Get
     End Property
 
     Public Sub WaitSynch() Implements IElements(Of TechnicalSpecificationDefinition).WaitSynch
-        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.ThreadState = Threading.ThreadState.Running Then
+        If tResfreshAsynch IsNot Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
