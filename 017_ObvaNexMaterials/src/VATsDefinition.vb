@@ -33,9 +33,9 @@ Public Class VATsDefinition
     Public Sub Dispose() Implements _VATsDefinition.Dispose, IElements(Of VATDefinition).Dispose
         'aborta el hilo para refrescar en la clase asincronamente
         If Not tResfreshAsynch Is Nothing Then
-            ' A thread is aborted only while in the Running state. In any other state the
+            ' A thread is aborted only while it is alive. Once it has ended the
             ' reference is simply dropped.
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
 
@@ -272,7 +272,7 @@ Public Class VATsDefinition
         If Not tResfreshAsynch Is Nothing Then
             ' A refresh still running is aborted before a new one starts, so only the latest
             ' refresh thread is tracked.
-            If tResfreshAsynch.ThreadState = ThreadState.Running Then tResfreshAsynch.Abort()
+            If tResfreshAsynch.IsAlive Then tResfreshAsynch.Abort()
             tResfreshAsynch = Nothing
         End If
 
@@ -284,15 +284,15 @@ Public Class VATsDefinition
     End Sub
     Public ReadOnly Property IsSynch() As Boolean Implements ObvaNex.Library.IElements(Of VATDefinition).IsSynch
         Get
-            ' True when no refresh thread exists or it is no longer in the Running state.
-            Return tResfreshAsynch Is Nothing OrElse tResfreshAsynch.ThreadState <> ThreadState.Running
+            ' True when no refresh thread exists or it has ended.
+            Return tResfreshAsynch Is Nothing OrElse Not tResfreshAsynch.IsAlive
         End Get
     End Property
     '-------------------------------------------------------------------------------------------------------------
     Public Sub WaitSynch() Implements _VATsDefinition.WaitSynch, IElements(Of VATDefinition).WaitSynch
         ' Blocks the caller until the background refresh ends. It returns at once if no refresh is
         ' running.
-        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.ThreadState = ThreadState.Running Then
+        If Not tResfreshAsynch Is Nothing AndAlso tResfreshAsynch.IsAlive Then
             tResfreshAsynch.Join()
         End If
     End Sub
