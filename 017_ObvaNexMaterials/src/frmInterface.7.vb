@@ -211,10 +211,10 @@ Fin:
 
                 SelectedNode = CV.SelectedNode
 
-                ' The target is refused when it equals the source code or begins with it, so
+                ' The target is refused when it equals the source code or lies under it, so
                 ' an entry is never pasted into itself or its own branch; nothing is changed
                 ' in that case.
-                If SelectedNode = CutCopyFrom OrElse SelectedNode.StartsWith(CutCopyFrom) Then
+                If SelectedNode = CutCopyFrom OrElse SelectedNode.StartsWith(CutCopyFrom & CV.Data.CodeDelimitation) Then
                     SendMessageBox(Me.Parent, MsgBoxStyle.OkOnly, Translation.Message.E0832)
                     GoTo Fin
                 End If
@@ -251,12 +251,12 @@ Fin:
                 'Remove Node Child
                 i = 1
                 ' This relies on the sort above placing a parent just before its children. A
-                ' key whose level is at least Niveau and that starts with the previous key is
-                ' dropped, since its ancestor is already in the list. After a removal i is
+                ' key whose level is at least Niveau and that starts with the previous key and
+                ' the delimiter is dropped, since its ancestor is already in the list. After a removal i is
                 ' stepped back, so the next key is again compared with the retained one.
                 While i < Keys.Count
                     If GetLevelCode(CStr(Keys.Item(i)), Delimitation) >= Niveau AndAlso _
-                    CStr(Keys.Item(i)).StartsWith(CStr(Keys.Item(i - 1))) Then
+                    CStr(Keys.Item(i)).StartsWith(CStr(Keys.Item(i - 1)) & Delimitation) Then
                         Keys.RemoveAt(i)
                         i -= 1
                     End If
