@@ -567,7 +567,7 @@ Friend Class ExpImpXML
                                 Case ColumnTypeDefinition.Boolean
                                     xVal.InnerXml = CInt(aRow.Item(KeysColumns(iCol)))
                                 Case ColumnTypeDefinition.Date
-                                    xVal.InnerXml = CStr(XmlConvert.ToDateTime(CStr(aRow.Item(KeysColumns(iCol))), XmlDateTimeSerializationMode.Local))
+                                    xVal.InnerXml = CStr(CDate(aRow.Item(KeysColumns(iCol))))
                                 Case Else
                                     xVal.InnerXml = ConvertSymboleTexteInHTML(aRow.Item(KeysColumns(iCol)))
                             End Select
@@ -627,7 +627,7 @@ Friend Class ExpImpXML
                                 Case ColumnTypeDefinition.Boolean
                                     xVal.InnerXml = CInt(aRow.Item(KeysColumns(iCol)))
                                 Case ColumnTypeDefinition.Date
-                                    xVal.InnerXml = CStr(XmlConvert.ToDateTime(CStr(aRow.Item(KeysColumns(iCol))), XmlDateTimeSerializationMode.Local))
+                                    xVal.InnerXml = CStr(CDate(aRow.Item(KeysColumns(iCol))))
                                 Case Else
                                     xVal.InnerXml = ConvertSymboleTexteInHTML(aRow.Item(KeysColumns(iCol)))
                             End Select
