@@ -94,10 +94,7 @@ Public Class Work_Contractors_Links
                 fks.Add("Code", NewLink.Code)
                 Using vls As New ValuesDefinition(sData.Columns)
                     vls.Add("Selected", False)
-                    Try
-                        sData.Updates(fks, vls)
-                    Catch ex As Exception
-                    End Try
+                    sData.Updates(fks, vls)
                 End Using
             End Using
         End If
