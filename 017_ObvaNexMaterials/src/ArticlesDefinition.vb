@@ -499,7 +499,7 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
             Next
 
             'Supprime les liaisons
-            Try : mParent.Works.sDataArticlesLink.Remove2(Result.ToArray) : Catch ex As Exception : End Try
+            mParent.Works.sDataArticlesLink.Remove2(Result.ToArray)
 
             'Mettre à jour les liaisons travaux
             For i As Integer = 0 To WK.Count - 1
@@ -511,12 +511,9 @@ Public Class ArticlesDefinition : Implements IElementsPrice(Of ArticleDefinition
         End If
 
         'Suppression des liaisons fournisseur
-        Try
-            ' A failure while removing links, here or for works, is ignored, so Remove still goes
-            ' on to delete the article rows.
-            If Not sDataContractorsLink Is Nothing Then sDataContractorsLink.Remove(Result.ToArray)
-        Catch ex As Exception
-        End Try
+        ' A failure while removing links, here or for works, is raised, so Remove does not go
+        ' on to delete the article rows.
+        If Not sDataContractorsLink Is Nothing Then sDataContractorsLink.Remove(Result.ToArray)
     End Sub
     ''' <summary>
     ''' Result.Keys are the old codes and its values are the new ones. The rows are renamed first,
