@@ -256,8 +256,7 @@ Public Class ContractorsDefinition
         If Result.Count = 0 Then Throw New ExceptionTranslated(Translation.Message.eKey_CodeNotFoundInTable, Code)
 
         ' Links are detached before the rows go, and selections are cleaned after, so nothing
-        ' keeps pointing at deleted codes. Errors while removing links are caught in
-        ' SuppressLink and do not stop the deletion.
+        ' keeps pointing at deleted codes. An error while removing links stops the deletion.
         SuppressLink(Result)
         sData.Remove(Result.ToArray)
 
@@ -457,18 +456,12 @@ Public Class ContractorsDefinition
     Private Sub SuppressLink(ByRef Result As List(Of String))
         '---> To works
         If mParent.Works IsNot Nothing AndAlso mParent.Works.sDataContractorsLink IsNot Nothing Then
-            Try
-                mParent.Works.sDataContractorsLink.Remove2(Result.ToArray)
-            Catch ex As Exception
-            End Try
+            mParent.Works.sDataContractorsLink.Remove2(Result.ToArray)
         End If
 
         '---> To Articles
         If mParent.Articles IsNot Nothing AndAlso mParent.Articles.sDataContractorsLink IsNot Nothing Then
-            Try
-                mParent.Articles.sDataContractorsLink.Remove2(Result.ToArray)
-            Catch ex As Exception
-            End Try
+            mParent.Articles.sDataContractorsLink.Remove2(Result.ToArray)
         End If
 
     End Sub
