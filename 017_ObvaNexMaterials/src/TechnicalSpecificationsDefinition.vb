@@ -330,14 +330,11 @@ Public Class TechnicalSpecificationsDefinition
     End Sub
 
     ''' <summary>
-    ''' Any failure while removing links is swallowed, so removing the rows still goes ahead.
+    ''' A failure while removing links is raised, so the rows are not removed.
     ''' </summary>
     Private Sub SuppressLink(ByRef Result As List(Of String))
         If mParent.Works IsNot Nothing AndAlso mParent.Works.sDataTechnicalSpecificationsLink IsNot Nothing Then
-            Try
-                mParent.Works.sDataTechnicalSpecificationsLink.Remove2(Result.ToArray)
-            Catch ex As Exception
-            End Try
+            mParent.Works.sDataTechnicalSpecificationsLink.Remove2(Result.ToArray)
         End If
     End Sub
 
