@@ -323,6 +323,29 @@ Public Class MaterialsTests
     End Sub
 
     <Fact>
+    Public Sub Works_WithABarInTheirReference_ComeBackFromLIS()
+        Dim LisFile As String = Path.Combine(NewFolder(), "works.lis")
+        Using Materials As Materials_Class = OpenCatalogue()
+            For Each Code As String In New String() {"W1", "W2"}
+                Materials.Works.Add(Code)
+            Next
+            Materials.Works("W1").Title = "Wall"
+            Materials.Works("W1").Reference = "R|1"
+            Materials.Works("W2").Title = "Roof"
+            Materials.LIS_ExportLibrary(LisFile, False)
+        End Using
+
+        Using Target As Materials_Class = OpenCatalogue()
+            Target.LIS_ImportLibrary(LisFile)
+            Dim Titles As New List(Of String)
+            For Each Code As String In Target.Works.Keys
+                Titles.Add(Target.Works.GetStringValue(Code, "Title"))
+            Next
+            Assert.Equal(New String() {"Wall", "Roof"}, Titles)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Window_ExportLibrary_WithoutTheRegistryKeyOfANewUser_WritesItsFile()
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Materials_Class.RegKey, False)
         FileTyped = Path.Combine(NewFolder(), "library.materials")
