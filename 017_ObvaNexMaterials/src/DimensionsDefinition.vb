@@ -483,7 +483,7 @@ Public Class DimensionsDefinition
             Try
                 For i = 0 To Result.Count - 1
                     dimension = Me.sData.Rows(Result(i), "Unit")
-                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.AND, "Unit", Library.FilterOperator.EQUAL, dimension)
+                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.OR, "Unit", Library.FilterOperator.EQUAL, dimension)
                 Next
                 oValuesUpdateToOlderUnit = New Library.ValuesDefinition(DirectCast(Me.mParent.Works.sData, Library.ITable).Columns)
                 Try
@@ -505,7 +505,7 @@ Public Class DimensionsDefinition
             Try
                 For i = 0 To Result.Count - 1
                     dimension = Me.sData.Rows(Result(i), "Unit")
-                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.AND, "Unit", Library.FilterOperator.EQUAL, dimension)
+                    oFiltersUpdateToOlderUnit.Add(Library.FilterCondition.OR, "Unit", Library.FilterOperator.EQUAL, dimension)
                 Next
                 oValuesUpdateToOlderUnit = New Library.ValuesDefinition(DirectCast(Me.mParent.Articles.sData, Library.ITable).Columns)
                 Try
