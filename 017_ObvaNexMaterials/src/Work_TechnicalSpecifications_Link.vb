@@ -60,7 +60,7 @@ Public Class Work_TechnicalSpecifications_Link
             For i = 0 To InitialValues.Count - 1
                 ' Key columns are skipped, so InitialValues can never override the codes given as
                 ' arguments.
-                If keys(i) <> "Code" And keys(i) <> "CodeTechnicalSpecification" Then Row.Add(keys(i), InitialValues(keys(i)))
+                If keys(i) <> "Code" And keys(i) <> "CodeTechnicalSpecification" Then Row.Add(keys(i), InitialValues(keys(i)).Value)
             Next
         End If
     End Sub
