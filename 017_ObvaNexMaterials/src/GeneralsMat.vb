@@ -392,12 +392,23 @@ Friend Module GeneralsMat
         GetWindowFromHwnd = Nothing
         Dim temp As New System.IntPtr(hwnd) ' creating a system pointer
         Try
-            Dim temp_win As New System.Windows.Forms.NativeWindow
-            temp_win.AssignHandle(temp) ' assign the handle
-            GetWindowFromHwnd = temp_win ' and return the window
+            GetWindowFromHwnd = New HandleWindow(temp) ' wrap the handle, attach nothing
         Finally
             temp = System.IntPtr.Zero
         End Try
 
     End Function
+
+    Private Class HandleWindow
+        Implements System.Windows.Forms.IWin32Window
+        Private ReadOnly mHandle As IntPtr
+        Public Sub New(ByVal hwnd As IntPtr)
+            mHandle = hwnd
+        End Sub
+        Public ReadOnly Property Handle() As IntPtr Implements System.Windows.Forms.IWin32Window.Handle
+            Get
+                Return mHandle
+            End Get
+        End Property
+    End Class
 End Module
