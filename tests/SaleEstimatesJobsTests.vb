@@ -502,33 +502,42 @@ Public Class SaleEstimatesJobsTests
         IO.Directory.Delete(Folder, True)
     End Sub
 
-    <Xunit.Fact>
-    Public Sub OdsGenerator_WritesEachLineOfTheEstimate_OnARowOfTheTemplate()
+    ''' <summary>
+    ''' Writes the estimate given, its VATs with it, as the ODS generator does on a template of this
+    ''' version chosen in the registry, no message shown; gives the first two cells of each row of the
+    ''' sheet Result. The template: the sheet Template, two columns and a row by text of Rows (the
+    ''' text in its first cell, nothing where it is empty), the cells named as Names say (each
+    ''' "Name;$Column$Row"); its parameters: version 3, the works of the estimate as the first table,
+    ''' SecondTable as the second (-1: none), no third.
+    ''' </summary>
+    Private Shared Function GenerateOds(ByVal Rows As String(), ByVal Names As String(), ByVal SecondTable As Integer,
+                                        ByVal Estimate As MemoryTable, Optional ByVal VATs As MemoryTable = Nothing) As List(Of String())
         Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
-        ' A template of this version: a title row, the row of an element (its code and title), a
-        ' last row; and its parameters: version 3, the works of the estimate alone.
+        Dim TemplateRows As String = ""
+        For Each Text As String In Rows
+            TemplateRows &= "<table:table-row>" & If(Text = "", "<table:table-cell/>", "<table:table-cell office:value-type=""string""><text:p>" & Text & "</text:p></table:table-cell>") & "<table:table-cell/></table:table-row>"
+        Next
+        Dim NamedRanges As String = ""
+        For Each Name As String In Names
+            Dim Parts() As String = Name.Split(";"c)
+            NamedRanges &= "<table:named-range table:name=""" & Parts(0) & """ table:base-cell-address=""$Template." & Parts(1) & """ table:cell-range-address=""$Template." & Parts(1) & """/>"
+        Next
         Dim TemplateFile As String = IO.Path.Combine(Folder, "Model.ods")
         Using Zip As New Ionic.Zip.ZipFile
             Zip.AddEntry("mimetype", "application/vnd.oasis.opendocument.spreadsheet").CompressionMethod = Ionic.Zip.CompressionMethod.None
             Zip.AddEntry("content.xml", "<office:document-content " & Ns & "><office:body><office:spreadsheet>" &
-                "<table:table table:name=""Template""><table:table-column table:number-columns-repeated=""2""/>" &
-                "<table:table-row><table:table-cell office:value-type=""string""><text:p>Estimate</text:p></table:table-cell><table:table-cell/></table:table-row>" &
-                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
-                "<table:table-row><table:table-cell office:value-type=""string""><text:p>End</text:p></table:table-cell><table:table-cell/></table:table-row></table:table>" &
+                "<table:table table:name=""Template""><table:table-column table:number-columns-repeated=""2""/>" & TemplateRows & "</table:table>" &
                 "<table:table table:name=""Parameters""><table:table-column/><table:table-row><table:table-cell/></table:table-row></table:table>" &
-                "<table:named-expressions><table:named-range table:name=""ElementStart"" table:base-cell-address=""$Template.$A$2"" table:cell-range-address=""$Template.$A$2""/>" &
-                "<table:named-range table:name=""Code"" table:base-cell-address=""$Template.$A$2"" table:cell-range-address=""$Template.$A$2""/>" &
-                "<table:named-range table:name=""Title"" table:base-cell-address=""$Template.$B$2"" table:cell-range-address=""$Template.$B$2""/>" &
-                "</table:named-expressions></office:spreadsheet></office:body></office:document-content>")
+                "<table:named-expressions>" & NamedRanges & "</table:named-expressions></office:spreadsheet></office:body></office:document-content>")
             Zip.AddEntry("styles.xml", "<office:document-styles " & Ns & "><office:styles><style:style style:name=""Default"" style:family=""table-cell""/></office:styles></office:document-styles>")
             Zip.Save(TemplateFile)
         End Using
         Using Template As New Library.odsDocument
             Template.Initialize(TemplateFile)
             With Template.WorkSheets.WorkSheet("Parameters")
-                For Each Parameter As Integer() In {({1, 3}), ({2, SaleEstimates.TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, -1}), ({4, -1}), ({23, -1}), ({24, 0})}
+                For Each Parameter As Integer() In {({1, 3}), ({2, SaleEstimates.TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, SecondTable}), ({4, -1}), ({23, -1}), ({24, 0})}
                     .Cellule(Parameter(0), 2).SetValueFloat(Parameter(1))
                 Next
                 For Row As Integer = 7 To 20
@@ -542,7 +551,7 @@ Public Class SaleEstimatesJobsTests
         End Using
 
         Dim OutputFile As String = IO.Path.Combine(Folder, "Estimate.ods")
-        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")), Generator As New SaleEstimates.gn_ODS
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, VATs:=VATs), Generator As New SaleEstimates.gn_ODS
             Answering(Sub()
                           Xunit.Assert.True(Generator.Initialize(Sale, OutputFile))
                           Generator.Generate()
@@ -550,18 +559,27 @@ Public Class SaleEstimatesJobsTests
             Xunit.Assert.Empty(Messages)
         End Using
 
+        Dim Cells As New List(Of String())
         Using Result As New Library.odsDocument
             Result.Initialize(OutputFile)
-            Dim Rows As Library.odsRows = Result.WorkSheets.WorkSheet("Result").Rows
-            Dim Lines As New List(Of String)
-            For Position As Integer = 1 To Rows.Count
-                Lines.Add(Rows.RowPosition(Position).Cellules.CellulePosition(1).Value & " " & Rows.RowPosition(Position).Cellules.CellulePosition(2).Value)
+            Dim ResultRows As Library.odsRows = Result.WorkSheets.WorkSheet("Result").Rows
+            For Position As Integer = 1 To ResultRows.Count
+                Cells.Add(New String() {ResultRows.RowPosition(Position).Cellules.CellulePosition(1).Value, ResultRows.RowPosition(Position).Cellules.CellulePosition(2).Value})
             Next
-            ' Each batch is written by its own worker on a copy of the template, then the copies
-            ' are put one after the other.
-            Xunit.Assert.Equal(New String() {"Estimate ", "01 Walls", "01.01 Brick wall", "End ", "Estimate ", "02 Roof", "End "}, Lines)
         End Using
         IO.Directory.Delete(Folder, True)
+        Return Cells
+    End Function
+
+    <Xunit.Fact>
+    Public Sub OdsGenerator_WritesEachLineOfTheEstimate_OnARowOfTheTemplate()
+        ' A template of this version: a title row, the row of an element (its code and title), a
+        ' last row; and its parameters: version 3, the works of the estimate alone.
+        Dim Lines As List(Of String) = GenerateOds({"Estimate", "", "End"}, {"ElementStart;$A$2", "Code;$A$2", "Title;$B$2"}, -1,
+                                                   New MemoryTable("01;Title=Walls", "01.01;Title=Brick wall", "02;Title=Roof")).ConvertAll(Function(Cells) Cells(0) & " " & Cells(1))
+        ' Each batch is written by its own worker on a copy of the template, then the copies
+        ' are put one after the other.
+        Xunit.Assert.Equal(New String() {"Estimate ", "01 Walls", "01.01 Brick wall", "End ", "Estimate ", "02 Roof", "End "}, Lines)
     End Sub
 
     ''' <summary>Reads a PDF form's mapping on a thread of its own; what it gives (the mapping or its error) goes in Job(1).</summary>
@@ -585,65 +603,13 @@ Public Class SaleEstimatesJobsTests
 
     <Xunit.Fact>
     Public Sub OdsGenerator_WritesUnderEachWork_TheRateOfItsVAT()
-        Const Ns As String = "xmlns:office=""urn:oasis:names:tc:opendocument:xmlns:office:1.0"" xmlns:style=""urn:oasis:names:tc:opendocument:xmlns:style:1.0"" xmlns:text=""urn:oasis:names:tc:opendocument:xmlns:text:1.0"" xmlns:table=""urn:oasis:names:tc:opendocument:xmlns:table:1.0"""
-        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "SaleEstimatesJobsTests_" & Guid.NewGuid.ToString("N"))
-        IO.Directory.CreateDirectory(Folder)
         ' A template of this version: the row of an element (its code and title), under it the row
         ' of its VAT (its rate), a last row; its parameters: the works of the estimate, then the VAT.
-        Dim TemplateFile As String = IO.Path.Combine(Folder, "Model.ods")
-        Using Zip As New Ionic.Zip.ZipFile
-            Zip.AddEntry("mimetype", "application/vnd.oasis.opendocument.spreadsheet").CompressionMethod = Ionic.Zip.CompressionMethod.None
-            Zip.AddEntry("content.xml", "<office:document-content " & Ns & "><office:body><office:spreadsheet>" &
-                "<table:table table:name=""Template""><table:table-column table:number-columns-repeated=""2""/>" &
-                "<table:table-row><table:table-cell/><table:table-cell/></table:table-row>" &
-                "<table:table-row><table:table-cell office:value-type=""string""><text:p>VAT</text:p></table:table-cell><table:table-cell/></table:table-row>" &
-                "<table:table-row><table:table-cell office:value-type=""string""><text:p>End</text:p></table:table-cell><table:table-cell/></table:table-row></table:table>" &
-                "<table:table table:name=""Parameters""><table:table-column/><table:table-row><table:table-cell/></table:table-row></table:table>" &
-                "<table:named-expressions><table:named-range table:name=""ElementStart"" table:base-cell-address=""$Template.$A$1"" table:cell-range-address=""$Template.$A$1""/>" &
-                "<table:named-range table:name=""Code"" table:base-cell-address=""$Template.$A$1"" table:cell-range-address=""$Template.$A$1""/>" &
-                "<table:named-range table:name=""Title"" table:base-cell-address=""$Template.$B$1"" table:cell-range-address=""$Template.$B$1""/>" &
-                "<table:named-range table:name=""Table2_Rate"" table:base-cell-address=""$Template.$B$2"" table:cell-range-address=""$Template.$B$2""/>" &
-                "</table:named-expressions></office:spreadsheet></office:body></office:document-content>")
-            Zip.AddEntry("styles.xml", "<office:document-styles " & Ns & "><office:styles><style:style style:name=""Default"" style:family=""table-cell""/></office:styles></office:document-styles>")
-            Zip.Save(TemplateFile)
-        End Using
-        Using Template As New Library.odsDocument
-            Template.Initialize(TemplateFile)
-            With Template.WorkSheets.WorkSheet("Parameters")
-                For Each Parameter As Integer() In {({1, 3}), ({2, SaleEstimates.TableOfSaleEstimates.Name.EstimatedSpecifications}), ({3, SaleEstimates.TableOfSaleEstimates.Name.VAT}), ({4, -1}), ({23, -1}), ({24, 0})}
-                    .Cellule(Parameter(0), 2).SetValueFloat(Parameter(1))
-                Next
-                For Row As Integer = 7 To 20
-                    .Cellule(Row, 2).SetValueFloat(0)
-                Next
-            End With
-            Template.SaveAs(TemplateFile)
-        End Using
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SaleEstimates.SaleEstimates_Class.RegKey)
-            Key.SetValue("frmODS_Template", TemplateFile)
-        End Using
-
-        Dim OutputFile As String = IO.Path.Combine(Folder, "Estimate.ods")
         Dim Estimate As New MemoryTable("01;Title=Walls;Price_CodeVAT=1", "01.01;Title=Brick wall;Price_CodeVAT=1", "01.02;Title=Window;Price_CodeVAT=2")
-        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(Estimate, VATs:=New MemoryTable("1;Rate=20", "2;Rate=5.5")), Generator As New SaleEstimates.gn_ODS
-            Answering(Sub()
-                          Xunit.Assert.True(Generator.Initialize(Sale, OutputFile))
-                          Generator.Generate()
-                      End Sub)
-            Xunit.Assert.Empty(Messages)
-        End Using
-
-        Using Result As New Library.odsDocument
-            Result.Initialize(OutputFile)
-            Dim Rows As Library.odsRows = Result.WorkSheets.WorkSheet("Result").Rows
-            Dim Titles As New List(Of String)
-            For Position As Integer = 1 To Rows.Count
-                Titles.Add(Rows.RowPosition(Position).Cellules.CellulePosition(2).Value)
-            Next
-            ' Each work is followed by the rate of its own VAT.
-            Xunit.Assert.Equal(New String() {"Walls", "20", "Brick wall", "20", "Window", "5.5"}, Titles.Take(6))
-        End Using
-        IO.Directory.Delete(Folder, True)
+        Dim Titles As List(Of String) = GenerateOds({"", "VAT", "End"}, {"ElementStart;$A$1", "Code;$A$1", "Title;$B$1", "Table2_Rate;$B$2"}, SaleEstimates.TableOfSaleEstimates.Name.VAT,
+                                                    Estimate, New MemoryTable("1;Rate=20", "2;Rate=5.5")).ConvertAll(Function(Cells) Cells(1))
+        ' Each work is followed by the rate of its own VAT.
+        Xunit.Assert.Equal(New String() {"Walls", "20", "Brick wall", "20", "Window", "5.5"}, Titles.Take(6))
     End Sub
 
     <Xunit.Fact>
