@@ -31,9 +31,9 @@ Public Class VATs
       Using cmd As DbCommand = GetCommand("SELECT [Value] FROM [Parameters] WHERE [Id]='LayoutVAT' ORDER BY [Id];", mConnexion)
         ' Reset before reading, so a missing or empty value leaves a fresh default style.
         mLayout = New TableViewStyle.ViewStyle
-        Dim xxx As String = CStr(cmd.ExecuteScalar)
-        If xxx IsNot Nothing AndAlso xxx.Length > 0 Then
-          memLayout = System.Text.Encoding.UTF8.GetBytes(xxx)
+        Dim value As String = CStr(cmd.ExecuteScalar)
+        If value IsNot Nothing AndAlso value.Length > 0 Then
+          memLayout = System.Text.Encoding.UTF8.GetBytes(value)
           mLayout.Open(memLayout)
         End If
       End Using
@@ -52,15 +52,15 @@ Public Class VATs
         Dim newMemLayout() As Byte = {}
         If value IsNot Nothing Then value.Save(newMemLayout)
 
-        Dim aaa As String = New String(System.Text.Encoding.UTF8.GetChars(newMemLayout))
-        Dim bbb As String = New String(System.Text.Encoding.UTF8.GetChars(memLayout))
+        Dim sNewLayout As String = New String(System.Text.Encoding.UTF8.GetChars(newMemLayout))
+        Dim sCurrentLayout As String = New String(System.Text.Encoding.UTF8.GetChars(memLayout))
 
 
         ' Comparing the serialized text skips the UPDATE when nothing changed.
-        If aaa.CompareTo(bbb) = 0 Then Exit Property
+        If sNewLayout.CompareTo(sCurrentLayout) = 0 Then Exit Property
 
         Using cmd As DbCommand = GetCommand("UPDATE [Parameters] SET [Value]=? WHERE [Id]='LayoutVAT';", mConnexion)
-          AddParameter(cmd, "Value", aaa)
+          AddParameter(cmd, "Value", sNewLayout)
           ' Zero rows means the LayoutVAT row is absent; it is never inserted here, so the set
           ' fails.
           If cmd.ExecuteNonQuery = 0 Then Throw New ExceptionTranslated(Translation.Message.RequestFailed)
