@@ -24,8 +24,8 @@ Public Class SpecificationExporter
     End Property
 
     Public Overrides Function GetParameters(ByVal Before As String) As String()
-        Dim AS0 As New List(Of String)
-        Return AS0.ToArray
+        Dim Params As New List(Of String)
+        Return Params.ToArray
     End Function
 
     Public Overrides Sub GetParameters(ByRef Into As System.Windows.Forms.TreeNode)
@@ -66,27 +66,27 @@ Public Class SpecificationExporter
         ' (Encoding.Unicode).
         Dim myWriter As StreamWriter = New StreamWriter(mOutputFileName, False, CType(IIf(mEncoding = 0, System.Text.Encoding.GetEncoding(1252), System.Text.Encoding.Unicode), Text.Encoding))
 
-        Dim AS1() As String = mSale.EstimatedSpecifications.Keys()
+        Dim Keys() As String = mSale.EstimatedSpecifications.Keys()
         Dim Qte As String
         Dim Prix As String
         Dim PrixTotal As String
         Dim Libelle As String
         Dim Unit As String
-        For i As Integer = 0 To AS1.Length - 1
+        For i As Integer = 0 To Keys.Length - 1
             ' With the selection option, codes absent from Selections are skipped.
-            If mSelectionOnly = True AndAlso mSale.EstimatedSpecifications.Selections.ContainsKey(AS1(i)) = False Then
+            If mSelectionOnly = True AndAlso mSale.EstimatedSpecifications.Selections.ContainsKey(Keys(i)) = False Then
                 Continue For
             End If
             ' Folder codes carry no line of their own and are skipped.
-            If IsFolder(AS1, AS1(i), mSale.EstimatedSpecifications.CodeDelimitation) = True Then
+            If IsFolder(Keys, Keys(i), mSale.EstimatedSpecifications.CodeDelimitation) = True Then
                 Continue For
             End If
-            Libelle = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Title"))
-            Qte = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Quantity_Total"))
-            Unit = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Unit"))
-            Prix = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Price_UnitTTC"))
-            PrixTotal = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Price_TotalTTC"))
-            Dim Ref As String = CStr(mSale.EstimatedSpecifications.GetStringValue(AS1(i), "Reference"))
+            Libelle = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Title"))
+            Qte = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Quantity_Total"))
+            Unit = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Unit"))
+            Prix = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_UnitTTC"))
+            PrixTotal = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_TotalTTC"))
+            Dim Ref As String = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Reference"))
             ' Seven tab-separated fields per line: reference, title, quantity, unit, unit price,
             ' total price, and the reference again.
             myWriter.WriteLine(Ref & vbTab & Libelle & vbTab & Qte & vbTab & Unit & vbTab & Prix & vbTab & PrixTotal & vbTab & Ref)
