@@ -81,12 +81,12 @@ Public Class SpecificationExporter
             If IsFolder(Keys, Keys(i), mSale.EstimatedSpecifications.CodeDelimitation) = True Then
                 Continue For
             End If
-            Libelle = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Title"))
-            Qte = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Quantity_Total"))
-            Unit = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Unit"))
-            Prix = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_UnitTTC"))
-            PrixTotal = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_TotalTTC"))
-            Dim Ref As String = CStr(mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Reference"))
+            Libelle = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Title")
+            Qte = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Quantity_Total")
+            Unit = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Unit")
+            Prix = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_UnitTTC")
+            PrixTotal = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Price_TotalTTC")
+            Dim Ref As String = mSale.EstimatedSpecifications.GetStringValue(Keys(i), "Reference")
             ' Seven tab-separated fields per line: reference, title, quantity, unit, unit price,
             ' total price, and the reference again.
             myWriter.WriteLine(Ref & vbTab & Libelle & vbTab & Qte & vbTab & Unit & vbTab & Prix & vbTab & PrixTotal & vbTab & Ref)

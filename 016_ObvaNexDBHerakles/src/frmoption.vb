@@ -24,7 +24,7 @@ Public Class frmOption
         ' is cancelled and OK disabled again.
         If DialogResult = Windows.Forms.DialogResult.OK Then
             Try
-                mDefinitionLibrary.SetParameters(CStr(txtFile.Text))
+                mDefinitionLibrary.SetParameters(txtFile.Text)
                 mDefinitionLibrary.SetConnexion()
                 If mDefinitionLibrary.Connexion(0) Is Nothing OrElse mDefinitionLibrary.Connexion(0).State <> Data.ConnectionState.Open Then
                     ' Thrown only to route a missing or closed connection into the same error
