@@ -133,7 +133,7 @@ Public Class DefinePlugin
 
     Public ReadOnly Property Name() As String Implements IDefinePluginLibrary.Name
         Get
-            Dim TempName As String = Translator.Translate(52706)
+            Dim TempName As String = Translator.Translate(Translation.Message.Default_plugin_name)
 
             If TempName.Length = 0 Then
                 MsgBox("str.dll invalid.")

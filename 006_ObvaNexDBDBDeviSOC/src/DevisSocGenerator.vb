@@ -66,7 +66,7 @@ Public Class DevisSocGenerator
         ' An existing file is deleted only after the user confirms; Cancel ends the export with
         ' nothing written.
         If System.IO.File.Exists(mOutputFileName) Then
-            If MsgBox(Translator.Translate(CType(45915, Translation.Message), mOutputFileName), MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
+            If MsgBox(Translator.Translate(Translation.Message.Existing_file__0__Do_you_really_want_to_overload_it, mOutputFileName), MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
                 Exit Sub
             Else
                 System.IO.File.Delete(mOutputFileName)

@@ -10,7 +10,7 @@ Partial Friend Class frmInterface
     Private Sub mnuDimensionRemove_Click(sender As Object, e As EventArgs) Handles mnuDimensionRemove.Click
         Cursor = Cursors.WaitCursor
         Try
-            If MsgBox(Translator.Translate(52337), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            If MsgBox(Translator.Translate(Message.ConfirmDelete), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim Index As Integer = 0
                 Dim Dimensions As List(Of String) = MakeListRemove(cvDimensions)
                 ' The position of the current node is read before removing, so afterwards the
@@ -196,7 +196,7 @@ Partial Friend Class frmInterface
     Private Sub mnuBuildingContractRemove_Click(sender As Object, e As EventArgs) Handles mnuBuildingContractRemove.Click
         Cursor = Cursors.WaitCursor
         Try
-            If MsgBox(Translator.Translate(52337), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            If MsgBox(Translator.Translate(Message.ConfirmDelete), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim Index As Integer = 0
                 Dim BuildingContractCodes As List(Of String) = MakeListRemove(cvBuildingContract)
                 ' Same placement rule as for dimensions: the index is taken before Remove and then
@@ -310,7 +310,7 @@ Partial Friend Class frmInterface
     Private Sub mnuVATSRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVATSRemove.Click
         Cursor = Cursors.WaitCursor
         Try
-            If MsgBox(Translator.Translate(52337), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            If MsgBox(Translator.Translate(Message.ConfirmDelete), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim Index As Integer = 0
                 Dim VATSCodes As String()
                 ' With nothing multi-selected, only the current node is removed. Otherwise only

@@ -10,12 +10,12 @@ Public Class Article_Contractors_Links
 
     Public Sub New(ByRef Parent As ArticleDefinition)
 
-        If Parent Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "Parent")
+        If Parent Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "Parent")
 
         ' The table is taken from the owner rather than created here, so Dispose only drops the
         ' reference and never closes it.
         Me.sData = Parent.Parent.sDataContractorsLink
-        If Me.sData Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "Library")
+        If Me.sData Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "Library")
 
         Me.mParent = Parent
     End Sub
@@ -60,14 +60,14 @@ Public Class Article_Contractors_Links
         ' Ajoute une cotation
 
         ' Vérifie que l'on a les droits de modification
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
 
         ' Vérifie les données
-        If NewLink Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "NewLink")
-        If Me.mParent.Parent.IndexOf(NewLink.Code) < 0 Then Throw New Library.ExceptionTranslated(CType(52347, Library.Translation.Message), NewLink.Code)
-        If Me.mParent.Parent.Parent.Contractors.IndexOf(NewLink.CodeContractor) < 0 Then Throw New Library.ExceptionTranslated(CType(52347, Library.Translation.Message), NewLink.CodeContractor)
+        If NewLink Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "NewLink")
+        If Me.mParent.Parent.IndexOf(NewLink.Code) < 0 Then Throw New Library.ExceptionTranslated(Library.Translation.Message.CodeNotFound, NewLink.Code)
+        If Me.mParent.Parent.Parent.Contractors.IndexOf(NewLink.CodeContractor) < 0 Then Throw New Library.ExceptionTranslated(Library.Translation.Message.CodeNotFound, NewLink.CodeContractor)
         ' A contractor may quote a given article only once.
-        If Me.IndexOf(NewLink.CodeContractor) >= 0 Then Throw New Library.ExceptionTranslated(CType(52304, Library.Translation.Message), NewLink.CodeContractor, NewLink.Code)
+        If Me.IndexOf(NewLink.CodeContractor) >= 0 Then Throw New Library.ExceptionTranslated(Library.Translation.Message.AlreadyExist, NewLink.CodeContractor, NewLink.Code)
 
         ' Déselectionne le sélectionné précedent
         If NewLink.Selected Then
@@ -97,7 +97,7 @@ Public Class Article_Contractors_Links
 
     Public Sub RemoveAll()
         'Supprime toutes les cotations d'un Article
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         ' Removes every quote of this article, then reruns the price setter whether or not one of
         ' them was selected.
         sData.Remove(New String() {Me.mParent.Code})
@@ -115,9 +115,9 @@ Public Class Article_Contractors_Links
         Me.Remove(Link, True)
     End Sub
     Friend Sub Remove(ByVal Link As Article_Contractors_Link, ByVal UpdateParentIfSelected As Boolean)
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
 
-        If Link Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "Link")
+        If Link Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "Link")
         Me.sData.Remove(New Library.KeyDefinition2(Link.Code, Link.CodeContractor))
         ' The refresh depends on Selected of the object passed in, not on the stored row.
         If Link.Selected And UpdateParentIfSelected Then
@@ -131,12 +131,12 @@ Public Class Article_Contractors_Links
 
     Friend Sub Update(ByVal CodeContractor As String, ByRef Values As Library.ValuesDefinition)
         ' Met à jour une cotation
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         Me.sData.Update(Me.mParent.Code, CodeContractor, Values)
     End Sub
 
     Friend Sub Update(ByVal CodeContractor As String, ByVal NamOfColumn As String, ByVal Value As Object)
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         Me.sData.Update(Me.mParent.Code, CodeContractor, NamOfColumn, Value)
     End Sub
 
@@ -144,7 +144,7 @@ Public Class Article_Contractors_Links
     ''' Applies to every row matching Condition, which is not limited to this article.
     ''' </summary>
     Friend Sub Updates(ByRef Condition As Library.FiltersDefinition, ByRef Values As Library.ValuesDefinition)
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         Me.sData.Updates(Condition, Values)
     End Sub
 

@@ -9,8 +9,8 @@ Public Class Client_Civilities
     ''' List of customer salutations. The name is the row key and the first column holds its text.
     ''' </summary>
     Public Sub New(ByRef Parent As GeneralitiesDefinition, ByRef Data As Library.ITable1)
-        If Parent Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "Parent")
-        If Data Is Nothing Then Throw New Library.ExceptionTranslated(CType(52308, Library.Translation.Message), "Data")
+        If Parent Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "Parent")
+        If Data Is Nothing Then Throw New Library.ExceptionTranslated(Library.Translation.Message.Parameter_0_cannot_be_Null, "Data")
 
         Me.mParent = Parent
         Me.sData = Data
@@ -82,9 +82,9 @@ Public Class Client_Civilities
 
     Public Sub Add(ByVal Name As String)
         ' Ajoute une civilité
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         ' Empty names are rejected here; duplicate names are left to the table.
-        If Name Is Nothing OrElse Name.Length = 0 Then Throw New Library.ExceptionTranslated(CType(52101, Library.Translation.Message), "Name")
+        If Name Is Nothing OrElse Name.Length = 0 Then Throw New Library.ExceptionTranslated(Library.Translation.Message.F52101_ValueNotDefined, "Name")
 
         Me.sData.Add(Name, Nothing)
     End Sub
@@ -95,11 +95,11 @@ Public Class Client_Civilities
 
     Public Sub Remove(ByVal Name As String)
         ' Supprime une civilité
-        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If Me.sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         Dim k As String() = Me.sData.Keys
         ' Throws when the list is empty, before any removal. It does not check that Name is
         ' present.
-        If k Is Nothing OrElse k.Length = 0 Then Throw New Library.ExceptionTranslated(CType(52350, Library.Translation.Message))
+        If k Is Nothing OrElse k.Length = 0 Then Throw New Library.ExceptionTranslated(Library.Translation.Message.NoCode)
 
         Me.sData.Remove(New String() {Name})
     End Sub
@@ -107,7 +107,7 @@ Public Class Client_Civilities
 #End Region
 #Region " methodes "
     Friend Sub Rename(ByVal Name As String, ByVal ToName As String)
-        If sData.ReadOnly Then Throw New Library.ExceptionTranslated(CType(52346, Library.Translation.Message))
+        If sData.ReadOnly Then Throw New Library.ExceptionTranslated(Library.Translation.Message.TableIsReadOnly)
         ' Writes ToName into the first column of the row keyed by Name; ToName is not checked.
         Me.sData.Update(Name, Me.sData.Columns(0).Name, ToName)
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class SaleInterface
             ' as one step.
             mSaleEstimates.Undo.AddGroupe(GeneralsMat.Translator.Translate(CType(52682, Library.Translation.Message)))
             'copy Node
-            Using p As New Library.Progress2(GeneralsMat.Translator.Translate(CType(52002, Library.Translation.Message)), True)
+            Using p As New Library.Progress2(GeneralsMat.Translator.Translate(Library.Translation.Message.Data), True)
                 Try
                     With mMaterials.Works
                         ' An empty SelectionsKey means a single node was dragged, and SelectedNode
@@ -259,7 +259,7 @@ Partial Public Class SaleInterface
         Cursor = Cursors.WaitCursor
         Try
             ' Nothing is recorded or removed unless the user answers Yes.
-            If (MsgBox(GeneralsMat.Translator.Translate(CType(52337, Library.Translation.Message)), MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then
+            If (MsgBox(GeneralsMat.Translator.Translate(Library.Translation.Message.F52337_SureToRemove), MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then
                 ' The position is taken before removal so the selection can move to the article
                 ' that takes its place.
                 Dim idx As Integer = mSaleEstimates.Articles.IndexOf(cvArticles.SelectedNode)
@@ -385,7 +385,7 @@ Partial Public Class SaleInterface
         If (Not dad Is Nothing AndAlso e.AllowedEffect = DragDropEffects.Copy AndAlso dad.Source = mMaterials.Version.Major & "-Materials.Articles") Then
             mSaleEstimates.Undo.AddGroupe(GeneralsMat.Translator.Translate(CType(52683, Library.Translation.Message)))
             'copy Node
-            Using p As New Library.Progress2(GeneralsMat.Translator.Translate(CType(52003, Library.Translation.Message)), True)
+            Using p As New Library.Progress2(GeneralsMat.Translator.Translate(Library.Translation.Message.Articles), True)
                 Try
                     If (dad.SelectionsKey.Length = 0) Then
                         'Copy Actif Node

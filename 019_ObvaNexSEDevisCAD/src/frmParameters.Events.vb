@@ -49,10 +49,10 @@ Partial Friend Class frmParameters
                     ' Each update's Worker is queued in this order under the progress dialog.
                     ' Nothing runs until ShowDialog below.
                     dl.Add(tsE.Worker, Translator.Translate(52016))
-                    dl.Add(tsA.Worker, Translator.Translate(52003))
-                    dl.Add(tsB.Worker, Translator.Translate(52004))
-                    dl.Add(tsS.Worker, Translator.Translate(52005))
-                    dl.Add(tsC.Worker, Translator.Translate(52006))
+                    dl.Add(tsA.Worker, Translator.Translate(Translation.Message.Articles))
+                    dl.Add(tsB.Worker, Translator.Translate(Translation.Message.BuildingContract))
+                    dl.Add(tsS.Worker, Translator.Translate(Translation.Message.TechnicalSpecifications))
+                    dl.Add(tsC.Worker, Translator.Translate(Translation.Message.Contractors))
                     dl.Add(tsQ.Worker, Translator.Translate(52014))
                     dl.Add(tsL.Worker, Translator.Translate(52015))
                     dl.Add(tsU.Worker, Translator.Translate(52024))
@@ -170,7 +170,7 @@ Partial Friend Class frmParameters
     Private Sub mnuVATSRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVATSRemove.Click
         Me.Cursor = Cursors.WaitCursor
         Try
-            Dim Response As MsgBoxResult = MsgBox(Translator.Translate(52337), MsgBoxStyle.YesNo)
+            Dim Response As MsgBoxResult = MsgBox(Translator.Translate(Translation.Message.ConfirmDelete), MsgBoxStyle.YesNo)
             If Response = MsgBoxResult.Yes Then
                 ' At least one VAT must always remain, so removal is refused when fewer than two
                 ' exist.
@@ -285,7 +285,7 @@ Partial Friend Class frmParameters
         Me.Cursor = Cursors.WaitCursor
         Try
 
-            Dim Response As MsgBoxResult = MsgBox(Translator.Translate(52337), MsgBoxStyle.YesNo)
+            Dim Response As MsgBoxResult = MsgBox(Translator.Translate(Translation.Message.ConfirmDelete), MsgBoxStyle.YesNo)
             If Response = MsgBoxResult.Yes Then
                 Dim cLib As ControlToView = gdDetails.GetTreeUserParameters
                 ' The position is captured before removal so the same place can be reselected
