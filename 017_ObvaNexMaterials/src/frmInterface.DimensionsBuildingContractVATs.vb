@@ -63,7 +63,7 @@ Partial Friend Class frmInterface
                 Using uniteInfo As UnitDefinition = mMaterials.Dimensions.Units(Code)
                     If uniteInfo Is Nothing Then Return
                     Using fUnit As New frmUnit(Parent, ObvaNex.Library.frmIProperty.enMode.Modify)
-                        fUnit.Text &= " - " & Translator.Translate(52364)
+                        fUnit.Text &= " - " & Translator.Translate(Message.F52364_Modify)
                         If FindIfInSelection Then
                             If cvDimensions.Selections.Count > 0 Then
                                 fUnit.Text &= " (" & cvDimensions.Selections.Count & ")"
@@ -89,7 +89,7 @@ Partial Friend Class frmInterface
                 Using cotationInfo As DimensionDefinition = mMaterials.Dimensions(Code)
                     If cotationInfo Is Nothing Then Return
                     Using fDimension As New frmDimension(Parent, ObvaNex.Library.frmIProperty.enMode.Modify)
-                        fDimension.Text &= " - " & Translator.Translate(52364)
+                        fDimension.Text &= " - " & Translator.Translate(Message.F52364_Modify)
                         If FindIfInSelection Then
                             If cvDimensions.Selections.Count > 0 Then
                                 fDimension.Text &= " (" & cvDimensions.Selections.Count & ")"
@@ -243,7 +243,7 @@ Partial Friend Class frmInterface
                 ' An unknown code returns quietly without opening a dialog.
                 If BuildingContractInfo Is Nothing Then Return
                 Using Form As New frmBuildingContract(Parent, ObvaNex.Library.frmIProperty.enMode.Modify, BuildingContractInfo.IsFolder)
-                    Form.Text &= " - " & Translator.Translate(52364)
+                    Form.Text &= " - " & Translator.Translate(Message.F52364_Modify)
                     If FindIfInSelection Then
                         If Me.cvBuildingContract.Selections.Count > 0 Then
                             Form.Text &= " (" & Me.cvBuildingContract.Selections.Count & ")"
@@ -352,7 +352,7 @@ Partial Friend Class frmInterface
             Using VATInfo As VATDefinition = mMaterials.VATs(Code)
                 If VATInfo Is Nothing Then Return
                 Using fForm As New frmVAT(Parent, ObvaNex.Library.frmIProperty.enMode.Modify)
-                    fForm.Text &= " - " & Translator.Translate(52364)
+                    fForm.Text &= " - " & Translator.Translate(Message.F52364_Modify)
                     If FindIfInSelection Then
                         If cvVATS.Selections.Count > 0 Then
                             fForm.Text &= " (" & cvVATS.Selections.Count & ")"

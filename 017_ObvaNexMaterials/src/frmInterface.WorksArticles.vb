@@ -344,7 +344,7 @@ Partial Friend Class frmInterface
             Using myWork As WorkDefinition = mMaterials.Works(Code)
                 If myWork Is Nothing Then Exit Sub
                 Using frmF As New frmWork(Parent, Library.frmIProperty.enMode.Modify, myWork.IsFolder)
-                    frmF.Text = frmF.Text & " - " & GeneralsMat.Translator.Translate(Library.Translation.Message.ModifyMultiplesFailed)
+                    frmF.Text = frmF.Text & " - " & GeneralsMat.Translator.Translate(Library.Translation.Message.F52364_Modify)
                     ' With FindIfInSelection set and a non-empty selection, the dialog opens in
                     ' multi-entry mode: the title shows the count and the options are shown.
                     ' Otherwise only this work is edited.

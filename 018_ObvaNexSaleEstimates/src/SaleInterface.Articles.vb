@@ -347,7 +347,7 @@ Partial Public Class SaleInterface
                 ' For an unknown code this returns at once, and the other views are not refreshed.
                 If (i Is Nothing) Then Exit Sub
                 Using frm As New frmArticle(mSaleEstimates, Library.frmIProperty.enMode.Modify, i.IsFolder)
-                    frm.Text &= " - " & GeneralsMat.Translator.Translate(CType(52364, Library.Translation.Message))
+                    frm.Text &= " - " & GeneralsMat.Translator.Translate(Library.Translation.Message.F52364_Modify)
                     ' When asked and a selection exists, the title shows the selection count and
                     ' the form gets its selection option. Otherwise only this article is edited.
                     If (FindIfInSelection) Then

@@ -216,7 +216,7 @@ Partial Friend Class frmParameters
                 ' An unknown code shows nothing.
                 If mElement Is Nothing Then Exit Sub
                 Using frm As New frmVAT(mSale, frmIProperty.enMode.Show)
-                    frm.Text &= " - " & Translator.Translate(52364)
+                    frm.Text &= " - " & Translator.Translate(Translation.Message.F52364_Modify)
                     If FindIfInSelection Then
                         ' With a multi-selection, the form edits all selected VATs, shows its
                         ' option panel and puts the count in the title, e.g. " (3)".

@@ -484,7 +484,6 @@ Partial Public Class Translation
         F52364_Modify = 52364
         CaCommonWordsProperties = 52364
         mlngModifier = 52364
-        ModifyMultiplesFailed = 52364
         msMod_RenameSelection = 52364
         LibraryMessage52366 = 52366
         I52370L = 52370
