@@ -433,7 +433,7 @@ Partial Public Class SaleInterface
             If cMenuItem.DropDownItems.Count <> 0 Then Exit Sub
             ' Entries that own a submenu are only containers and return before this line. Leaf
             ' entries send WM_COMMAND with the view Id as wParam and zero as lParam.
-            SendMessageToFrame(WM_COMMAND, CInt(cMenuItem.Tag), CType(0, System.IntPtr))
+            SendMessageToFrame(WM_COMMAND, CInt(cMenuItem.Tag), IntPtr.Zero)
         Catch ex As Exception
             SendMessageBox(mSaleEstimates, MsgBoxStyle.Exclamation, ex)
         End Try
@@ -453,7 +453,7 @@ Partial Public Class SaleInterface
             If cMenuItem.DropDownItems.Count <> 0 Then Exit Sub
             ' This message number differs from the one in Menu_SendShowView, so the frame can tell
             ' a select-into pick from a show-view pick carrying the same Id in wParam.
-            SendMessageToFrame(1527, CInt(cMenuItem.Tag), CType(0, IntPtr))
+            SendMessageToFrame(1527, CInt(cMenuItem.Tag), IntPtr.Zero)
         Catch ex As Exception
             SendMessageBox(mSaleEstimates, MsgBoxStyle.Exclamation, ex)
         End Try
