@@ -339,6 +339,21 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     <Xunit.Fact>
+    Public Sub GeneratorSale_WritesTheLocations_OfAProjectWithoutQuantities()
+        Dim Locations As New MemoryTable
+        Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls")), Generator As New SaleEstimates.GeneratorSale
+            SetField(Sale, "mLocations", New SaleEstimates.LocationsDefinition(Sale, Locations))
+            Generator.Initialize(Sale, ".", ".")
+            ' The project has no table of quantities (its plug-in gives none): only the location step runs.
+            SetField(Sale, "mQuantitative", Nothing)
+            Generator.Locations.Add("L1")
+            Answering(Sub() Xunit.Assert.True(Generator.GenerateSales))
+            Xunit.Assert.Empty(Messages)
+            Xunit.Assert.Equal(New String() {"L1"}, Locations.Keys)
+        End Using
+    End Sub
+
+    <Xunit.Fact>
     Public Sub NewQuantity_NotCalculated_KeepsTheFormulaTyped()
         Dim Quantitative As New MemoryTable("A;Calculate=True;Formula=2*3;Unit=m2")
         Using Sale As SaleEstimates.SaleEstimates_Class = NewSale(New MemoryTable("01;Title=Walls"), Quantitative)

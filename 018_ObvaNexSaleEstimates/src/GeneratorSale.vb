@@ -529,8 +529,8 @@ Public Class GeneratorSale
         taskQuantitaive.Clear()
         If TaskLocations IsNot Nothing Then TaskLocations.Dispose()
       End Using
-      Sales.Locations.RefreshControlView()
-      Sales.Quantitative.RefreshControlView()
+      If CalculateLocations Then Sales.Locations.RefreshControlView()
+      If CalculateQuantitative Then Sales.Quantitative.RefreshControlView()
     End If
 
     If NoError Then
