@@ -139,7 +139,7 @@ Friend Class RPFolderA : Inherits RPItemA
         Next
 
         'Update prices
-        Using mValues As New ValuesDefinition(Estimate.sData.Columns)
+        Using mValues As New ValuesDefinition(Articles.sData.Columns)
             ' Unit is written only when the stored value differs from UnitFolder.
             If UnitFolder <> Articles.sData.Rows(Code, "Unit") Then mValues.Add("Unit", UnitFolder)
             mValues.Add("Price_Purchase", Price)
