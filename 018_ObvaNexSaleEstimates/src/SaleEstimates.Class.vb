@@ -537,6 +537,7 @@ Public Class SaleEstimates_Class
           If TTechnicalSpecifications IsNot Nothing Then TTechnicalSpecifications.Join()
           If TVATs IsNot Nothing Then TVATs.Join()
           If TContractors IsNot Nothing Then TContractors.Join()
+          If TUserParameters IsNot Nothing Then TUserParameters.Join()
           If TEstimatedSpecifications IsNot Nothing Then TEstimatedSpecifications.Join()
         End If
 
@@ -781,6 +782,7 @@ Public Class SaleEstimates_Class
           If TTechnicalSpecifications IsNot Nothing Then TTechnicalSpecifications.Join()
           If TVATs IsNot Nothing Then TVATs.Join()
           If TContractors IsNot Nothing Then TContractors.Join()
+          If TUserParameters IsNot Nothing Then TUserParameters.Join()
           If TBatch IsNot Nothing Then TBatch.Join()
           If TBatchAllocation IsNot Nothing Then TBatchAllocation.Join()
           If TChargesFromTotalCost IsNot Nothing Then TChargesFromTotalCost.Join()
