@@ -628,6 +628,20 @@ Public Class SaleEstimatesJobsTests
     End Sub
 
     <Xunit.Fact>
+    Public Sub OdsGenerator_BatchesByVAT_FormatEachCodeAtTheFormatOfItsOwn()
+        ' The batches of the project by VAT, as the ODS generator reads them: the batch codes of two
+        ' digits a level, the VAT codes of no format.
+        Dim Batch As New MemoryLink("CodeVAT", "1;1;Total=10")
+        Batch.CodeFormat = "00.00"
+        Dim DataBatchType As Type = GetType(SaleEstimates.SaleEstimates_Class).Assembly.GetType("ObvaNex.SaleEstimates.gn_DataBatch")
+        Using DataBatch As IDisposable = CType(Activator.CreateInstance(DataBatchType, True), IDisposable)
+            DataBatchType.GetMethod("Initializes", {GetType(Library.ITable2).MakeByRefType, GetType(Library.ITable1).MakeByRefType, GetType(Boolean)}).Invoke(DataBatch, New Object() {Batch, New MemoryTable("1;Rate=20"), True})
+            Xunit.Assert.Equal("01.02", CType(DataBatch, Library.ITable).GetFormatedCode("1.2"))
+            Xunit.Assert.Equal("1", CType(DataBatch, Library.ITable2).GetFormatedCode2("1"))
+        End Using
+    End Sub
+
+    <Xunit.Fact>
     Public Sub Units_Remove_TakesTheUnitAway_AndGivesItsWorksTheUnitNamed()
         Dim Estimate As New MemoryTable("01;Title=Walls", "01.01;Title=Tiling;Unit=cm2")
         Dim Dimensions As New MemoryTable("SURF;Title=Surface;Unit=m2", "SURF.M2;Unit=m2", "SURF.CM2;Unit=cm2")

@@ -187,7 +187,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
     End Property
 
     Private Function GetFormatedCode(ByVal Code As String) As String Implements ITable.GetFormatedCode
-        Return Generals.MakeFormatCode(Code, CType(Me, ITable1))
+        Return Generals.MakeFormatCode(Code, CType(Me, ITable))
     End Function
 
     Public ReadOnly Property CodeFormat2() As String Implements ITable2.CodeFormat2
@@ -197,7 +197,7 @@ Friend Class gn_DataBatch : Implements IDisposable : Implements ITable2
     End Property
 
     Private Function GetFormatedCode2(ByVal Code2 As String) As String Implements ITable2.GetFormatedCode2
-        Return Generals.MakeFormatCode(Code2, CType(Me, ITable1))
+        Return Generals.MakeFormatCode(Code2, CodeDelimitation2, CodeFormat2, AutoResizeCodeFormat2)
     End Function
 
     Public ReadOnly Property Columns() As Columns Implements ITable.Columns
