@@ -118,11 +118,16 @@ Public Class PluginsBTests
             "code format:%.2i.%.3i",
             "",
             "1|Masonry||0.0|u|1.00|;;|||",
+            "1.2|Too few fields|;;|||",
             "1.1|Brick wall||45.5|deg|1.00|;;A wall of",
-            "bricks|||BW1"}, vbCrLf), Text.Encoding.GetEncoding(1252))
+            "bricks|||BW1",
+            "1.4|Too few fields|;;|||",
+            "1.3|Slab||10.0|u|1.00|;;|||SL1"}, vbCrLf), Text.Encoding.GetEncoding(1252))
 
         With OpenCatalogue("ArchiTECH.PC LIS", FileName)
-            Xunit.Assert.Equal(New String() {"01", "01.001"}, .Works.Keys)
+            ' A record with too few fields is dropped, and the records after it are still read.
+            Xunit.Assert.Equal(New String() {"01", "01.001", "01.003"}, .Works.Keys)
+            Xunit.Assert.Equal("SL1", .Works.GetStringValue("01.003", "Reference"))
             Xunit.Assert.Equal("Brick wall", .Works.GetStringValue("01.001", "Title"))
             Xunit.Assert.Equal("BW1", .Works.GetStringValue("01.001", "Reference"))
             Xunit.Assert.Equal(45.5, .Works.GetDoubleValue("01.001", "Price_Unit"))

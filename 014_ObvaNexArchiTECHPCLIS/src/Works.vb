@@ -147,12 +147,13 @@ Public Class Works
 
             ' A record can span several lines, since its description may hold line breaks. Lines
             ' are joined with line breaks until ExtractValues accepts the text, and only then is
-            ' the buffer cleared.
+            ' the buffer cleared. A line that opens a record (six fields before "|;") ends a
+            ' buffer that never parsed: that text is dropped and the buffer starts at this line.
             Do While Not StreamFile.EndOfStream
-                If StrTmp <> "" Then
+                If StrTmp <> "" AndAlso Not (New_Step.Contains("|;") AndAlso Split(Split(New_Step, "|;")(0), "|").Length >= 6) Then
                     StrTmp &= vbNewLine & New_Step
                 Else
-                    StrTmp &= New_Step
+                    StrTmp = New_Step
                 End If
 
                 If Me.ExtractValues(StrTmp, myRow) Then
@@ -164,10 +165,10 @@ Public Class Works
 
             ' The loop reads one line ahead, so the last line read has not been processed yet and
             ' is handled here.
-            If StrTmp <> "" Then
+            If StrTmp <> "" AndAlso Not (New_Step.Contains("|;") AndAlso Split(Split(New_Step, "|;")(0), "|").Length >= 6) Then
                 StrTmp &= vbNewLine & New_Step
             Else
-                StrTmp &= New_Step
+                StrTmp = New_Step
             End If
 
             If Me.ExtractValues(StrTmp, myRow) Then
