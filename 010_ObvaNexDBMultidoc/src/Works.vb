@@ -295,8 +295,9 @@ Public Class Works
 			dr = Command.ExecuteReader
 			Using dr
 				While dr.Read()
-					' Only Ids above 1 are returned.
-					If dr(0) > 1 Then Res.Add(dr(0))
+					' Only Ids the key map holds are returned: KeysFromDB leaves out Ids not above 2
+					' and orphans.
+					If Me.mKeys2.ContainsId(dr(0)) Then Res.Add(dr(0))
 				End While
 			End Using
 		End Using
