@@ -411,8 +411,10 @@ Public Class Works
 			NewV.Id = Id
 			NewV.Key = Format( Position, "000" )
 			NewV.Show = Position
-			' This overload does not check for duplicates, so a repeated first-level position
-			' makes SortedDictionary throw.
+			' A repeated first-level position is advanced as in the overload above.
+			While Me.mValues.ContainsKey( NewV.Key )
+				NewV.Key = ObvaNex.Library.Generals.GetNextValeur( NewV.Key, True, False, False )
+			End While
 			Me.mValues.Add( NewV.Key, NewV )
 		End Sub
 
