@@ -234,10 +234,17 @@ Public Class Works_ancien
                     End If
                 Next
             ElseIf Filters(i).NameOfColumn = "Code" Then
-                ' A folder code filters on the family column. Any other code is cut to its last
+                ' A family folder code filters on the family column, and a sub-family folder code
+                ' "F.S" on both family and sub-family columns. Any other code is cut to its last
                 ' segment, e.g. "F.S.R12" becomes "R12".
                 If mFolders.ContainsKey(Filters(i).Value1) Then
-                    Filters(i).NameOfColumn = "FAMILLE"
+                    If Filters(i).Value1.Contains(mCodeDelimitation) Then
+                        Dim temp As String() = Split(Filters(i).Value1, mCodeDelimitation)
+                        Filters(i).SubFilter.Add(0, "FAMILLE", Filters(i).Operator, temp(0))
+                        Filters(i).SubFilter.Add(0, "SOUSFAMILLE", Filters(i).Operator, temp(1))
+                    Else
+                        Filters(i).NameOfColumn = "FAMILLE"
+                    End If
                 Else
                     Dim temp As String() = Split(Filters(i).Value1, mCodeDelimitation)
                     Dim t As String = temp(temp.Length - 1)
