@@ -194,6 +194,25 @@ Public Class PluginsBTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A filter of CODIAL's works on a unit of the suite is widened to the spellings of that unit
+    ''' stored in the database (the step GetKeys takes before its query): a row holds one spelling,
+    ''' so they are alternatives.
+    ''' </summary>
+    <Xunit.Fact>
+    Public Sub CodialWorksFilterOnAUnitMatchesEachSpellingStored()
+        Dim Works As New DB_CODIAL.Works
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim Units As SerializableDictionary(Of String, String) = GetType(DB_CODIAL.Works).GetField("mUnitConvertion", Flags).GetValue(Works)
+        Units.Add("M2", "m²")
+        Units.Add("m2", "m²")
+        Units.Add("ml", "m")
+        Dim Filters As New FiltersDefinition
+        Filters.Add("Unit", "m²")
+        GetType(DB_CODIAL.Works).GetMethod("UpdateCodeAndUnitInFilter", Flags).Invoke(Works, New Object() {Filters})
+        Xunit.Assert.Equal("([Unit]='m²' OR [Unit]='M2' OR [Unit]='m2')", Filters.ToSQL(TypeQuerySQL.Reader))
+    End Sub
+
     <Xunit.Fact>
     Public Sub DeviSocFileWhoseFirstLineHasNoCodeGivesTheWorksAfterIt()
         ' A description line with no code before any coded line has no work to describe.

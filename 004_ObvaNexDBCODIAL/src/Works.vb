@@ -174,8 +174,12 @@ Public Class Works : Inherits Library.Plugin_DB
 					For x As Integer = 0 To ValuesUnit.Length - 1
 						' Each database unit that maps to the filtered application unit adds a
 						' copy of the filter. The loop bound is fixed at entry, so added filters
-						' are not revisited.
-						If ValuesUnit(x) = Filters.Item(i).Value1 Then Filters.Add(Filters.Item(i).Condition, Filters.Item(i).NameOfColumn, Filters.Item(i).Operator, KeysUnit(x))
+						' are not revisited. An equal filter and its copies join with Or, since a
+						' row holds one unit.
+						If ValuesUnit(x) = Filters.Item(i).Value1 Then
+							If Filters.Item(i).Operator = Library.FilterOperator.Equal Then Filters.Item(i).Condition = Library.FilterCondition.Or
+							Filters.Add(Filters.Item(i).Condition, Filters.Item(i).NameOfColumn, Filters.Item(i).Operator, KeysUnit(x))
+						End If
 					Next
 				Case "Code"
 					' A non-folder code is reduced to its last segment, the stored phase name;

@@ -227,8 +227,10 @@ Public Class Works_ancien
             If Filters(i).NameOfColumn = "Unit" Then
                 For k As Integer = 0 To listOfUnit_Value.Length - 1
                     ' This is a reverse lookup. A filter on an application unit gains one extra
-                    ' filter for every catalogue unit that converts to it.
+                    ' filter for every catalogue unit that converts to it. An equal filter and
+                    ' its extra filters join with Or, since a row holds one unit.
                     If listOfUnit_Value(k) = Filters(i).Value1 Then
+                        If Filters(i).Operator = FilterOperator.Equal Then Filters(i).Condition = FilterCondition.Or
                         'Add filter with found unit (Ex. :  Unit = 'u')
                         Filters.Add(Filters(i).Condition, Filters(i).NameOfColumn, Filters(i).Operator, listOfUnit_Key(k))
                     End If

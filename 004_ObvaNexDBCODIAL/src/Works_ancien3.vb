@@ -649,8 +649,10 @@ Public Class Works_ancien3
                 For J As Integer = 0 To mValuesUnitConvert.Length - 1
                     ' A filter on a dimension unit gets a sibling filter, with the same
                     ' condition and operator, for every stored spelling that maps to it. For
-                    ' example, a filter on "m²" also matches rows stored as "M2".
+                    ' example, a filter on "m²" also matches rows stored as "M2": an equal
+                    ' filter and its siblings join with Or, since a row holds one spelling.
                     If mValuesUnitConvert(J) = Filters(i).Value1 Then
+                        If Filters(i).Operator = FilterOperator.Equal Then Filters(i).Condition = FilterCondition.Or
                         Filters.Add(Filters(i).Condition, Filters(i).NameOfColumn, Filters(i).Operator, mKeysUnitConvert(J))
                     End If
                 Next J

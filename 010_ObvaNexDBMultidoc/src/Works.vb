@@ -327,7 +327,9 @@ Public Class Works
 					If ValuesU(j) = Filters(i).Value1 Then
 						' Adds a filter for every database unit mapped to the filtered tool unit.
 						' The For bound was evaluated once, so the added filters are not revisited
-						' in this loop.
+						' in this loop. An equal filter and the added ones join with Or, since a row
+						' holds one unit.
+						If Filters(i).Operator = FilterOperator.Equal Then Filters(i).Condition = FilterCondition.Or
 						Filters.Add( Filters(i).Condition, Filters(i).NameOfColumn, Filters(i).Operator, KeysU(j) )
 					End If
 				Next
