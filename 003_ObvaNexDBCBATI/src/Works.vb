@@ -155,7 +155,9 @@ Public Class Works
         For ii As Integer = 0 To lValues.Length - 1
           If lValues(ii) = Filters.Item(i).Value1 Then
             ' Several source units can map to one application unit, so one filter is added for
-            ' each source unit that matches.
+            ' each source unit that matches. An equal filter and the added ones join with Or,
+            ' since a row holds one unit.
+            If Filters.Item(i).Operator = FilterOperator.Equal Then Filters.Item(i).Condition = FilterCondition.Or
             Filters.Add(Filters.Item(i).Condition, Filters.Item(i).NameOfColumn, Filters.Item(i).Operator, lKeys(ii))
           End If
         Next

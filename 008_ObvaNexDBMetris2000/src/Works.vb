@@ -179,9 +179,11 @@ Public Class Works
             If Filters(I).NameOfColumn = "Unit" Then
 
                 ' Several database units can map to one dimension unit, so one filter is added per
-                ' original unit. This relies on the key and value arrays sharing the same order.
+                ' original unit. This relies on the key and value arrays sharing the same order. An
+                ' equal filter and the added ones join with Or, since a row holds one unit.
                 For N As Integer = 0 To NewUnits.Length - 1
                     If NewUnits(N) = Filters(I).Value1 Then
+                        If Filters(I).Operator = FilterOperator.Equal Then Filters(I).Condition = FilterCondition.Or
                         Filters.Add(Filters(I).Condition, Filters(I).NameOfColumn, Filters(I).Operator, OriginalUnits(N))
                     End If
                 Next

@@ -260,8 +260,10 @@ Public Class Works
             If Filters.Item(i).NameOfColumn = "Unit" Then
                 For j As Integer = 0 To DimValues.Length - 1
                     ' Only the first raw unit that maps to the requested unit is added as an extra
-                    ' filter. Other raw units with the same mapping are not matched.
+                    ' filter. Other raw units with the same mapping are not matched. An equal
+                    ' filter and the extra one join with Or, since a row holds one unit.
                     If DimValues(j) = Filters.Item(i).Value1 Then
+                        If Filters.Item(i).Operator = FilterOperator.Equal Then Filters.Item(i).Condition = FilterCondition.Or
                         Filters.Add(Filters.Item(i).Condition, Filters.Item(i).NameOfColumn, Filters.Item(i).Operator, DimKeys(j))
                         Exit For
                     End If

@@ -129,6 +129,8 @@ Public Class Works
                 '============On cherche les unités====================
                 For j As Integer = 0 To ASo.Length - 1
                     If ASo(j) = Filters.Item(i).Value1 Then
+                        ' An equal filter and the added ones join with Or, since a row holds one unit.
+                        If Filters.Item(i).Operator = FilterOperator.Equal Then Filters.Item(i).Condition = FilterCondition.Or
                         Filters.Add(Filters.Item(i).Condition, Filters.Item(i).NameOfColumn, Filters.Item(i).Operator, ASi(j))
                     End If
                 Next
