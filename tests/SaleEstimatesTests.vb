@@ -91,4 +91,50 @@ Public Class SaleEstimatesTests
         Assert.Equal(New String() {"01", "01.03"}, Sale.BuildingContract.KeysComplet)
     End Sub
 
+    ''' <summary>The estimate of NewSale on the project plug-in (019) opened on no file, with the user parameters and building contract given.</summary>
+    Private Shared Function OpenedSale(ByVal UserParameters As MemoryTable, ByVal BuildingContract As MemoryTable) As SaleEstimates_Class
+        Dim Sale As SaleEstimates_Class = NewSale()
+        Dim Project As New SE_DevisCAD.DefinePluginProject
+        Project.SetReadOnly(True)
+        SetField(Sale, "mPlugin", New SaleEstimates.PluginDefine(Sale, Project))
+        SetField(Sale, "mUserParameters", New SaleEstimates.UserParameters(Sale, UserParameters))
+        SetField(Sale, "mBuildingContract", New SaleEstimates.BuildingContractDefinition(Sale, BuildingContract))
+        Return Sale
+    End Function
+
+    ''' <summary>The messages a job showed.</summary>
+    Private Shared ReadOnly Messages As New List(Of String)
+
+    ''' <summary>Runs Job; a message box it shows is kept and closed (a box waits for a click).</summary>
+    Private Shared Sub Answering(ByVal Job As Action)
+        Messages.Clear()
+        Dim OnIdle As EventHandler = Sub(s, e)
+                                         For Each Shown As Form In Application.OpenForms
+                                             If Not Shown.Modal OrElse Not Shown.Visible OrElse TypeOf Shown Is Progress2 Then Continue For
+                                             Messages.Add(Shown.Text)
+                                             Shown.Close()
+                                             Exit For
+                                         Next
+                                     End Sub
+        AddHandler Application.Idle, OnIdle
+        Try
+            Job()
+        Finally
+            RemoveHandler Application.Idle, OnIdle
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UserParameter_RenamedThenUndone_GetsItsCodeBack()
+        Dim Parameters As New MemoryTable("UserParameters", "01;Title=Site;TypeValue=0", "01.01;Title=Access;TypeValue=0")
+        Using Sale As SaleEstimates_Class = OpenedSale(Parameters, New MemoryTable("BuildingContract"))
+            GetType(SaleEstimates.Undo).GetMethod("AddGroupe", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Sale.Undo, New Object() {"Renaming"})
+            Sale.UserParameters.ChangeCode("01", "02")
+            Assert.Equal(New String() {"02", "02.01"}, Parameters.Keys)
+            Answering(Sub() Sale.Undo.Undo())
+            Assert.Equal(New String() {"01", "01.01"}, Parameters.Keys)
+            Assert.Equal("Access", Parameters.Rows("01.01", "Title"))
+        End Using
+    End Sub
+
 End Class

@@ -361,7 +361,7 @@ Public Class UserParameters
                     values.Add("Code", codesChanged(mKeys(I)))
                     ' One undo entry per renamed row, holding the new code and the old one, so the
                     ' rename can be reversed row by row.
-                    mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.UpdateCode, TableOfSaleEstimates.Name.Articles, codesChanged(mKeys(I)), "Code", mKeys(I)))
+                    mParent.Undo.AddRow(New UndoRow(UndoRow.TypeUndo.UpdateCode, TableOfSaleEstimates.Name.UserParameters, codesChanged(mKeys(I)), "Code", mKeys(I)))
                     sData.Updates(fils, values)
                 Finally
                     If Not values Is Nothing Then values.Dispose()
