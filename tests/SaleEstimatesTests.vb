@@ -137,4 +137,24 @@ Public Class SaleEstimatesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub BuildingContract_PastingACopy_IsRefused()
+        Dim Contract As New MemoryTable("BuildingContract", "01;Title=Masonry", "02;Title=Roofing")
+        Using Sale As SaleEstimates_Class = OpenedSale(New MemoryTable("UserParameters"), Contract), Editor As New SaleInterface
+            SetField(Editor, "mSaleEstimates", Sale)
+            Dim Tree As New Library.TreeView
+            Tree.Initialize(Contract, Nothing, Nothing, Nothing, New SelectionsDefinition(Contract))
+            Tree.Selections.Add("01")
+            Tree.SelectedNode = "02"
+            Editor.ToolChecked = TableOfSaleEstimates.Name.BuildingContract
+            SetField(Editor, "CutCopyAction", [Enum].ToObject(GetType(SaleInterface).GetField("CutCopyAction", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).FieldType, 1))
+            SetField(Editor, "CutCopyFrom", "01")
+            Dim Pasted As Boolean = True
+            Answering(Sub() Pasted = CBool(GetType(SaleInterface).GetMethod("PasteTreeView", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Editor, New Object() {Tree})))
+            Assert.False(Pasted)
+            Assert.Single(Messages)
+            Assert.Equal(New String() {"01", "02"}, Contract.Keys)
+        End Using
+    End Sub
+
 End Class

@@ -564,7 +564,9 @@ tryagain:
                         Next
                         cvArticles.Refresh()
                     Case TableOfSaleEstimates.Name.BuildingContract
-                        cvBuildingContract.Refresh()
+                        Dim ex1 As New ExceptionTranslated(Translation.Message.M52102_NoActionPossible)
+                        SendMessageBox(mSaleEstimates, MsgBoxStyle.Exclamation, ex1)
+                        Return False
                     Case TableOfSaleEstimates.Name.TechnicalSpecifications
                         For i = 0 To AllKeysSelected.Count - 1
                             mSaleEstimates.TechnicalSpecifications.DuplicateCode(CStr(AllKeysSelected(i)), AllKeysSelectedNEW(i))
