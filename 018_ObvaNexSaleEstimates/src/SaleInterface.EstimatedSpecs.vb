@@ -367,9 +367,9 @@ Partial Public Class SaleInterface
             ' An unknown code returns silently, and the dependent views are not refreshed in that
             ' case.
             If Obj Is Nothing Then Exit Sub
-            ' The dialog is built in the ReadOnly mode, and Obj.IsFolder chooses the folder
+            ' The dialog is built in the Modify mode, and Obj.IsFolder chooses the folder
             ' layout.
-            Using FrmEstimatedSpecification As New frmEstimatedSpecification(mSaleEstimates, Library.frmIProperty.enMode.ReadOnly, Obj.IsFolder)
+            Using FrmEstimatedSpecification As New frmEstimatedSpecification(mSaleEstimates, Library.frmIProperty.enMode.Modify, Obj.IsFolder)
                 FrmEstimatedSpecification.Text &= " - " & GeneralsMat.Translator.Translate(Library.Translation.Message.EstimatedSpecification)
                 ' Multi-line editing applies only when asked and when lines are selected. The
                 ' title then shows the selection count, and SetValues gets True.
