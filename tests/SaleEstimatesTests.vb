@@ -105,13 +105,14 @@ Public Class SaleEstimatesTests
     ''' <summary>The messages a job showed.</summary>
     Private Shared ReadOnly Messages As New List(Of String)
 
-    ''' <summary>Runs Job; a message box it shows is kept and closed (a box waits for a click).</summary>
-    Private Shared Sub Answering(ByVal Job As Action)
+    ''' <summary>Runs Job; a dialog it shows is handed to Answer, else kept and closed (a box waits for a click).</summary>
+    Private Shared Sub Answering(ByVal Job As Action, Optional ByVal Answer As Action(Of Form) = Nothing)
         Messages.Clear()
         Dim OnIdle As EventHandler = Sub(s, e)
                                          For Each Shown As Form In Application.OpenForms
                                              If Not Shown.Modal OrElse Not Shown.Visible OrElse TypeOf Shown Is Progress2 Then Continue For
                                              Messages.Add(Shown.Text)
+                                             If Answer IsNot Nothing Then Answer(Shown)
                                              Shown.Close()
                                              Exit For
                                          Next
@@ -155,6 +156,38 @@ Public Class SaleEstimatesTests
             Assert.Single(Messages)
             Assert.Equal(New String() {"01", "02"}, Contract.Keys)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClientCitiesEditor_OffersTheStatesOfTheClientsCountry()
+        Dim FileName As String = IO.Path.GetTempFileName()
+        Using Details As New GeneralitiesDetail
+            Dim Find As Func(Of String, ComboListItemsParams) = Function(Name) CType(Details.Controls.Find(Name, True)(0), ComboListItemsParams)
+            IO.File.WriteAllLines(FileName, New String() {"<item code=""FR"" name=""France"" />", "<item code=""BE"" name=""Belgique"" />"})
+            Find("cmbCountry").Items.AddRange(ComboListItemsParams.GetList(FileName, New String() {"code", "name"}))
+            Find("cmbClientCountry").Items.AddRange(ComboListItemsParams.GetList(FileName, New String() {"code", "name"}))
+            Find("cmbCountry").SelectedIndex = 0
+            Find("cmbClientCountry").SelectedIndex = 1
+            ' The project in France, its client in Belgium: each state list is its country's.
+            IO.File.WriteAllLines(FileName, New String() {"<item code=""75"" name=""Paris"" />"})
+            Find("cmbState").Items.Clear()
+            Find("cmbState").Items.AddRange(ComboListItemsParams.GetList(FileName, New String() {"code", "name"}))
+            IO.File.WriteAllLines(FileName, New String() {"<item code=""BRU"" name=""Bruxelles"" />"})
+            Find("cmbClientState").Items.Clear()
+            Find("cmbClientState").Items.AddRange(ComboListItemsParams.GetList(FileName, New String() {"code", "name"}))
+            Dim States As New List(Of String)
+            Answering(Sub() GetType(GeneralitiesDetail).GetMethod("btClientAddCities_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Details, New Object() {Nothing, EventArgs.Empty}),
+                      Sub(Dialog)
+                          Dim Grid As DataGridView = CType(Dialog.Controls.Find("dgvElements", True)(0), DataGridView)
+                          For Each State As Object In CType(Grid.Columns("state"), DataGridViewComboBoxColumn).Items
+                              States.Add(CStr(State))
+                          Next
+                      End Sub)
+            Assert.Single(Messages)
+            Assert.Contains("BRU", States)
+            Assert.DoesNotContain("75", States)
+        End Using
+        IO.File.Delete(FileName)
     End Sub
 
 End Class

@@ -187,7 +187,7 @@ end0:
             Try
                 Dim DefaultCountry As String = cmbClientCountry.SelectedValue
                 Dim DefaultCountryText As String = cmbClientCountry.SelectedItem.Param.Item("name")
-                Cities.SetStatesItems(cmbState)
+                Cities.SetStatesItems(cmbClientState)
                 Cities.FileName = My.Application.Info.DirectoryPath & "\cities_" & DefaultCountry.ToLower & ".txt"
                 Cities.Text = Cities.Text & " (" & DefaultCountry & " - " & DefaultCountryText & ")"
                 Me.Cursor = Cursors.Default
