@@ -584,6 +584,20 @@ Public Class MaterialsTests
             Materials.Works.ChangeCode("1", "3")
             Assert.Equal(New String() {"10", "3", "4", "5"}, Materials.Works.Keys)
         End Using
+
+        ' W2 reaches W5 by two branches (W3 and W4), which is no cycle; W5 back to W1 is one.
+        Using Materials As Materials_Class = OpenCatalogue()
+            For Each Code As String In New String() {"W1", "W2", "W3", "W4", "W5"}
+                Materials.Works.Add(Code)
+            Next
+            Materials.Works("W2").WorksLink.Add("W3")
+            Materials.Works("W2").WorksLink.Add("W4")
+            Materials.Works("W3").WorksLink.Add("W5")
+            Materials.Works("W4").WorksLink.Add("W5")
+            Assert.True(Materials.Works("W1").WorksLink.Add("W2"))
+            Assert.Equal(New String() {"W2"}, Materials.Works("W1").WorksLink.Keys)
+            Assert.Throws(Of ExceptionTranslated)(Function() Materials.Works("W5").WorksLink.Add("W1"))
+        End Using
     End Sub
 
     <Fact>

@@ -68,8 +68,8 @@ Imports ObvaNex.Library
 
     ''' <summary>
     ''' Depth-first walk that returns the first code already in the list, or "" if none is found. A
-    ''' code is appended after its sub-works are visited, so the list holds every code visited so
-    ''' far, not only the current path.
+    ''' code stays in the list only while its sub-works are visited, so the list holds the current
+    ''' path, and a sub-work reached by two branches is no cycle.
     ''' </summary>
     Private Function NoCircularReference(ByRef ListPrecedentWork As List(Of String), ByVal TestCode As String) As String
         If ListPrecedentWork.IndexOf(TestCode) >= 0 Then Return TestCode 'Refernce deja dans le group
@@ -79,8 +79,8 @@ Imports ObvaNex.Library
             'Cas referend circulaire indirect en cours
             Throw New ExceptionTranslated(Translation.Message.WorkLinks_CircularRefrenceIndirect, ListPrecedentWork(0))
         End If
-        ' A code with no matching work is not descended into, but it is still appended to the
-        ' list.
+        ' A code with no matching work is not descended into, but it is still put in the list.
+        ListPrecedentWork.Add(TestCode)
         Using bwork = mParent.Parent(TestCode)
             If Not bwork Is Nothing Then
                 If bwork.WorksLink IsNot Nothing AndAlso bwork.WorksLink.Count > 0 Then
@@ -92,7 +92,7 @@ Imports ObvaNex.Library
                 End If
             End If
         End Using
-        ListPrecedentWork.Add(TestCode)
+        ListPrecedentWork.RemoveAt(ListPrecedentWork.Count - 1)
         Return ""
     End Function
 
