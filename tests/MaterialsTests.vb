@@ -427,6 +427,22 @@ Public Class MaterialsTests
                 Assert.Contains(Lines, Function(Line) Line.Contains("Roof"))
             End Using
 
+            ' A selection exported to text: a work whose purchase price is empty is written with
+            ' that field left empty.
+            Using Materials As Materials_Class = OpenCatalogue()
+                Using Row As New Row
+                    Row.Add1("Title", "Door")
+                    Row.Add("Price_Purchase", Nothing)
+                    Materials.Works.Add(New WorkDefinition(Materials, "B1", Row))
+                End Using
+                Materials.Works.Add("B2")
+                Materials.Works.Selections.Add("B1")
+                Materials.TXT_ExportLibrary(Path.Combine(Folder, "selection.txt"), True)
+                Dim Lines As String() = File.ReadAllLines(Path.Combine(Folder, "selection.txt"))
+                Assert.Contains(Lines, Function(Line) Line.Contains("Door"))
+                Assert.DoesNotContain(Lines, Function(Line) Line.Contains("B2"))
+            End Using
+
             ' Each file is imported into a writable catalogue with the columns of DevisCAD's works.
             For Each FileName As String In New String() {XmlFile, OdsFile, TxtFile}
                 Using Target As Materials_Class = OpenCatalogue()

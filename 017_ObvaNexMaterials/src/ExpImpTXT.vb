@@ -209,14 +209,14 @@ Friend Class ExpImpTXT
                     ' Selection Group
                     For i As Integer = 0 To Keys.Length - 1
                         If Materials.Works.Selections.ContainsKey(Keys(i)) Then
-                            ' Selection branch: every field is written, including those that
-                            ' are Nothing. Tabs inside descriptions become three spaces, and
-                            ' commas in doubles become dots.
+                            ' Selection branch: as above, a field whose value is Nothing, or
+                            ' that the row lacks, is left empty. Tabs inside descriptions become
+                            ' three spaces, and commas in doubles become dots.
                             Using Row As Row = sData.Rows(Keys(i))
                                 Line = New System.Text.StringBuilder
                                 Dim RowsKeys() As String = sData.Columns.Keys
                                 For j As Integer = 0 To RowsKeys.Length - 1
-                                    If Not Row.ContainsKey(RowsKeys(j)) Then Line.Append(SeparatorColumn) : Continue For
+                                    If Not Row.ContainsKey(RowsKeys(j)) OrElse Row.Item(RowsKeys(j)) Is Nothing Then Line.Append(SeparatorColumn) : Continue For
                                     Select Case RowsKeys(j)
                                         Case "Description", "BuildingContract_Description"
                                             Try : FieldRichText.Rtf = Row.Item(RowsKeys(j)).ToString
