@@ -460,6 +460,26 @@ Public Class MaterialsTests
                     End Using
                 End Using
             Next
+
+            ' A sheet that gives a unit price and a VAT code: the work keeps that code, and its
+            ' price with tax is worked out at that code's rate.
+            Dim Sheet As New odsDocument
+            Sheet.Initialize()
+            Dim Cells As String() = {"Code", "B1", "Title", "Door", "Price_Unit", "100", "Price_CodeVAT", "1"}
+            For Column As Integer = 0 To Cells.Length \ 2 - 1
+                Sheet.WorkSheets.WorkSheet(0).Cellule(1, Column + 1).SetValueString(Cells(2 * Column))
+                Sheet.WorkSheets.WorkSheet(0).Cellule(2, Column + 1).SetValueString(Cells(2 * Column + 1))
+            Next
+            Sheet.SaveAs(OdsFile)
+            Sheet.Dispose()
+            Using Target As Materials_Class = OpenCatalogue()
+                Target.VATs.Add("1")
+                Target.VATs("1").Rate = 20.0
+                Target.ODS_ImportLibrary(OdsFile)
+                Using Work As WorkDefinition = Target.Works("B1")
+                    Assert.Equal(New Object() {"Door", 1, 100.0, 120.0}, New Object() {Work.Title, Work.Price_CodeVAT, Work.Price_Unit, Work.Price_UnitTTC})
+                End Using
+            End Using
         Finally
             RemoveHandler Windows.Forms.Application.Idle, AddressOf AcceptDialog
         End Try

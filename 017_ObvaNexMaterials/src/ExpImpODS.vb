@@ -206,7 +206,7 @@ Friend Class ExpImpODS
                                                 Case ColumnTypeDefinition.Price
                                                     ' Prices and yes/no values are both converted to
                                                     ' Integer and written as currency cells. Import
-                                                    ' reads prices back with GetInteger.
+                                                    ' reads integer columns back with GetInteger.
                                                     Curs.SetValueCurrency(CType(Row.Item(Keys2(j)), Integer))
                                                 Case ColumnTypeDefinition.YesNo
                                                     Curs.SetValueCurrency(CType(Row.Item(Keys2(j)), Integer))
@@ -623,7 +623,7 @@ Friend Class ExpImpODS
                             Row.Add(KeysAffectations(i), CDate(Cellule.Value))
                         Case ColumnTypeDefinition.Quantity
                             Row.Add3(KeysAffectations(i), Generals.GetDouble(Cellule.Value))
-                        Case ColumnTypeDefinition.Price
+                        Case ColumnTypeDefinition.Integer
                             Row.Add2(KeysAffectations(i), Generals.GetInteger(Cellule.Value))
                         Case ColumnTypeDefinition.Description
                             Dim StrNotes As String = NetStringValue(Cellule.Value)
@@ -662,11 +662,11 @@ Friend Class ExpImpODS
             Next
 
             ' A missing VAT code defaults to 0, and its rate comes from GetRate.
-            If Row.ContainsKey("CodeVAT") = False Then
-                Row.Add2("CodeVAT", 0)
+            If Row.ContainsKey("Price_CodeVAT") = False Then
+                Row.Add2("Price_CodeVAT", 0)
             End If
 
-            Dim Rate = Materials.VATs.GetRate(Row.Item("CodeVAT"))
+            Dim Rate = Materials.VATs.GetRate(Row.Item("Price_CodeVAT"))
 
             'Si on a un prix achat, il faut calculer le prix de production
             If Row.ContainsKey("Price_Purchase") = True AndAlso Row.ContainsKey("Price_Production") = False Then
