@@ -36,8 +36,8 @@ Public Class Works
                 Parent = ""
             End If
 
-            ' Folder keys are built from Order numbers as strings, so they sort as text: "10"
-            ' comes before "2".
+            ' Folder keys are built from Order numbers as strings; CompareKeys sorts them by
+            ' number, so "2" comes before "10".
             Dim Key As String = CStr(Order)
 
             If Parent.Length > 0 Then
@@ -194,7 +194,7 @@ Public Class Works
 
             ' Folder keys and item keys share one sorted list, so each item falls after its
             ' folder's key.
-            NewArrayList.Sort()
+            NewArrayList.Sort(Comparer(Of String).Create(AddressOf CompareKeys))
             mKeys = CType(NewArrayList.ToArray(GetType(String)), String())
         End If
 
@@ -230,6 +230,19 @@ Public Class Works
         DataReader = Nothing
         CmdDb.Dispose()
     End Sub
+    ' Compares two keys level by level: two whole numbers by value, other levels as text, and a
+    ' key before the longer keys that begin with it.
+    Private Function CompareKeys(ByVal a As String, ByVal b As String) As Integer
+        Dim PartsA() As String = Split(a, mCodeDelimitation)
+        Dim PartsB() As String = Split(b, mCodeDelimitation)
+        For i As Integer = 0 To Math.Min(PartsA.Length, PartsB.Length) - 1
+            Dim NumA, NumB As Long
+            Dim Result As Integer = String.Compare(PartsA(i), PartsB(i))
+            If Long.TryParse(PartsA(i), NumA) AndAlso Long.TryParse(PartsB(i), NumB) AndAlso NumA <> NumB Then Result = NumA.CompareTo(NumB)
+            If Result <> 0 Then Return Result
+        Next
+        Return PartsA.Length.CompareTo(PartsB.Length)
+    End Function
     Public Overrides Function GetKeys(ByRef Filters As FiltersDefinition) As String()
         Try
             UpdateCodeAndUnitInFilter(Filters)
