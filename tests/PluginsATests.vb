@@ -87,18 +87,19 @@ Public Class PluginsATests
 
     <Xunit.Fact>
     Public Sub DeviSocFileGivesWorksCodedUnderTheirParents()
-        ' UTF-7 reads plain ASCII as it is. A line without code carries the description of the line
+        ' A plus sign is read as it is. A line without code carries the description of the line
         ' above; a line with fewer than four fields ends the file.
         Dim FileName As String = WriteFile("library.txt", 20127,
             "Code" & vbTab & "Title" & vbTab & "Description" & vbTab & "Unit",
             "GO" & vbTab & "Gros oeuvre" & vbTab & "" & vbTab & "1",
-            "GO1" & vbTab & "Beton dose a 350 kg" & vbTab & "" & vbTab & "m3",
+            "GO1" & vbTab & "Beton + acier" & vbTab & "" & vbTab & "m3",
             "" & vbTab & "" & vbTab & "Coule en place" & vbTab & "",
             "GO2" & vbTab & "Cut short")
 
         With OpenCatalogue("DeviSOC", FileName).Works
             Xunit.Assert.Equal(New String() {"GO", "GO.1"}, .Keys)
             Xunit.Assert.Equal("GO1", .GetStringValue("GO.1", "Reference"))
+            Xunit.Assert.Equal("Beton + acier", .GetStringValue("GO.1", "Title"))
             Xunit.Assert.Equal("Coule en place", .GetStringValue("GO.1", "Description"))
             Xunit.Assert.Equal("m³", .GetStringValue("GO.1", "Unit"))
             Xunit.Assert.Equal("U", .GetStringValue("GO", "Unit"))

@@ -42,12 +42,13 @@ Public Class PluginsBTests
         Dim FileName As String = WriteFile("descword.txt", Join(New String() {
             "1" & vbTab & "Masonry",
             "11" & vbTab & "Wall" & vbTab & "m2" & vbTab & "12.5",
-            "12" & vbTab & "Slab"}, vbCrLf), Text.Encoding.ASCII)
+            "12" & vbTab & "Slab + screed"}, vbCrLf), Text.Encoding.ASCII)
 
         With OpenCatalogue("DescWord", FileName).Works
             Xunit.Assert.Equal(New String() {"1", "1.1", "1.2"}, .Keys)
             Xunit.Assert.Equal("Wall", .GetStringValue("1.1", "Title"))
             Xunit.Assert.Equal("11", .GetStringValue("1.1", "Reference"))
+            Xunit.Assert.Equal("Slab + screed", .GetStringValue("1.2", "Title"))
             Xunit.Assert.Equal("m²", .GetStringValue("1.1", "Unit"))
             Xunit.Assert.Equal(12.5, .GetDoubleValue("1.1", "Price_Purchase"))
             Xunit.Assert.Equal(12.5, .GetDoubleValue("1.1", "Price_Unit"))

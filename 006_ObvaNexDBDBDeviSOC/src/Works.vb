@@ -58,7 +58,7 @@ Public Class Works
 
 
         ' The reader is closed on both paths: in the Catch before rethrowing, and after the loop.
-        Dim mFile As StreamReader = New StreamReader(MyDefPlugin.FileName, System.Text.Encoding.UTF7)
+        Dim mFile As StreamReader = New StreamReader(MyDefPlugin.FileName, System.Text.Encoding.GetEncoding(28591))
         Dim nomenclaturesUnit As Dictionary(Of String, String) = New Dictionary(Of String, String)(StringComparer.CurrentCultureIgnoreCase)
         Dim references As New Specialized.StringCollection
         Dim nomenclatures As New Specialized.StringCollection

@@ -60,8 +60,8 @@ Public Class Works
             .Type = ObvaNex.Library.ColumnTypeDefinition.BlobDescription
         End With
 
-        ' The file is decoded as UTF-7.
-        Dim SR As New System.IO.StreamReader(MyDefPlugin.FileName, System.Text.Encoding.UTF7)
+        ' The file is decoded as ISO-8859-1: each byte gives the character of the same value.
+        Dim SR As New System.IO.StreamReader(MyDefPlugin.FileName, System.Text.Encoding.GetEncoding(28591))
         Dim arr() As String
         Dim r As Row
         Dim col1 As New System.Collections.Specialized.StringCollection
