@@ -112,7 +112,7 @@ Public MustInherit Class Conversion
             End If
             ' Only a row still holding FromVersion is moved to ToVersion. The new number goes
             ' in as a parameter, while the old one is written into the text.
-            Using Command As System.Data.Common.DbCommand = Me.GetCommand("UPDATE [Version] SET [Number]=?" & Req & " WHERE [Number]=" & Me.FromVersion, Me.Connexion)
+            Using Command As System.Data.Common.DbCommand = Me.GetCommand("UPDATE [Version] SET [Number]=" & ObvaNex.Library.Plugin_DB.ParameterSQL(Me.Connexion, "Number") & Req & " WHERE [Number]=" & Me.FromVersion, Me.Connexion)
                 Me.AddParameter(CObj(Command), "Number", Me.ToVersion)
                 Command.ExecuteNonQuery()
             End Using
@@ -333,7 +333,7 @@ Public MustInherit Class Conversion
     ''' </summary>
     Protected Friend Sub ColumnSetValue(ByVal Table As String, ByVal Column As String, ByVal Value As Object)
 
-        Dim cmd As Object = Me.GetCommand("UPDATE [" & Table & "] SET [" & Column & "] = ?", Me.Connexion)
+        Dim cmd As Object = Me.GetCommand("UPDATE [" & Table & "] SET [" & Column & "] = " & ObvaNex.Library.Plugin_DB.ParameterSQL(Me.Connexion, Column), Me.Connexion)
         Try
             Me.AddParameter(cmd, Column, Value)
             cmd.ExecuteNonQuery()
@@ -403,11 +403,11 @@ Public MustInherit Class Conversion
 
         Dim n As Integer = 0
 
-        Dim cmd As Object = Me.GetCommand("SELECT COUNT([" & Column & "]) FROM [" & Table & "] WHERE [" & Column & "]=? ;", Me.Connexion)
+        Dim cmd As Object = Me.GetCommand("SELECT COUNT([" & Column & "]) FROM [" & Table & "] WHERE [" & Column & "]=" & ObvaNex.Library.Plugin_DB.ParameterSQL(Me.Connexion, Column) & " ;", Me.Connexion)
         Try
             Me.AddParameter(cmd, Column, Value)
             If cmd.ExecuteScalar = 0 Then
-                Dim cmd2 As Object = Me.GetCommand("INSERT INTO [" & Table & "] ([" & Column & "]) VALUES (?);", Me.Connexion)
+                Dim cmd2 As Object = Me.GetCommand("INSERT INTO [" & Table & "] ([" & Column & "]) VALUES (" & ObvaNex.Library.Plugin_DB.ParameterSQL(Me.Connexion, Column) & ");", Me.Connexion)
                 Try
                     Me.AddParameter(cmd2, Column, Value)
                     n = cmd2.ExecuteNonQuery
@@ -431,7 +431,8 @@ Public MustInherit Class Conversion
 
     ''' <summary>
     ''' Columns and Values must be non-empty and of equal length. For example, {"A","B"} gives
-    ''' INSERT INTO [T] ([A], [B]) VALUES (?, ?), and values are bound in array order.
+    ''' INSERT INTO [T] ([A], [B]) VALUES (?, ?) (VALUES (@A, @B) on SqlClient), and values are
+    ''' bound in array order.
     ''' </summary>
     Protected Friend Function RowInsert(ByVal Table As String, ByVal Columns As String(), ByVal Values As Object()) As Integer
 
@@ -444,7 +445,7 @@ Public MustInherit Class Conversion
 
         For i As Integer = 0 To Columns.Length - 1
             Col &= ", [" & Columns(i) & "]"
-            Val &= ", ?"
+            Val &= ", " & ObvaNex.Library.Plugin_DB.ParameterSQL(Me.Connexion, Columns(i))
         Next
 
         ' Strips the leading ", ". This is safe because at least one column is guaranteed

@@ -180,7 +180,7 @@ Public Class Plugin_DB
     Protected Function ParameterSQL(ByVal Name As String) As String
         Return ParameterSQL(mConnexion, Name)
     End Function
-    Friend Shared Function ParameterSQL(ByVal Connexion As DbConnection, ByVal Name As String) As String
+    Public Shared Function ParameterSQL(ByVal Connexion As DbConnection, ByVal Name As String) As String
         If TypeOf Connexion Is SqlClient.SqlConnection Then Return "@" & Name
         Return "?"
     End Function
