@@ -261,7 +261,7 @@ Public MustInherit Class Conversion
 
         If ToDo Then
 
-            Using Command As System.Data.Common.DbCommand = Me.GetCommand("ALTER TABLE [" & Table & "] DROP [" & Column & "]", Me.Connexion)
+            Using Command As System.Data.Common.DbCommand = Me.GetCommand("ALTER TABLE [" & Table & "] DROP COLUMN [" & Column & "]", Me.Connexion)
                 Command.ExecuteNonQuery()
             End Using
 
