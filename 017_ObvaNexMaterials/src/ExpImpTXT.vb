@@ -171,7 +171,7 @@ Friend Class ExpImpTXT
                                                 Try : FieldRichText.Text = Row.Item(RowsKeys(j)).ToString
                                                 Catch ex2 As Exception : FieldRichText.Text = "" : End Try
                                             End Try
-                                            Line.Append(DelimitationTXT & FieldRichText.Text & DelimitationTXT)
+                                            Line.Append(DelimitationTXT & CType(FieldRichText.Text, String).Replace(vbTab, "   ") & DelimitationTXT)
                                         Case Else
                                             Select Case sData.Columns.Item(sData.Columns.IndexOf(RowsKeys(j))).Type
                                                 Case ColumnTypeDefinition.Double
