@@ -428,20 +428,29 @@ Public Class MaterialsTests
             End Using
 
             ' A selection exported to text: a work whose purchase price is empty is written with
-            ' that field left empty.
+            ' that field left empty. Then the selection and all works are read back: a double quote
+            ' in a title and a tab in a description leave each work its own row and each value
+            ' under its header.
             Using Materials As Materials_Class = OpenCatalogue()
                 Using Row As New Row
-                    Row.Add1("Title", "Door")
+                    Row.Add1("Title", "Door 36"" wide") : Row.Add1("Description", "Oak" & vbTab & "door") : Row.Add1("Unit", "u")
                     Row.Add("Price_Purchase", Nothing)
                     Materials.Works.Add(New WorkDefinition(Materials, "B1", Row))
                 End Using
-                Materials.Works.Add("B2")
-                Materials.Works.Selections.Add("B1")
+                Materials.Works.Add("B2") : Materials.Works.Add("B3")
+                Materials.Works.Selections.Add("B1") : Materials.Works.Selections.Add("B3")
                 Materials.TXT_ExportLibrary(Path.Combine(Folder, "selection.txt"), True)
                 Dim Lines As String() = File.ReadAllLines(Path.Combine(Folder, "selection.txt"))
                 Assert.Contains(Lines, Function(Line) Line.Contains("Door"))
                 Assert.DoesNotContain(Lines, Function(Line) Line.Contains("B2"))
+                Materials.TXT_ExportLibrary(Path.Combine(Folder, "all.txt"), False)
             End Using
+            For Each FileName As String In New String() {"selection.txt", "all.txt"}
+                Using Target As Materials_Class = OpenCatalogue()
+                    Target.TXT_ImportLibrary(Path.Combine(Folder, FileName))
+                    Assert.Equal(New Object() {"Door 36"" wide", "u", "B3"}, New Object() {Target.Works.GetStringValue("B1", "Title"), Target.Works.GetStringValue("B1", "Unit"), Target.Works.Keys.Last})
+                End Using
+            Next
 
             ' Each file is imported into a writable catalogue with the columns of DevisCAD's works.
             For Each FileName As String In New String() {XmlFile, OdsFile, TxtFile}

@@ -171,7 +171,7 @@ Friend Class ExpImpTXT
                                                 Try : FieldRichText.Text = Row.Item(RowsKeys(j)).ToString
                                                 Catch ex2 As Exception : FieldRichText.Text = "" : End Try
                                             End Try
-                                            Line.Append(DelimitationTXT & CType(FieldRichText.Text, String).Replace(vbTab, "   ") & DelimitationTXT)
+                                            Line.Append(DelimitationTXT & Replace(CType(FieldRichText.Text, String).Replace(vbTab, "   "), DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
                                         Case Else
                                             Select Case sData.Columns.Item(sData.Columns.IndexOf(RowsKeys(j))).Type
                                                 Case ColumnTypeDefinition.Double
@@ -187,7 +187,7 @@ Friend Class ExpImpTXT
                                                     ' culture's format.
                                                     Line.Append(CType(Row.Item(RowsKeys(j)), Date).ToLocalTime)
                                                 Case Else
-                                                    Line.Append(DelimitationTXT & Row.Item(RowsKeys(j)) & DelimitationTXT)
+                                                    Line.Append(DelimitationTXT & Replace(Row.Item(RowsKeys(j)).ToString, DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
                                             End Select
                                     End Select
                                 End If
@@ -224,7 +224,7 @@ Friend Class ExpImpTXT
                                                 Try : FieldRichText.Text = Row.Item(RowsKeys(j)).ToString
                                                 Catch ex2 As Exception : FieldRichText.Text = "" : End Try
                                             End Try
-                                            Line.Append(DelimitationTXT & CType(FieldRichText.Text, String).Replace(vbTab, "   ") & DelimitationTXT)
+                                            Line.Append(DelimitationTXT & Replace(CType(FieldRichText.Text, String).Replace(vbTab, "   "), DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
                                         Case Else
                                             Select Case sData.Columns.Item(sData.Columns.IndexOf(RowsKeys(j))).Type
                                                 Case ColumnTypeDefinition.Double
@@ -236,7 +236,7 @@ Friend Class ExpImpTXT
                                                 Case ColumnTypeDefinition.DateTime
                                                     Line.Append(CType(Row.Item(RowsKeys(j)), Date).ToLocalTime)
                                                 Case Else
-                                                    Line.Append(DelimitationTXT & Row.Item(RowsKeys(j)) & DelimitationTXT)
+                                                    Line.Append(DelimitationTXT & Replace(Row.Item(RowsKeys(j)).ToString, DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
                                             End Select
                                     End Select
                                     Line.Append(SeparatorColumn)
@@ -670,12 +670,14 @@ Friend Class ExpImpTXT
         End Using
     End Function
     ''' <summary>
-    ''' Removes at most one leading and one trailing double quote, whatever DelimitationTXT is.
-    ''' "Wall" in quotes becomes Wall, while a lone quote becomes "".
+    ''' Removes at most one leading and one trailing double quote, whatever DelimitationTXT is,
+    ''' then turns each doubled DelimitationTXT, which the export writes for one inside a value,
+    ''' back into one. "Wall" in quotes becomes Wall, while a lone quote becomes "".
     ''' </summary>
     Private Shared Function NetStringValue(ByVal Value As String) As String
         If Value.StartsWith("""") Then Value = Value.Substring(1)
         If Value.EndsWith("""") Then Value = Value.Substring(0, Value.Length - 1)
+        If DelimitationTXT.Length > 0 Then Value = Value.Replace(DelimitationTXT & DelimitationTXT, DelimitationTXT)
         Return Value
     End Function
 #End Region
