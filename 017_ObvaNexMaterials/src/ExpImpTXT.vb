@@ -171,7 +171,7 @@ Friend Class ExpImpTXT
                                                 Try : FieldRichText.Text = Row.Item(RowsKeys(j)).ToString
                                                 Catch ex2 As Exception : FieldRichText.Text = "" : End Try
                                             End Try
-                                            Line.Append(DelimitationTXT & Replace(CType(FieldRichText.Text, String).Replace(vbTab, "   "), DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
+                                            Line.Append(DelimitedValue(CType(FieldRichText.Text, String).Replace(vbTab, "   ")))
                                         Case Else
                                             Select Case sData.Columns.Item(sData.Columns.IndexOf(RowsKeys(j))).Type
                                                 Case ColumnTypeDefinition.Double
@@ -187,7 +187,7 @@ Friend Class ExpImpTXT
                                                     ' culture's format.
                                                     Line.Append(CType(Row.Item(RowsKeys(j)), Date).ToLocalTime)
                                                 Case Else
-                                                    Line.Append(DelimitationTXT & Replace(Row.Item(RowsKeys(j)).ToString, DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
+                                                    Line.Append(DelimitedValue(Row.Item(RowsKeys(j)).ToString))
                                             End Select
                                     End Select
                                 End If
@@ -224,7 +224,7 @@ Friend Class ExpImpTXT
                                                 Try : FieldRichText.Text = Row.Item(RowsKeys(j)).ToString
                                                 Catch ex2 As Exception : FieldRichText.Text = "" : End Try
                                             End Try
-                                            Line.Append(DelimitationTXT & Replace(CType(FieldRichText.Text, String).Replace(vbTab, "   "), DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
+                                            Line.Append(DelimitedValue(CType(FieldRichText.Text, String).Replace(vbTab, "   ")))
                                         Case Else
                                             Select Case sData.Columns.Item(sData.Columns.IndexOf(RowsKeys(j))).Type
                                                 Case ColumnTypeDefinition.Double
@@ -236,7 +236,7 @@ Friend Class ExpImpTXT
                                                 Case ColumnTypeDefinition.DateTime
                                                     Line.Append(CType(Row.Item(RowsKeys(j)), Date).ToLocalTime)
                                                 Case Else
-                                                    Line.Append(DelimitationTXT & Replace(Row.Item(RowsKeys(j)).ToString, DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT)
+                                                    Line.Append(DelimitedValue(Row.Item(RowsKeys(j)).ToString))
                                             End Select
                                     End Select
                                     Line.Append(SeparatorColumn)
@@ -668,6 +668,13 @@ Friend Class ExpImpTXT
                 Return True
             End Using
         End Using
+    End Function
+    ''' <summary>
+    ''' Puts a text value between DelimitationTXT, doubling each DelimitationTXT inside it, so the
+    ''' reader's count stays even; NetStringValue turns it back.
+    ''' </summary>
+    Private Shared Function DelimitedValue(ByVal Value As String) As String
+        Return DelimitationTXT & Replace(Value, DelimitationTXT, DelimitationTXT & DelimitationTXT) & DelimitationTXT
     End Function
     ''' <summary>
     ''' Removes at most one leading and one trailing double quote, whatever DelimitationTXT is,
